@@ -1,0 +1,201 @@
+Namespace DiagramTools
+''' <summary>
+''' Options are split between user settings (My.Settings) and one model row in t_xref named
+''' 'MELLANEX_Options', whose Description holds the remaining fields as a semicolon-separated string.
+''' </summary>
+Class MellanexOptions
+	Public Property OptionsTitle As String
+
+	Public Property ShowSubtypes As Boolean
+
+	Public Property ShowAllRelations As Boolean
+
+	Public Property ShowSeverity As Boolean
+
+	Public Property PrimaryLabel As String
+
+	Public Property SecondaryLabel As String
+
+	Public Property Level As Integer
+
+	Public Property Enabled As Boolean
+
+	Public Property Verbose As Boolean
+
+	Public Property CalculateAsil As Boolean
+
+	Public Property CheckRule As Boolean
+
+	Public Property ShowDisplayName As Boolean
+
+	Public Property DividedPointType As String
+
+	Public Property ExportEnabledFlag As Boolean
+
+	Public Property ShowReviewView As Boolean
+
+	Public Property LayoutByType As Boolean
+
+	Public Property ShowOutputWindow As Boolean
+
+	Public Property SrTypes As ColorScheme
+
+	Public Property Scope As String
+
+	Public Property GroupTypes As TagRegistry
+
+	Public Property Heading As String
+
+	Public Property Template As String
+
+	Public Property ShowReqId As Boolean
+
+	Public Property ShowReqType As Boolean
+
+	Public Property ShowReqDescription As Boolean
+
+	Private _XrefExist As Boolean
+
+	''' <summary>
+	''' User settings are read first, then the model row; LoadSetting resets the model-held fields
+	''' to defaults before reading.
+	''' </summary>
+	Public Sub Initialize()
+		_XrefExist = False
+		ReadPropaty()
+		LoadSetting()
+	End Sub
+
+	''' <summary>
+	''' Returns True without asking when the model row already exists. Cancelling the dialog returns
+	''' False and saves nothing; OK saves, which also creates the row.
+	''' </summary>
+	Public Function EnsureConfigured() As Boolean
+		LoadSetting()
+		If _XrefExist Then
+			Return True
+		End If
+
+		'追加した場合で、まだ設定に手を加えていない場合に実行する
+		Dim SpecfyDialog As New ModeSpeficyDialog()
+
+		If SpecfyDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
+			Return False
+		End If
+
+		PersistSettings()
+		Return True
+	End Function
+
+	Private Sub ReadPropaty()
+		'ユーザー設定の読み込み
+		With My.Settings
+			' Upgrade brings over values saved under a previous application version before they
+			' are read.
+			.Upgrade()
+
+			CalculateAsil = .CalcurateASIL
+			CheckRule = .CheckRule
+			ShowDisplayName = .ShowDisplayName
+			DividedPointType = .DividedPointType
+			ShowReviewView = .ShowReviewView
+			LayoutByType = .LayoutByType
+			ShowReqId = .ShowReqID
+			ShowReqType = .ShowReqType
+			ShowReqDescription = .ShowReqDescription
+			ShowOutputWindow = .ShowOutputWindow
+		End With
+	End Sub
+
+	Private Sub LoadSetting()
+		ClearSetting()
+
+		'EA管理情報から読み込む
+		Dim xref As New QueryResult("SELECT Description FROM t_xref WHERE Name = 'MELLANEX_Options'")
+		If xref.IsEmpty Then
+			_XrefExist = False
+		Else
+			_XrefExist = True
+			' - EAのバージョンによっては動かないことも多い
+			On Error GoTo col
+			' Indexes follow BuildSettingString; fields 3 and 13 are written as fixed values and
+			' not read back. A ';' inside a value shifts every later field.
+			Dim Settings() As String = Split(xref.ToString(), ";")
+			OptionsTitle = Settings(0)
+			Enabled = CBool(Settings(1))
+			Scope = Settings(2)
+			ShowSubtypes = CBool(Settings(4))
+			ShowAllRelations = CBool(Settings(5))
+			SecondaryLabel = Settings(6)
+			Level = CInt(Settings(7))
+			Verbose = CBool(Settings(8))
+			ExportEnabledFlag = CBool(Settings(9))
+			ShowSeverity = CBool(Settings(10))
+			Heading = Settings(11)
+			PrimaryLabel = Settings(12)
+			AppState.Diagrams = New KeyedEntryList(Settings(14))
+			Template = Settings(15)
+col:
+		End If
+	End Sub
+
+	Public Sub PersistSettings()
+		'ユーザー設定の保存
+		With My.Settings
+			.CalcurateASIL = CalculateAsil
+			.CheckRule = CheckRule
+			.ShowDisplayName = ShowDisplayName
+			.SRTypes = SrTypes.ToString()
+			.GroupTypes = GroupTypes.ToString()
+			.DividedPointType = DividedPointType
+			.ShowReviewView = ShowReviewView
+			.LayoutByType = LayoutByType
+			.ShowReqID = ShowReqId
+			.ShowReqType = ShowReqType
+			.ShowReqDescription = ShowReqDescription
+			.ShowOutputWindow = ShowOutputWindow
+			.Save()
+
+		End With
+		SaveXref()
+	End Sub
+
+	Private Sub SaveXref()
+		' Single quotes are doubled so the text stays one SQL string literal.
+		Dim description As String = Replace(BuildSettingString(), "'", "''")
+		If _XrefExist Then
+			Database.ExecuteSql($"UPDATE t_xref SET Description = '{description}' WHERE Name = 'MELLANEX_Options'")
+		Else
+			Database.ExecuteSql($"INSERT INTO t_xref (Name, Description, Type, XrefID, Client, Supplier) " _
+			& $"Values ('MELLANEX_Options', '{description}', 'Settings', '{ "{" & Guid.NewGuid.ToString + "}"}', '<none>', '<none>')")
+		End If
+		' From now on saves take the UPDATE path instead of inserting a second row.
+		_XrefExist = True
+	End Sub
+
+	Private Function BuildSettingString() As String
+		' Field order must match the indexes read in LoadSetting.
+		Return $"{OptionsTitle};{Enabled};{SrTypes};FALSE;{ShowSubtypes};{ShowAllRelations};{SecondaryLabel};{Level};{Verbose};{ExportEnabledFlag};{ShowSeverity};{GroupTypes};{PrimaryLabel};False;{AppState.Diagrams};{Template};;"
+	End Function
+
+	Private Sub ClearSetting()
+		'ユーザー設定を初期値に
+		OptionsTitle = ""
+		Enabled = True
+		Verbose = False
+		' SrTypes and GroupTypes always start from user settings; LoadSetting does not assign
+		' them.
+		SrTypes = New ColorScheme(My.Settings.SRTypes)
+		GroupTypes = New TagRegistry(My.Settings.GroupTypes)
+		ShowSubtypes = False
+		ShowAllRelations = False
+		ShowSeverity = False
+		Level = 0
+		SecondaryLabel = "-"
+		PrimaryLabel = "-"
+		ExportEnabledFlag = False
+		Template = My.Resources.DataVersion
+		AppState.Diagrams = New KeyedEntryList("")
+	End Sub
+End Class
+End Namespace

@@ -1,0 +1,20 @@
+Namespace DiagramTools
+Friend Class ModeSpeficyDialog
+
+  Private Sub Button1_Click(sender As Object, e As EventArgs) Handles OkButton.Click
+    ' Only drawing mode sets bob; choosing modelling leaves its current value unchanged.
+    If DrawingRadio.Checked Then
+      AppState.Project.bob = False
+    End If
+    Me.Close()
+  End Sub
+
+  Private Sub Label2_Click(sender As Object, e As EventArgs) Handles ModelingLabel.Click
+    ModelingRadio.Checked = True
+  End Sub
+
+  Private Sub Label1_Click(sender As Object, e As EventArgs) Handles DrawingLabel.Click
+    DrawingRadio.Checked = True
+  End Sub
+End Class
+End Namespace

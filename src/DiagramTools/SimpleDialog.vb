@@ -1,0 +1,200 @@
+Namespace DiagramTools
+Friend Class SimpleDialog
+
+    Private mElement As EA.Element
+    Private mData As ConnectorWrapper
+    Private tracker As MellanexDiagram
+
+    Sub New()
+        InitializeComponent()
+    End Sub
+
+    Public Overloads Sub SetElement(ByRef element As EA.Element)
+        mElement = element
+        ' Load reads mElement and may still hide or disable this button, so call this before the
+        ' form is shown.
+        If mElement.Type = "Decision" Then ButtonShowSameItem.Visible = True
+    End Sub
+
+    Public Overloads Sub SetDraft(ByRef d As ConnectorWrapper)
+        mData = d
+    End Sub
+
+
+    Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
+        If Not Ok(True) Then
+            ' OkButton carries DialogResult.OK, so resetting it to None keeps the form open when
+            ' the ID check fails.
+            DialogResult = DialogResult.None
+            Return
+        End If
+
+        Me.Close()
+    End Sub
+
+    Private Function Ok(showWarning As Boolean) As Boolean
+        If mElement IsNot Nothing Then
+            'Edit mode
+            Dim duplicateCheck As New DiagramLayout
+            ' With showWarning False the uniqueness check is skipped and edit mode always returns
+            ' True.
+            If showWarning AndAlso Not duplicateCheck.IsIdUnique(mElement.ElementID, TextBoxId.Text) Then
+                Return False
+            End If
+
+            ElementTagHelper.SetTaggedValue(mElement, "ID", TextBoxId.Text, False)
+            mElement.Name = TextBoxName.Text
+            mElement.Alias = TextBoxAlias.Text
+            mElement.Notes = TextBoxNote.Text
+            mElement.Update()
+
+            ' The subtype box is only shown for MELLANEX::RequirementGroup elements, so other elements
+            ' stop after the basic fields.
+            If ComboBoxSubType.Visible = False Then Return True
+
+            ElementTagHelper.SetTaggedValue(mElement, "subtype", ComboBoxSubType.Text, False)
+
+            ' On MELLANEX diagrams the diagram is saved before the colors are applied and reloaded
+            ' after; keep this order.
+            If tracker.IsMellanexDiagram() Then tracker.SaveDiagram2()
+            duplicateCheck.ApplyParticipationColors(mElement, ComboBoxSubType.Text)
+            If tracker.IsMellanexDiagram() Then tracker.ReloadDiagram2()
+
+            Return True
+        End If
+
+        mData.SetTaggedValue("ID", TextBoxId.Text, False)
+        mData.Name = TextBoxName.Text
+        mData.Alias = TextBoxAlias.Text
+        mData.Notes = TextBoxNote.Text
+        mData.CommitChanges()
+        Return True
+    End Function
+
+    Private Sub SimpleDialog_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        TextBoxName.SelectAll()
+        TextBoxName.Focus()
+    End Sub
+
+    Private Sub SimpleDialog_Load(sender As Object, e As EventArgs) Handles Me.Load
+        AppState.Cache.RestorePosition(Me)
+        tracker = MellanexDiagram.FromCurrentDiagram()
+
+        If Not tracker.IsMellanexDiagram() Then
+            ButtonShowSameItem.Enabled = False
+        End If
+
+        If Not AppState.Project.DuplicateCheckDecisionByID Then
+            ButtonShowSameItem.Visible = False
+        End If
+
+        If mElement IsNot Nothing Then
+            TextBoxName.Text = mElement.Name
+            TextBoxAlias.Text = mElement.Alias
+            TextBoxId.Text = ElementTagHelper.GetTaggedValue(mElement, "ID", "")
+            TextBoxNote.Text = mElement.Notes
+            Me.Text = String.Format("{0}: {1}", AppState.LocalizeTypeName(mElement.MetaType, True), mElement.Name)
+
+            If Not mElement.HasStereotype("MELLANEX::RequirementGroup") Then Return
+
+            LabelSubtype.Visible = True
+            ComboBoxSubType.Visible = True
+            ComboBoxSubType.Text = ElementTagHelper.GetTaggedValue(mElement, "subtype", "")
+
+            ' The empty entry lets the user clear the subtype.
+            ComboBoxSubType.Items.Add("")
+
+            Dim tempValue As String
+            ' Pieces are split on ';' and empty ones are skipped, so "A;;B" gives A and B.
+            For Each tempValue In AppState.Project.RequirementStereotype.ToDelimitedString().Split(";"c)
+                If tempValue <> "" Then ComboBoxSubType.Items.Add(tempValue)
+            Next
+        Else
+            If mData IsNot Nothing Then
+                TextBoxName.Text = mData.Name
+                TextBoxAlias.Text = mData.Alias
+                TextBoxId.Text = mData.GetTaggedValue("ID")
+                TextBoxNote.Text = mData.Notes
+                Me.Text = String.Format("{0}: {1}", AppState.LocalizeTypeName(mData.MetaType, True), mData.Name)
+                ButtonShowSameItem.Visible = False
+                If mData.IsInteraction() Then ButtonAddDividedPoint.Visible = True
+            Else
+
+            End If
+        End If
+    End Sub
+
+    Private Sub SimpleDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        AppState.Cache.SavePosition(Me)
+    End Sub
+
+    Private Sub ComboBoxSubType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxSubType.SelectedIndexChanged
+        ' An ID is only proposed when IDs are enabled, the subtype has a display name, the ID box
+        ' is empty and the user agrees.
+        If Not AppState.Project.RequirementUseID Then Return
+        If mElement.Stereotype <> "RequirementGroup" Then Return
+        Dim stereotype As NamedEntry = AppState.Project.RequirementStereotype(ComboBoxSubType.Text)
+        If stereotype Is Nothing Then Return
+        If AppState.Project.RequirementStereotype(ComboBoxSubType.Text).DisplayName = "" Then Return
+        If TextBoxId.Text <> "" Then Return
+        If Not Dialogs.ConfirmYesNo(My.Resources.MsgAutoId) Then Return
+        Dim autoNumber As New RequirementIdGenerator
+        TextBoxId.Text = autoNumber.GenerateId(mElement, ComboBoxSubType.Text)
+        ' An empty result means no numbering setting exists for this subtype.
+        If TextBoxId.Text = "" Then Dialogs.ShowWarning(My.Resources.ErrorNoIdSetting)
+    End Sub
+
+    Private Sub ButtonShowSameItem_Click(sender As Object, e As EventArgs) Handles ButtonShowSameItem.Click
+        If TextBoxName.Text = "" Then
+            Dialogs.ShowWarning(My.Resources.ErrorEmptyName)
+            Return
+        End If
+
+        Dim idCondition As String = String.Format("= '{0}'", SqlText(TextBoxId.Text))
+        ' A blank or whitespace-only ID matches rows whose ID is NULL, while "A " is still
+        ' compared as 'A '.
+        If TextBoxId.Text.Trim.Length = 0 Then idCondition = "IS NULL"
+        Dim strSql As String = String.Format("SELECT d.Diagram_ID, o.Object_ID " _
+                                            & "FROM t_diagram d, t_diagramobjects do, t_object o, t_objectproperties op " _
+                                            & "WHERE o.Name = '{0}' AND o.Object_Type = '{1}' AND o.Stereotype = '{2}' " _
+                                            & "AND do.Diagram_ID = d.Diagram_ID AND o.Object_ID = do.Object_ID AND NOT do.Diagram_ID = {3} " _
+                                            & "AND d.StyleEx LIKE '%{4}%' " _
+                                            & "AND op.Object_ID = o.Object_ID AND op.Property = 'ID' AND op.Value {5}" _
+                                            , SqlText(TextBoxName.Text), SqlText(mElement.Type), SqlText(mElement.Stereotype), tracker.DiagramId, tracker.MetaType, idCondition)
+        Dim records As New QueryResult(strSql)
+        If records.IsEmpty() Then
+            Dialogs.ShowWarning(My.Resources.ErrorNotFoundRelatedItem)
+            Return
+        End If
+
+        ' Saves the current edits without the ID check before leaving for the other diagram.
+        If Not Ok(False) Then Return
+
+        Dim track As New MellanexDiagram(records.GetValue("Row,Diagram_ID"))
+        If track.IsMellanexDiagram() Then
+            track.OpenDiagram2()
+            track.RemoveSelectionAndFind(CInt(records.GetValue("Row,Object_ID")))
+        End If
+
+        ' Cancel tells the caller not to run its OK handling, although the edits were already
+        ' saved.
+        DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Doubles single quotes for SQL literals, so it's becomes it''s.
+    ''' </summary>
+    Private Shared Function SqlText(value As String) As String
+        Return Replace(value, "'", "''")
+    End Function
+
+    Private Sub ButtonAddDividedPoint_Click(sender As Object, e As EventArgs) Handles ButtonAddDividedPoint.Click
+        Dim duplicateCheck As New DiagramLayout
+        If Not duplicateCheck.AddDividedPoint(mData) Then Return
+
+        ' Reuses the OK path to save and close once the divided point has been added.
+        OkButton_Click(sender, e)
+    End Sub
+End Class
+End Namespace
