@@ -52,7 +52,7 @@ Module AppState
         If Not ab_changeText Then Return ls_value
 
         ' otherwise search for domain text in config
-        ls_value = Project.SrTypes.FindDomainText(ac_value)
+        ls_value = Project.SrTypes.ToDisplayValue(ac_value)
         If ls_value <> "" Then Return ls_value
 
         Return ac_value

@@ -80,7 +80,7 @@ Class AttributeEditDialog
         ' AppState.Diagrams is replaced only here, so Cancel leaves it untouched.
         AppState.Diagrams = New KeyedEntryList(atrs.ToString())
 
-        AppState.Project.RefreshElement()
+        AppState.Project.PersistSettings()
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
         Me.Close()

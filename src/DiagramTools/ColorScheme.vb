@@ -165,6 +165,18 @@ Class ColorScheme
     End Function
 
     ''' <summary>
+    ''' Return the types that may not be created directly on a modelling diagram
+    ''' </summary>
+
+    Public Function GetNewElementRestrictionsList() As List(Of String)
+        ' These are placed by dropping from the tree, which makes an instance. NFSR is left out,
+        ' because a new NFSR is turned into an instance after it is placed.
+        Dim keys As New List(Of String)(_entries.Keys)
+        keys.Remove("NFSR")
+        Return keys
+    End Function
+
+    ''' <summary>
     ''' Return the block name fromm it block type
     ''' </summary>
 

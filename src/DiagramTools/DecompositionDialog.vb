@@ -188,7 +188,7 @@ Class DecompositionDialog
         ' Refreshing and saving happen only when SaveTaggedValues reports a change.
         If deleteDefaultNotification Then
             nfsrItem.RefreshElements()
-            If (AppState.Project.removeCIFDefaultBehaviour) And (nfsrItem.IsLinkedToOtherElement()) Then
+            If (AppState.Project.Enabled) And (nfsrItem.IsLinkedToOtherElement()) Then
                 nfsrItem.Save(False)
             End If
         End If
@@ -283,9 +283,9 @@ Class DecompositionDialog
             Dim asilInstance As New AsilRating(eaBuffInstance, Nothing)
             asilInstance.CopyFrom(nfsrASIL)
             Dim deleteDefaultNotification As Boolean = asilInstance.SaveTaggedValues()
-            ' By default, changed instances are invalidated. With removeCIFDefaultBehaviour set,
+            ' In drawing mode, changed instances are invalidated. With Enabled set,
             ' the ASIL is written to the classifier instead.
-            If Not AppState.Project.removeCIFDefaultBehaviour Then
+            If Not AppState.Project.Enabled Then
                 If deleteDefaultNotification Then
                     AppState.InvalidateElement(eaBuffInstance.ElementID)
                 End If
@@ -362,14 +362,14 @@ Class ElementTraverser
         ' IF the ASIL of the parent call is higher than the one of the children
         ' or the element is a class without children
         ' THEN the ASIL of the parent call is used
-        If AsilRating.GreaterThan(parentNSprop, tempNSprop) Or (AppState.IsElementClass(eachElement) And eachElement.Elements.Count = 0) Then
+        If parentNSprop > tempNSprop Or (AppState.IsElementClass(eachElement) And eachElement.Elements.Count = 0) Then
             ' The parent value wins if it is higher, or for a class with no nested elements. For
             ' example, a parent at ASIL C with children at most ASIL B gives ASIL C.
             tempNSprop = parentNSprop
         End If
         If AppState.IsRequirementOrDecisionPoint(eachElement) Then
             ' keep the higher ASIL
-            If AsilRating.GreaterThan(tempNSprop, eachElementNSprop) Then
+            If tempNSprop > eachElementNSprop Then
                 ' Requirements and decision points are only raised, never lowered. Other elements
                 ' take the computed value outright.
                 eachElementNSprop = tempNSprop
@@ -415,7 +415,7 @@ Class ElementTraverser
             ' counts all of them.
             If Not AppState.IsRequirementOrDecisionPoint(_child) AndAlso Not AppState.IsElementClass(currentElement) Then Continue For
             Dim buffNs As AsilRating = getNfsrRecurseTree(_child, 0, loop_Diagram)
-            If AsilRating.GreaterThan(buffNs, tempNSprop) Then
+            If buffNs > tempNSprop Then
                 tempNSprop.CopyFrom(buffNs)
             End If
         Next

@@ -115,7 +115,7 @@ Friend Class DiagramLayout
             If childRating.SaveTaggedValues Then
             End If
 
-            If AppState.Project.SetIsolatedOnNesting Then Call SetIsolatedFlag(child, "-1")
+            If AppState.Project.Enabled Then Call SetIsolatedFlag(child, "-1")
             ' Grandchildren receive the original rating, not the child's.
             Call SyncNestedElements(child, rating, force)
         Next link
@@ -220,10 +220,10 @@ Friend Class DiagramLayout
     ''' <summary>Checks the group subtype and highlights the participating elements</summary>
     Public Function ApplyParticipationColors(group As Element, subtype As String) As Boolean
         If subtype = "" Then Return False
-        If AppState.Project.GroupSubtypes Is Nothing Then Return False
-        If Not AppState.Project.GroupSubtypes.Contains(subtype) Then Return False
+        If AppState.Project.GroupTypes Is Nothing Then Return False
+        If Not AppState.Project.GroupTypes.Contains(subtype) Then Return False
 
-        Dim highlightColor As Integer = AppState.Project.GroupSubtypes.Item(subtype).Color.ToColorValue
+        Dim highlightColor As Integer = AppState.Project.GroupTypes.Item(subtype).Settings.ToBgr()
         Dim objectIds As New IdSet
         Dim connectorIds As New IdSet
 
@@ -334,6 +334,74 @@ Friend Class DiagramLayout
         If Not diagram.IsMellanexDiagram() Then Return
         Call diagram.ReloadDiagram2()
     End Sub
+
+    ''' <summary>
+    ''' Add the Divided Point element in the selected connector
+    ''' </summary>
+    ''' <param name="incomingConn">The connector which intends to learn the divided point added</param>
+    Public Function AddDividedPoint(ByRef incomingConn As ConnectorWrapper) As Boolean
+        If Not Dialogs.ConfirmYesNo(My.Resources.MsgInsertDividedPoint) Then Return False
+
+        '   Create new element
+        Dim contextElement As EA.Element = AppState.GetCachedElement(incomingConn.ClientId)
+        Dim eaElems As EA.Collection
+        ' The divided point is created beside the client element: under its parent element when
+        ' nested, otherwise in its package.
+        If Not contextElement.ParentID = 0 Then
+            Dim parentElement As EA.Element = AppState.GetCachedElement(contextElement.ParentID)
+            eaElems = parentElement.Elements
+        Else
+            Dim contextPackage As New PackageHandle(contextElement.PackageID)
+            eaElems = contextPackage.PackageElements
+        End If
+
+        '   Create New Divided Point Element
+        Dim dividedElement As EA.Element
+        Try
+            ' A failure here is reported as a lock error; no connector has been touched yet.
+            dividedElement = eaElems.AddNew("", "MELLANEX::DividedPoint")
+            dividedElement.Update()
+        Catch ex As Exception
+            Call Dialogs.ShowWarning(My.Resources.ErrorElementLocked)
+            Return False
+        End Try
+
+        '   Set volatile ID if type is "white"
+        If AppState.Project.DividedPointType = "white" Then
+            dividedElement.TaggedValues.Refresh()
+            Call ElementTagHelper.SetTaggedValue(dividedElement, "type", "volatile", False)
+        End If
+
+        '   Create new connector
+        Dim outgoingConn As ConnectorWrapper = New ConnectorWrapper(dividedElement, "MELLANEX::Interaction")
+        With outgoingConn
+            .ClientId = dividedElement.ElementID
+            ' The original supplier is read here, before the lines below point incomingConn at the
+            ' divided point; reading it afterwards would make the new connector loop back onto the
+            ' divided point.
+            .SupplierId = incomingConn.SupplierId
+            .CommitChanges()
+        End With
+
+        '   Update previous connector
+        incomingConn.SupplierId = dividedElement.ElementID
+        incomingConn.CommitChanges()
+
+        '   Add divided point element
+        '     No preferred proces on locked diagram
+        Dim qt As String
+        ' Only diagrams showing both ends of the original connector receive the divided point;
+        ' without any such diagram, the connectors are still split.
+        qt = String.Format("SELECT d.Diagram_ID FROM t_diagram d WHERE EXISTS (SELECT 1 FROM t_diagramobjects do1 WHERE do1.Diagram_ID = d.Diagram_ID AND do1.Object_ID = {0}) AND EXISTS (SELECT 1 FROM t_diagramobjects do2 WHERE do2.Diagram_ID = d.Diagram_ID AND do2.Object_ID = {1})", incomingConn.ClientId, outgoingConn.SupplierId)
+        Dim q As QueryResult = New QueryResult(qt)
+
+        If q.IsEmpty() Then Return True
+        For Each node As XmlNode In q
+            Dim dgm As MellanexDiagram = New MellanexDiagram(node.InnerText)
+            Call InsertConnectorPoint(dgm, dividedElement.ElementID, incomingConn, outgoingConn)
+        Next
+        Return True
+    End Function
 
     Private Sub InsertConnectorPoint(diagram As MellanexDiagram, elementId As Integer, firstConnector As ConnectorWrapper, secondConnector As ConnectorWrapper)
         ' The diagram is saved first so the positions and paths read below are the ones currently

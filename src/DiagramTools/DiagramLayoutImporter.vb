@@ -404,7 +404,7 @@ Friend Class DiagramLayoutImporter
 
         ' When the project does not use stereotype levels, placement falls back to nesting depth
         ' alone.
-        If Not AppState.Project.UseStereotypeLevels Then Return dctStereotypes
+        If Not AppState.Project.LayoutByType Then Return dctStereotypes
 
         Dim buffer As IdSet = New IdSet
 

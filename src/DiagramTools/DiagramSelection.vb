@@ -38,6 +38,23 @@ Partial Friend Class DiagramSelection
         _diagram.FilterElements = ""
     End Sub
 
+    Private Sub ApplySelection(elementIDs As IdSet)
+
+        If _diagram Is Nothing Then
+            Exit Sub
+        End If
+
+        ' An empty or missing list removes the filter instead of hiding everything.
+        If elementIDs Is Nothing OrElse elementIDs.IsEmpty Then
+            '  フィルターを外す
+            _diagram.FilterElements = ""
+            Exit Sub
+        End If
+
+        _diagram.FilterElements = elementIDs.ToString
+
+    End Sub
+
     Public Sub SelectElementByGuid(ByVal id As String)
         Dim diagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()
 

@@ -23,7 +23,7 @@ Namespace DiagramTools
 
         Public Sub New(source As EA.Element)
             If source.Type = "Object" Then
-                classifier = AppState.GetCachedElement(source.ClassfierID)
+                classifier = AppState.GetCachedElement(source.ClassifierID)
             Else
                 classifier = source
             End If
@@ -88,7 +88,7 @@ Namespace DiagramTools
         End Sub
 
         Private Sub UpdateInstances()
-            If AppState.Project.SyncInstances = False Then Return
+            If AppState.Project.Enabled = False Then Return
             Dim idValue As String = String.Format("'{0}'", AppState.EscapeQuotes(TaggedId))
             ' An empty ID is stored as NULL, not as an empty string.
             If TaggedId.Length = 0 Then idValue = "NULL"

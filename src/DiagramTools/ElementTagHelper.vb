@@ -154,7 +154,7 @@ bad:
     ''' </summary>
 
     Public Sub UpdateAsilInDatabase(ByRef elm As EA.Element, ByVal data As String, ByVal state As AsilRating, Optional ByVal ifflowOK As String = "")
-        If Not AppState.Project.bob Then
+        If Not AppState.Project.Enabled Then
             Return
         End If
 

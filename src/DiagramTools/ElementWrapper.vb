@@ -26,17 +26,17 @@ Friend Class ElementWrapper
 
     Public Property Stereotype As String
         Set(ByVal value As String)
-            If AppState.Project.ConvertStereotypes = True Then
+            If AppState.Project.ShowDisplayName = True Then
                 ' The display name is turned into the internal name before it is stored, and that
                 ' internal name is also used for the colour lookup.
-                value = AppState.Project.Stereotypes.ToInternal(value) ' 可逆変換
+                value = AppState.Project.SrTypes.ToKey(value) ' 可逆変換
             End If
             _linkedElement.Stereotype = value ' ステレオタイプのセット
             _linkedElement.StereotypeEx = value ' ステレオタイプの拡張情報のセット
-            Dim colorEntry As ColorEntry = AppState.Project.Stereotypes(value)
+            Dim colorEntry As ColorEntry = AppState.Project.SrTypes(value)
             ' A stereotype with no colour entry keeps its current appearance.
             If colorEntry Is Nothing Then Exit Property
-            Dim colorValue As Integer = colorEntry.Color.ToEaColor()
+            Dim colorValue As Integer = colorEntry.Color.ToBgr()
             _linkedElement.SetAppearance(1, 0, colorValue)
         End Set
         Get
@@ -63,11 +63,11 @@ Friend Class ElementWrapper
 
     Public ReadOnly Property Glyph As String
         Get
-            If AppState.Project.ConvertStereotypes = True Then
+            If AppState.Project.ShowDisplayName = True Then
                 ' NFSR elements show a fixed resource text instead of the converted stereotype
                 ' name.
                 If IsNfsrStereotype() Then Return My.Resources.TypeNfsr
-                Return AppState.Project.Stereotypes.ToDisplay(_linkedElement.Stereotype) ' 可逆変換
+                Return AppState.Project.SrTypes.ToDisplayValue(_linkedElement.Stereotype) ' 可逆変換
             End If
             Return Stereotype
         End Get
@@ -173,7 +173,7 @@ Friend Class ElementWrapper
 
         ' アイテムが削除されたかチェックを行う
         Dim layout As New DiagramLayout
-        If AppState.Project.CheckDeletedItems = True Then
+        If AppState.Project.ExportEnabledFlag = True Then
             layout.SyncNestedElements(_linkedElement, Link, False)
         End If
 
@@ -192,11 +192,11 @@ Friend Class ElementWrapper
         Link.SaveTaggedValues()
 
         ' 見た目の更新
-        If AppState.Project.UpdateAppearance = True Then
+        If AppState.Project.Enabled = True Then
             ' ステレオタイプ名称の変換
             Dim colorValue As Integer = -1
-            Dim colorEntry As ColorEntry = AppState.Project.Stereotypes(Stereotype)
-            If colorEntry Is Nothing = False Then colorValue = colorEntry.Color.ToEaColor()
+            Dim colorEntry As ColorEntry = AppState.Project.SrTypes(Stereotype)
+            If colorEntry Is Nothing = False Then colorValue = colorEntry.Color.ToBgr()
             ' Color変換
             layout.SetIsolatedFlag(_linkedElement, Id)
 
@@ -207,7 +207,7 @@ Friend Class ElementWrapper
         ' after confirmation, unless forceUpdate skips the dialog.
         If _initialId <> Id Then
             ' 別の構成要素と置き換えた場合の接続線の作成(RPCの作成)
-            If AppState.Project.CreateReplacementLinks = True Then
+            If AppState.Project.ShowAllRelations = True Then
                 If _linkedElement.Connectors.Count > 0 Then
                     If forceUpdate = True OrElse Dialogs.ConfirmYesNo(My.Resources.MsgUpdateRelatedId) = True Then
                         layout.CollectNestedIds(_linkedElement, New IdSet)

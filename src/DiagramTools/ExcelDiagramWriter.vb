@@ -69,7 +69,7 @@ Friend Class ExcelDiagramWriter
 
         'Write requirement tables for one diagram
         sheetrow = 1
-        If Not AppState.Project.IsInstanceModel Then
+        If Not AppState.Project.Enabled Then
             Dim layout As New DiagramLayout()
             Dim diagram As New MellanexDiagram(itemGUID)
             layout.LayoutDiagram(diagram)
@@ -148,9 +148,9 @@ Friend Class ExcelDiagramWriter
             ' The first item replaces the search term and the second replaces the second search
             ' term.
             itemGUID = firstItem
-            If AppState.Project.TranslateNames Then
-                firstCaption = AppState.Project.Translator.Translate(firstItem)
-                secondCaption = AppState.Project.Translator.Translate(secondItem)
+            If AppState.Project.ShowDisplayName Then
+                firstCaption = AppState.Project.SrTypes.ToDisplayValue(firstItem)
+                secondCaption = AppState.Project.SrTypes.ToDisplayValue(secondItem)
             Else
                 firstCaption = firstItem
                 secondCaption = secondItem
@@ -216,8 +216,8 @@ Friend Class ExcelDiagramWriter
                                             Dim rating As New AsilRating(Get_Cell_Value2(sheetrow, column - 1), field.InnerText)
                                             Write_Cell_Value2(rating.ToString(), column - 1)
                                         Case My.Resources.StringType
-                                            If AppState.Project.TranslateNames Then
-                                                Write_Cell_Value2(AppState.Project.Translator.Translate(field.InnerText), column)
+                                            If AppState.Project.ShowDisplayName Then
+                                                Write_Cell_Value2(AppState.Project.SrTypes.ToDisplayValue(field.InnerText), column)
                                             Else
                                                 Write_Cell_Value2(field.InnerText, column)
                                             End If
@@ -249,7 +249,7 @@ Friend Class ExcelDiagramWriter
                                             End If
                                             If keys(column - 1).Contains("ID") Then
                                                 If field.InnerText.Length > 0 Then
-                                                    Write_Cell_Value2(AppState.Project.IdPrefix & field.InnerText, column)
+                                                    Write_Cell_Value2(AppState.Project.OptionsTitle & field.InnerText, column)
                                                 Else
                                                     Write_Cell_Value2("", column)
                                                 End If
@@ -478,7 +478,7 @@ Friend Class ExcelDiagramWriter
         ' With stereotype alignment, the element is pushed right to its stereotype's depth. The
         ' skipped levels get one merged "-" cell, so the returned level can be larger than the one
         ' passed in.
-        If AppState.Project.AlignByStereotype AndAlso stereotypeLevels.ContainsKey(element.Stereotype) AndAlso stereotypeLevels(element.Stereotype) > element_level Then
+        If AppState.Project.LayoutByType AndAlso stereotypeLevels.ContainsKey(element.Stereotype) AndAlso stereotypeLevels(element.Stereotype) > element_level Then
             Dim startLevel As Integer = element_level
             element_level = stereotypeLevels(element.Stereotype)
             Write_Merged_Label(startLevel, element_level - 1, "-")
@@ -498,7 +498,7 @@ Friend Class ExcelDiagramWriter
         'write ID in first column
         element_linebyelement_temp = ElementTagHelper.GetTaggedValue(classifier, "ID", "")
         If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(AppState.Project.IdPrefix & element_linebyelement_temp, requirement_column)
+            Write_Cell_Value2(AppState.Project.OptionsTitle & element_linebyelement_temp, requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
@@ -510,7 +510,7 @@ Friend Class ExcelDiagramWriter
         'write type in third column
         requirement_column += 1
         stereotype = classifier.Stereotype
-        If AppState.Project.TranslateNames Then stereotype = AppState.Project.Translator.Translate(stereotype)
+        If AppState.Project.ShowDisplayName Then stereotype = AppState.Project.SrTypes.ToDisplayValue(stereotype)
         Write_Cell_Value2(stereotype, requirement_column)
 
         'write ASIL in fourth column
@@ -652,7 +652,7 @@ Friend Class ExcelDiagramWriter
         'write ID in first column
         element_linebyelement_temp = ElementTagHelper.GetTaggedValue(element, "ID", "")
         If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.IdPrefix, element_linebyelement_temp), requirement_column)
+            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.OptionsTitle, element_linebyelement_temp), requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
@@ -879,7 +879,7 @@ Friend Class ExcelDiagramWriter
 
         Dim id As String
         ' An unnamed instance is shown under its classifier's display name.
-        If AppState.Project.IsInstanceModel And element.Name = "" And element.ClassifierID <> 0 Then
+        If AppState.Project.Enabled And element.Name = "" And element.ClassifierID <> 0 Then
             Dim classifier As EA.Element = AppState.GetCachedElement(element.ClassifierID)
             Return Get_Display_Name(classifier)
         Else
@@ -888,7 +888,7 @@ Friend Class ExcelDiagramWriter
                 Return element.Name
             Else
                 ' For example, name "Pump", prefix "R" and ID "7" give "Pump (R7)".
-                Return String.Format("{0} ({1}{2})", element.Name, AppState.Project.IdPrefix, id)
+                Return String.Format("{0} ({1}{2})", element.Name, AppState.Project.OptionsTitle, id)
             End If
         End If
 

@@ -17,19 +17,19 @@ Friend Class ExportListDialog
                 ' An unselected type leaves targetName empty, which triggers the warning below.
                 If Me.RequirementTypeBox.Text = "" Then Exit Select
                 targetName = "MELLANEX-Requirement"
-                If AppState.Project.IsUmrechnungAktiv Then
+                If AppState.Project.ShowDisplayName Then
                     ' While conversion is active, the shown type name is passed through
-                    ' DeUmrechnen before it goes to the export.
-                    targetValue = AppState.Project.Umrechnungstabelle.DeUmrechnen(Me.RequirementTypeBox.Text)
+                    ' ToKey before it goes to the export.
+                    targetValue = AppState.Project.SrTypes.ToKey(Me.RequirementTypeBox.Text)
                 Else
                     targetValue = Me.RequirementTypeBox.Text
                 End If
             Case My.Resources.Resources.QueryNameReqTable
                 If Me.RequirementTypeBox.Text = "" Or Me.SecondRequirementBox.Text = "" Then Exit Select
                 targetName = "MELLANEX-2Requirements"
-                If AppState.Project.IsUmrechnungAktiv Then
+                If AppState.Project.ShowDisplayName Then
                     ' Both types go as one comma-joined value, e.g. "A" and "B" give "A,B".
-                    targetValue = String.Format("{0},{1}", AppState.Project.Umrechnungstabelle.DeUmrechnen(Me.RequirementTypeBox.Text), AppState.Project.Umrechnungstabelle.DeUmrechnen(Me.SecondRequirementBox.Text))
+                    targetValue = String.Format("{0},{1}", AppState.Project.SrTypes.ToKey(Me.RequirementTypeBox.Text), AppState.Project.SrTypes.ToKey(Me.SecondRequirementBox.Text))
                 Else
                     targetValue = String.Format("{0},{1}", Me.RequirementTypeBox.Text, Me.SecondRequirementBox.Text)
                 End If
@@ -58,10 +58,10 @@ Friend Class ExportListDialog
     Private Sub ExportListDialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Dim reqTypText As String
-        If AppState.Project.IsUmrechnungAktiv Then
-            reqTypText = AppState.Project.Umrechnungstabelle.MengeUnsereEA()
+        If AppState.Project.ShowDisplayName Then
+            reqTypText = AppState.Project.SrTypes.GetColorNames()
         Else
-            reqTypText = AppState.Project.Umrechnungstabelle.GetAllMELLANEXRequirementsType()
+            reqTypText = AppState.Project.SrTypes.GetKeys()
         End If
 
         ' The list is ";"-separated and empty entries are skipped, e.g. "A;B;" yields A and B.

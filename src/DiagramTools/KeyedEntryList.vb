@@ -94,11 +94,24 @@ Class KeyedEntryList
     End Sub
 
     ''' <summary>
+    ''' Add an item
+    ''' </summary>
+    ''' <param name="infos">Item as text: Name:Target:Default:Options</param>
+    ''' <returns>the created item</returns>
+    Public Function AddItem(ByVal infos As String) As AttributeItem
+        ' Parsing rules are those of AttributeItem: malformed text adds a nameless entry, and invalid
+        ' characters throw before anything is added.
+        Dim myAttribute = New AttributeItem(infos)
+        _items.Add(myAttribute)
+        Return myAttribute
+    End Function
+
+    ''' <summary>
     ''' Return the number of items of the container
     ''' </summary>
     ''' <param name="as_this">Target of the items</param>
 
-    Public Function CountItems(Optional ByVal as_this As String = "") As Integer
+    Public Function CountByTarget(Optional ByVal as_this As String = "") As Integer
         ' An empty target counts every item, so items whose Target is "" cannot be counted on
         ' their own.
         If as_this = "" Then

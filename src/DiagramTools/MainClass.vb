@@ -26,7 +26,7 @@ Public Class MainClass
         ' Upgrade runs before the options object is created, so settings it brings forward are
         ' already in place.
         My.Settings.Upgrade()
-        AppState.Cache.Reset()
+        AppState.Cache.LoadPositions()
         AppState.Project = New MellanexOptions
         CheckDatabaseConnection(Repository)
         If bLibraryTooOld Then Return 'Disable Add-in if EA Version is to old.

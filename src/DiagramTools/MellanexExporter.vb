@@ -97,12 +97,12 @@ Partial Friend Class MellanexExporter
     Private Sub SDocument()
         Dim docroot As XmlNodeWrapper = New XmlNodeWrapper(doc, "mellanex")
         docroot.SetAttribute("version", "1.0")
-        Dim model As XmlNodeWrapper = docroot.AddNewInstans("model")
+        Dim model As XmlNodeWrapper = docroot.AddElement("model")
         model.SetAttribute("id", AppState.Repository.ProjectGUID)
         model.SetAttribute("name", ProjectName())
 
         '<documentation>
-        Dim modeldoc As XmlNodeWrapper = model.AddNewInstans("documentation")
+        Dim modeldoc As XmlNodeWrapper = model.AddElement("documentation")
         modeldoc.SetAttribute("documentVersion", "")
         modeldoc.SetAttribute("description", "")
         modeldoc.SetAttribute("author", "")
@@ -111,20 +111,20 @@ Partial Friend Class MellanexExporter
         '</documentation>
 
         ' < diagrams >
-        Me.dias = model.AddNewInstans("diagrams")
+        Me.dias = model.AddElement("diagrams")
 
         ' < extensions >
-        Dim expr As XmlNodeWrapper = model.AddNewInstans("extensions")
-        Dim extension As XmlNodeWrapper = expr.AddNewInstans("extension")
+        Dim expr As XmlNodeWrapper = model.AddElement("extensions")
+        Dim extension As XmlNodeWrapper = expr.AddElement("extension")
         extension.SetAttribute("exportVendor", "Enterprise Architect MELLANEX Add-in")
-        Dim information As XmlNodeWrapper = extension.AddNewInstans("information")
+        Dim information As XmlNodeWrapper = extension.AddElement("information")
         information.SetAttribute("version", My.Application.Info.Version.ToString)
         ' </ extensions >
     End Sub
 
     Private Sub DiagramStructure()
         ' <diagram>
-        Dim diaroot As XmlNodeWrapper = dias.AddNewInstans("diagram")
+        Dim diaroot As XmlNodeWrapper = dias.AddElement("diagram")
         diaroot.SetAttribute("uuid", GetDiagramGuid(selecteddiagram.DiagramGuid))
         diaroot.SetAttribute("name", selecteddiagram.Name)
         diaroot.SetAttribute("text", selecteddiagram.Notes)
@@ -133,9 +133,9 @@ Partial Friend Class MellanexExporter
 
         End If
         ' <type>
-        Me.objcttype = diaroot.AddNewInstans("type")
+        Me.objcttype = diaroot.AddElement("type")
         ' <relation>
-        Me.relationtype = diaroot.AddNewInstans("relation")
+        Me.relationtype = diaroot.AddElement("relation")
 
         ' Must run before SingleRow: it registers SyncUUID values and fills neoJudge, which the
         ' parent checks in the Create* functions read.
@@ -199,7 +199,7 @@ Partial Friend Class MellanexExporter
             ' In instance mode, tagged values and parent requirements are read from the
             ' classifier, not the drawn instance.
             Dim Instans As EA.Element = tempele
-            If AppState.Project.bInstance And tempele.Stereotype.Contains("Instance") Then
+            If AppState.Project.Enabled And tempele.Stereotype.Contains("Instance") Then
                 Instans = AppState.GetCachedElement(tempele.ClassifierID)
             End If
             targeBi.AddTaggedValues(Instans)
@@ -282,13 +282,13 @@ Partial Friend Class MellanexExporter
     End Function
 
     Private Function CreateRequirement(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddNewInstans("requirement")
+        Dim _bi As XmlNodeWrapper = objcttype.AddElement("requirement")
         _bi.CreateUUID(pEle)
         _bi.SetAttribute("type", pEle.Stereotype)
 
         ' In instance mode, weight and parent come from the instance branch in CreateItemElement.
         ' ExternalRequirement (Decision) elements always write their own.
-        If AppState.Project.bInstance = False Or pEle.Type = "Decision" Then
+        If AppState.Project.Enabled = False Or pEle.Type = "Decision" Then
             _bi.AddWeight(pEle)
             _bi.AddParent(pEle, neoJudge.Contains(pEle.ParentID))
         End If
@@ -308,7 +308,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateNfsr(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddNewInstans("constraint")
+        Dim _bi As XmlNodeWrapper = objcttype.AddElement("constraint")
         _bi.CreateUUID(pEle)
         _bi.SetAttribute("type", "NFSR")
         _bi.AddWeight(pEle)
@@ -316,7 +316,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateElement(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddNewInstans("element")
+        Dim _bi As XmlNodeWrapper = objcttype.AddElement("element")
         _bi.CreateUUID(pEle)
         _bi.AddWeight(pEle)
 
@@ -330,7 +330,7 @@ Partial Friend Class MellanexExporter
         ' A parent that is not drawn, and is not a drawn element's classifier, is written as an
         ' empty parent_uuid.
         If neoJudge.Contains(orgParent.ElementID) Then
-            _bi.AddConnector(orgParent.ElementID, "ElementOwnElement")
+            _bi.AddParentReference(orgParent.ElementID, "ElementOwnElement")
         Else
             _bi.AddAttribute("parent_uuid", "")
         End If
@@ -338,7 +338,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateRequirementGroup(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddNewInstans("requirementGroup")
+        Dim _bi As XmlNodeWrapper = objcttype.AddElement("requirementGroup")
         _bi.CreateUUID(pEle)
         _bi.AddExtensions(pEle)
         Return _bi

@@ -2,9 +2,9 @@ Namespace DiagramTools
 Friend Class ModeSpeficyDialog
 
   Private Sub Button1_Click(sender As Object, e As EventArgs) Handles OkButton.Click
-    ' Only drawing mode sets bob; choosing modelling leaves its current value unchanged.
+    ' Only drawing mode clears Enabled; choosing modelling leaves its current value unchanged.
     If DrawingRadio.Checked Then
-      AppState.Project.bob = False
+      AppState.Project.Enabled = False
     End If
     Me.Close()
   End Sub

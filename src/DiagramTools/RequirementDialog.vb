@@ -37,19 +37,19 @@ Friend Class RequirementDialog
                 ctrl.Enabled = False
             Next
         Else
-            ' Rows go below the others only when columns are shown and a non-goal element has a
-            ' nesting connector.
+            ' The ASIL row is read-only only when ASIL inheritance (ExportEnabledFlag) is on and a
+            ' non-goal element has a nesting connector.
             Dim showOnTop As Boolean = True
-            If (AppState.Project.ShowColumns) Then
+            If (AppState.Project.ExportEnabledFlag) Then
                 If (Not _Adapter.IsSafetyGoal() AndAlso _Adapter.HasNestingConnector()) Then
                     showOnTop = False
                 End If
             End If
             Dim asilLink As AsilRating = _Adapter.Link
             AttributeGrid.AddSystemProperty("ASIL", asilLink.Level, "undefined", AsilRating.DefaultLabel(), showOnTop, -1)
-            ' With StoreSilInGoal, the row appears only for linked elements; otherwise it appears
+            ' With Enabled, the row appears only for linked elements; otherwise it appears
             ' for every non-NFSR element.
-            If (AppState.Project.StoreSilInGoal) Then
+            If (AppState.Project.Enabled) Then
                 If (_Adapter.IsLinkedToOtherElement() And Not _Adapter.IsNfsrStereotype()) Then
                     AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, asilLink.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
                 End If
@@ -65,15 +65,15 @@ Friend Class RequirementDialog
             If _Adapter.BaseInstance = "" Or Not (_Adapter.BaseInstance.Length = 38) Then ReferenceButton.Enabled = False
             Dim typeList As String
             If (_Adapter.IsNfsrStereotype()) Then
-                If (AppState.Project.IsBasic) Then
+                If (AppState.Project.ShowDisplayName) Then
                     typeList = My.Resources.TypeNfsr
                 Else
                     typeList = "NFSR"
                 End If
-            ElseIf AppState.Project.IsBasic Then
-                typeList = AppState.Project.RequirementTypes.ToTypeNames()
+            ElseIf AppState.Project.ShowDisplayName Then
+                typeList = AppState.Project.SrTypes.GetColorNames()
             Else
-                typeList = AppState.Project.RequirementTypes.ToAliasNames()
+                typeList = AppState.Project.SrTypes.GetKeys()
             End If
 
             ' Empty entries from doubled or trailing separators are skipped, e.g. "A;;B;" gives A

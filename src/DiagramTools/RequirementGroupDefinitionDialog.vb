@@ -10,9 +10,9 @@ Friend Class RequirementGroupDefinitionDialog
     Private Sub RequirementTypeDefinitionDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The registry is built from the project's string, and the project changes only when OK
         ' passes validation.
-        typesDictionary = New TagRegistry(AppState.Project.Requirements_DefinedIn.ToString)
+        typesDictionary = New TagRegistry(AppState.Project.GroupTypes.ToString)
         LoadListBoxTypesList()
-        If AppState.Project.Requirements_New = "" Then
+        If AppState.Project.Heading = "" Then
             LoadSettingButton.Enabled = False
         End If
     End Sub
@@ -59,7 +59,7 @@ Friend Class RequirementGroupDefinitionDialog
         End If
 
         'tot en ordre
-        AppState.Project.Requirements_DefinedIn.Load(typesDictionary.ToString)
+        AppState.Project.GroupTypes.Load(typesDictionary.ToString)
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
@@ -86,7 +86,7 @@ Friend Class RequirementGroupDefinitionDialog
             enableFields(True)
             Dim type As NamedEntry = typesDictionary(CStr(GroupListBox.Items(lastSelectedValue)))
             NameTextBox.Text = type.Name
-            reqColor = ColorValue.ToColor(type.Settings)
+            reqColor = CType(type.Settings, Color)
             IdTextBox.Text = type.DisplayName
             OkButton.Enabled = True
         End If
@@ -161,8 +161,8 @@ Friend Class RequirementGroupDefinitionDialog
     End Sub
 
     Private Sub LoadSettingButton_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
-        ' Replaces every group with the defaults. Nothing is saved until OK.
-        typesDictionary = New TagRegistry(AppState.Project.Requirements_New)
+        ' Replaces every group with the project's stored groups. Nothing is saved until OK.
+        typesDictionary = New TagRegistry(AppState.Project.Heading)
         LoadListBoxTypesList()
         OkButton.Enabled = True
     End Sub

@@ -20,7 +20,7 @@ Public Class ReviewView
     End Sub
 
     Private Sub ApplyFilter()
-        AppState.Report.Filter(CheckBoxSR.Checked, CheckBoxElement.Checked, CheckBoxReqGroup.Checked, CheckBoxNote.Checked, CheckBoxOther.Checked, TextBoxSearchTerm.Text)
+        AppState.Report.SelectDiagramObjects(CheckBoxSR.Checked, CheckBoxElement.Checked, CheckBoxReqGroup.Checked, CheckBoxNote.Checked, CheckBoxOther.Checked, TextBoxSearchTerm.Text)
     End Sub
 
     Private Sub ButtonCheckAll_Click(sender As Object, e As EventArgs) Handles ButtonCheckAll.Click
@@ -53,7 +53,7 @@ Public Class ReviewView
     Private Sub ButtonReset_Click(sender As Object, e As EventArgs) Handles ButtonReset.Click
         If AppState.Report Is Nothing Then Return
 
-        AppState.Report.Reset()
+        AppState.Report.ResetDiagramNote()
 
         For Each item As Control In GroupBoxTarget.Controls
             If TypeOf item Is CheckBox Then
@@ -106,15 +106,15 @@ Public Class ReviewView
     End Sub
 
     Private Sub ButtonShowID_Click(sender As Object, e As EventArgs) Handles ButtonShowID.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowID", AppState.Project.ShowID)
+        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowID", AppState.Project.ShowReqId)
     End Sub
 
     Private Sub ButtonShowType_Click(sender As Object, e As EventArgs) Handles ButtonShowType.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowType", AppState.Project.ShowType)
+        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowType", AppState.Project.ShowReqType)
     End Sub
 
     Private Sub ButtonShowDescription_Click(sender As Object, e As EventArgs) Handles ButtonShowDescription.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowNotes", AppState.Project.ShowNotes)
+        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowNotes", AppState.Project.ShowReqDescription)
     End Sub
 
     Private Sub ButtonAutoLayout_Click(sender As Object, e As EventArgs) Handles ButtonAutoLayout.Click

@@ -50,6 +50,32 @@ Friend Class SegmentIntersector
     End Function
 
     ''' <summary>
+    ''' Edges are tried left, top, right, bottom, and the first crossing wins. Point.Empty means no
+    ''' crossing, so a true crossing at (0, 0) also reads as none.
+    ''' </summary>
+    Public Function ClipToBorder(startPoint As Point, endPoint As Point) As Point
+        Dim crossPoint As Point = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Left, _rec.Bottom))
+        If (Not crossPoint.IsEmpty) Then
+            Return crossPoint
+        End If
+
+        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Right, _rec.Top))
+        If (Not crossPoint.IsEmpty) Then
+            Return crossPoint
+        End If
+
+
+        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Right, _rec.Top), New Point(_rec.Right, _rec.Bottom))
+        If (Not crossPoint.IsEmpty) Then
+            Return crossPoint
+        End If
+
+        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Bottom), New Point(_rec.Right, _rec.Bottom))
+        Return crossPoint
+
+    End Function
+
+    ''' <summary>
     ''' Returns 0,0 when the segments do not cross or are parallel, which cannot be told apart from
     ''' a real crossing at 0,0.
     ''' </summary>

@@ -84,7 +84,7 @@ Friend Class SimpleDialog
             ButtonShowSameItem.Enabled = False
         End If
 
-        If Not AppState.Project.DuplicateCheckDecisionByID Then
+        If Not AppState.Project.Enabled Then
             ButtonShowSameItem.Visible = False
         End If
 
@@ -106,7 +106,7 @@ Friend Class SimpleDialog
 
             Dim tempValue As String
             ' Pieces are split on ';' and empty ones are skipped, so "A;;B" gives A and B.
-            For Each tempValue In AppState.Project.RequirementStereotype.ToDelimitedString().Split(";"c)
+            For Each tempValue In AppState.Project.GroupTypes.GetKeysString().Split(";"c)
                 If tempValue <> "" Then ComboBoxSubType.Items.Add(tempValue)
             Next
         Else
@@ -131,11 +131,11 @@ Friend Class SimpleDialog
     Private Sub ComboBoxSubType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxSubType.SelectedIndexChanged
         ' An ID is only proposed when IDs are enabled, the subtype has a display name, the ID box
         ' is empty and the user agrees.
-        If Not AppState.Project.RequirementUseID Then Return
+        If Not AppState.Project.ShowSubtypes Then Return
         If mElement.Stereotype <> "RequirementGroup" Then Return
-        Dim stereotype As NamedEntry = AppState.Project.RequirementStereotype(ComboBoxSubType.Text)
+        Dim stereotype As NamedEntry = AppState.Project.GroupTypes(ComboBoxSubType.Text)
         If stereotype Is Nothing Then Return
-        If AppState.Project.RequirementStereotype(ComboBoxSubType.Text).DisplayName = "" Then Return
+        If AppState.Project.GroupTypes(ComboBoxSubType.Text).DisplayName = "" Then Return
         If TextBoxId.Text <> "" Then Return
         If Not Dialogs.ConfirmYesNo(My.Resources.MsgAutoId) Then Return
         Dim autoNumber As New RequirementIdGenerator

@@ -93,7 +93,7 @@ Friend Class TagRegistry
     Public Sub UpdateTag(key As String, color As Color, displayName As String)
         If Not _entries.ContainsKey(key) Then Exit Sub
         With _entries.Item(key)
-            .Settings = ColorValue.FromColor(color)
+            .Settings = color
             .DisplayName = displayName
         End With
     End Sub

@@ -15,7 +15,7 @@ Friend Class TemplateBuilder
             Dim iel As String = Temp_Arr(i)
             If iel.Trim.Length = 0 Then Continue For
             If iel = "NFSR" Then Continue For
-            CustTypes &= BuildProfileEntry(iel, Types(iel).Color.ToEaColor())
+            CustTypes &= BuildProfileEntry(iel, Types(iel).Color.ToBgr())
             OutS &= $"<Tag name='MELLANEX::{iel}(UML::Requirement)' type='' description='' unit='' values='' default='{Types.ToDisplayValue(iel)}'/>"
             additionalAssociations &= BuildAdditionalAssociations(Types, iel)
         Next

@@ -9,10 +9,10 @@ Friend Class TypeDefinitionDialog
     Private selType As ColorScheme
 
     Private Sub TypeDefinition_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        selType = New ColorScheme(AppState.Project.ModelDocument.ToString)
+        selType = New ColorScheme(AppState.Project.SrTypes.ToString)
         loadTypeDefinitions()
         ' Without previous settings there is nothing to reload.
-        If AppState.Project.ModelDocumentPrevious = "" Then LoadSettingButton.Enabled = False
+        If AppState.Project.Scope = "" Then LoadSettingButton.Enabled = False
     End Sub
 
     Private Sub loadTypeDefinitions()
@@ -84,7 +84,7 @@ Friend Class TypeDefinitionDialog
             'Done
             Dialogs.ShowInfo(My.Resources.MsgRestartEa)
             ' Settings are only written back after every item has passed the checks.
-            AppState.Project.ModelDocument.ParseColors(selType.ToString)
+            AppState.Project.SrTypes.ParseColors(selType.ToString)
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
         End If
@@ -120,7 +120,7 @@ Friend Class TypeDefinitionDialog
             Dim infoA As ColorEntry = selType(NameTextBox.Text)
             If infoA Is Nothing Then Exit Sub
             DisplayNameTextBox.Text = infoA.ColorName
-            Color1 = ColorValue.ToColor(infoA.Color)
+            Color1 = CType(infoA.Color, Color)
             IdTextBox.Text = infoA.DisplayName
 
             OkButton.Enabled = True
@@ -201,7 +201,7 @@ Friend Class TypeDefinitionDialog
 
     Private Sub BtnLoadSet_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
         ' Replaces the working set, so edits that were not saved are dropped.
-        selType = New ColorScheme(AppState.Project.ModelDocumentPrevious)
+        selType = New ColorScheme(AppState.Project.Scope)
         loadTypeDefinitions()
         OkButton.Enabled = True
     End Sub

@@ -49,6 +49,11 @@ Partial Friend Class XmlNodeWrapper
         End If
     End Function
 
+    Public Function AddElement(ByVal name As String) As XmlNodeWrapper
+        Dim xmlDoc As Xml.XmlDocument = Me._Node.OwnerDocument
+        Return New XmlNodeWrapper(Me._Node.AppendChild(xmlDoc.CreateNode(Xml.XmlNodeType.Element, name, "")))
+    End Function
+
     ''' <summary>
     ''' Top lies above Bottom and y is negated. Example: Left 10, Right 110, Top -20, Bottom -80
     ''' gives x 10, y 20, width 100, height 60.
@@ -125,6 +130,25 @@ Partial Friend Class XmlNodeWrapper
             End If
         Next
     End Sub
+    ''' <summary>
+    ''' The parent's uuid must already be in AppState.Matrix, and this node must already carry a uuid
+    ''' attribute. CreateUUID must therefore run first for both. parent_uuid is
+    ''' written even when empty.
+    ''' </summary>
+    Public Sub AddParentReference(ByVal parentID As Integer, ByVal suffix As String)
+        Dim parentUUID As String = AppState.Matrix.GetGuid(parentID)
+        Me.AddAttribute("parent_uuid", parentUUID)
+        If parentUUID = "" Then Return
+        Dim relationNode As XmlNodeWrapper = Me.ParentNode
+        If relationNode Is Nothing Then Return
+        Dim containerNode As XmlNodeWrapper = relationNode.AddElement("container" & suffix)
+        Dim childUUID As String = Me._Node.Attributes.Item("uuid").Value
+        containerNode.AddAttribute("parent_uuid", parentUUID)
+        containerNode.AddAttribute("child_uuid", childUUID)
+        containerNode.SetAttribute("parent_id", AppState.Exporter.Item(parentUUID))
+        containerNode.SetAttribute("child_id", AppState.Exporter.Item(childUUID))
+    End Sub
+
     Private Function ParentNode() As XmlNodeWrapper
         Dim sp As Xml.XmlNode = (_Node.ParentNode.Item("relation"))
         If sp Is Nothing Then
@@ -157,10 +181,30 @@ Partial Friend Class XmlNodeWrapper
         NodeExtension.SetInnerXml(ext.Replace(My.Resources.XmlNs, ""))
     End Sub
 
+    Public Sub CreateUUID(ByVal elem As EA.Element)
+        Dim syncuuid As String = ElementTagHelper.GetTaggedValue(elem, "SyncUUID", "")
+        ' SyncUUID wins over the GUID for uuid, but id is still looked up by GUID. The uuid is
+        ' registered so children can find it as their parent.
+        If syncuuid = "" Then syncuuid = elem.ElementGUID
+        Me.SetAttribute("uuid", syncuuid)
+        AppState.Matrix.Register(elem.ElementID, syncuuid)
+        Me.SetAttribute("id", AppState.Exporter.Item(elem.ElementGUID))
+        Me.SetAttribute("name", elem.Name)
+        Me.SetAttribute("text", elem.Notes)
+    End Sub
+
     Public Sub AddNamedText(connector As ConnectorWrapper)
         AddPointerSource(connector)
         SetAttribute("name", connector.Name)
         SetAttribute("text", connector.Notes)
+    End Sub
+
+    Private Sub AddPointerSource(ByVal conn As ConnectorWrapper)
+        Dim syncuuid As String = conn.GetTaggedValue("SyncUUID")
+        ' As for elements, SyncUUID wins for uuid while the GUID keys the id lookup.
+        If syncuuid = "" Then syncuuid = conn.ConnectorGuid
+        Me.SetAttribute("uuid", syncuuid)
+        Me.SetAttribute("id", AppState.Exporter.Item(conn.ConnectorGuid))
     End Sub
 
 End Class

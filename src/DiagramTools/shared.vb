@@ -19,15 +19,15 @@ Friend Class RequirementIdGenerator
 #Region "Public Functions & Methods..."
 
     Public Function TryAssignNumber(ByRef element As Element) As Boolean
-        If Not AppState.Project.AutoNumber Then Return False
+        If Not AppState.Project.ShowSubtypes Then Return False
         _targetElement = element
 
         'We can only check if we have an associated tagged prefix
-        Dim entry = AppState.Project.StereotypeEntries(_targetElement.Stereotype)
+        Dim entry = AppState.Project.SrTypes(_targetElement.Stereotype)
         If entry Is Nothing Then Return False
         ' The separator is appended before the empty check, so this fails only when both parts are
         ' empty.
-        _prefix = entry.DisplayName & AppState.Project.PrefixSeparator
+        _prefix = entry.DisplayName & AppState.Project.PrimaryLabel
         If _prefix = "" Then Return False
 
         Dim wrapper As New ElementWrapper(element)
@@ -99,25 +99,25 @@ Friend Class RequirementIdGenerator
     End Function
 
     Private Function FormatId(prefix As String, number As Integer) As String
-        ' Zero digits means no padding. Otherwise the number is padded to at least NumberDigits,
+        ' Zero digits means no padding. Otherwise the number is padded to at least Level digits,
         ' so with 3 digits 8 becomes "008" and 1234 stays whole.
-        If AppState.Project.NumberDigits = 0 Then Return prefix & number
-        Return prefix & number.ToString(New String("0"c, AppState.Project.NumberDigits))
+        If AppState.Project.Level = 0 Then Return prefix & number
+        Return prefix & number.ToString(New String("0"c, AppState.Project.Level))
     End Function
 
     Private Function GetFirstId() As String
-        If Not AppState.Project.UseParentIds Or _previousName = "" Then Return FormatId(_prefix, 1)
+        If Not AppState.Project.ShowAllRelations Or _previousName = "" Then Return FormatId(_prefix, 1)
         If Not _previousName.Contains(_prefix) Then _previousName += _prefix
         Return FormatId(_previousName, 1)
     End Function
 
     ''' <summary>
     ''' Returns the ID of the requirement at the end of a Nesting connector from this element,
-    ''' followed by ParentSeparator. Returns "" when the option is off or there is no such
+    ''' followed by SecondaryLabel. Returns "" when the option is off or there is no such
     ''' requirement.
     ''' </summary>
     Private Function GetParentCode() As String
-        If Not AppState.Project.UseParentIds Then Return ""
+        If Not AppState.Project.ShowAllRelations Then Return ""
 
         ' Check for a parent requirement
         Dim parentQ As New QueryResult($"SELECT op.Value " +
@@ -135,10 +135,10 @@ Friend Class RequirementIdGenerator
         If parentQ.ToString = "" Then Return ""
 
         ' Get parent code
-        Dim fin As String = $"{parentQ.GetValue("Row")}{AppState.Project.ParentSeparator}"
+        Dim fin As String = $"{parentQ.GetValue("Row")}{AppState.Project.SecondaryLabel}"
 
         ' Remove all but last parent if preferred
-        If Not AppState.Project.KeepAllParents Then fin = TrimParents(fin)
+        If Not AppState.Project.ShowSeverity Then fin = TrimParents(fin)
 
         ' Return the string
         Return fin
@@ -156,20 +156,20 @@ Friend Class RequirementIdGenerator
         name = name.Substring(name.IndexOf(_prefix)).Replace(_prefix, "REQID")
 
         ' Check if we have parents remaining
-        If Not name.Contains(AppState.Project.ParentSeparator) Then Return name.Replace("REQID", _prefix)
+        If Not name.Contains(AppState.Project.SecondaryLabel) Then Return name.Replace("REQID", _prefix)
 
         ' Return the part before the first parent separator
-        Return Split(name, AppState.Project.ParentSeparator, , CompareMethod.Binary)(0).Replace("REQID", _prefix)
+        Return Split(name, AppState.Project.SecondaryLabel, , CompareMethod.Binary)(0).Replace("REQID", _prefix)
     End Function
 
     ''' <summary>
     ''' Keeps the last parent and any earlier parts that are integers or the prefix without hyphens.
     ''' For example, "R-3.R-5." with prefix "R-" gives "R-5.". Only the first character of
-    ''' ParentSeparator splits.
+    ''' SecondaryLabel splits.
     ''' </summary>
     Private Function TrimParents(name As String) As String
         ' Must have at least a parent, start with the name
-        Dim allParents As String() = name.Split(CChar(AppState.Project.ParentSeparator))
+        Dim allParents As String() = name.Split(CChar(AppState.Project.SecondaryLabel))
         Dim theFinalName As String = allParents(allParents.Length - 1)
 
         ' Can exit if we have just one parent
@@ -178,7 +178,7 @@ Friend Class RequirementIdGenerator
         ' Iterate from last parent
         For i As Integer = ep To 0 Step -1
 
-            theFinalName = allParents(i) + AppState.Project.ParentSeparator + theFinalName
+            theFinalName = allParents(i) + AppState.Project.SecondaryLabel + theFinalName
 
             ' Exit if not numeric and not the prefix
             Dim curNum As Integer
@@ -192,10 +192,10 @@ Friend Class RequirementIdGenerator
     Public Function GenerateId(ByRef element As Element, groupName As String) As String
         ' Get the prefix for this stereotype
         _targetElement = element
-        _prefix = AppState.Project.RequirementGroups(groupName).DisplayName
+        _prefix = AppState.Project.GroupTypes(groupName).DisplayName
         ' The prefix is checked before the separator is appended, and no parent code is used.
         If _prefix = "" Then Return ""
-        _prefix += AppState.Project.PrefixSeparator
+        _prefix += AppState.Project.PrimaryLabel
 
         Return GetNextId("")
     End Function

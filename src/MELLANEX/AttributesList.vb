@@ -93,20 +93,6 @@ Friend Class AttributesList
     End Sub
 
     ''' <summary>
-    ''' Ajoute un attribut
-    ''' </summary>
-    ''' <param name="infos">Infos sous forme : Nom:Cible:Défaut:Options#...#</param>
-    ''' <returns>Attribut créé</returns>
-    Public Function Add(infos As String) As Attribute
-        ' Parsing rules are those of Attribute: malformed text adds a nameless entry, and invalid
-        ' characters throw before anything is added.
-        Dim myAttribute = New Attribute(infos)
-        _list.Add(myAttribute)
-        'RETOUR : Attribut créé
-        Return myAttribute
-    End Function
-
-    ''' <summary>
     ''' Compte le nombre d'attributs présents selon la cible
     ''' </summary>
     ''' <param name="target">Cible des attributs à compter</param>

@@ -32,23 +32,6 @@ Friend Class ColorChanger
 
     End Sub
 
-    Private Sub ApplyFilter(elementIDs As IDList)
-
-        If _diagram Is Nothing Then
-            Exit Sub
-        End If
-
-        ' An empty or missing list removes the filter instead of hiding everything.
-        If elementIDs Is Nothing OrElse elementIDs.IsEmpty Then
-            '  フィルターを外す
-            _diagram.FilterElements = ""
-            Exit Sub
-        End If
-
-        _diagram.FilterElements = elementIDs.ToString
-
-    End Sub
-
     ''' <summary>
     ''' 選択対象を基準にフィルター
     ''' </summary>

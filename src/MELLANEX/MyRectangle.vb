@@ -46,32 +46,6 @@ Friend Class MyRectangle
     End Function
 
     ''' <summary>
-    ''' Edges are tried left, top, right, bottom, and the first crossing wins. Point.Empty means no
-    ''' crossing, so a true crossing at (0, 0) also reads as none.
-    ''' </summary>
-    Public Function FindAndSetCrossPoint(startPoint As System.Drawing.Point, endPoint As System.Drawing.Point) As System.Drawing.Point
-        Dim crossPoint As System.Drawing.Point = GetCrossPoint(startPoint, endPoint, New System.Drawing.Point(_rectangle.Left, _rectangle.Top), New System.Drawing.Point(_rectangle.Left, _rectangle.Bottom))
-        If (Not crossPoint.IsEmpty) Then
-            Return crossPoint
-        End If
-
-        crossPoint = GetCrossPoint(startPoint, endPoint, New System.Drawing.Point(_rectangle.Left, _rectangle.Top), New System.Drawing.Point(_rectangle.Right, _rectangle.Top))
-        If (Not crossPoint.IsEmpty) Then
-            Return crossPoint
-        End If
-
-
-        crossPoint = GetCrossPoint(startPoint, endPoint, New System.Drawing.Point(_rectangle.Right, _rectangle.Top), New System.Drawing.Point(_rectangle.Right, _rectangle.Bottom))
-        If (Not crossPoint.IsEmpty) Then
-            Return crossPoint
-        End If
-
-        crossPoint = GetCrossPoint(startPoint, endPoint, New System.Drawing.Point(_rectangle.Left, _rectangle.Bottom), New System.Drawing.Point(_rectangle.Right, _rectangle.Bottom))
-        Return crossPoint
-
-    End Function
-
-    ''' <summary>
     ''' r is the fraction along start to end. For example, start (0,0), end (10,0) and border (5,-5)
     ''' to (5,5) give denominator 100 and r 0.5, so the point is (5,0).
     ''' </summary>

@@ -57,11 +57,6 @@ Friend Class MyXMLNode
         Return attr.Value
     End Function
 
-    Public Function AddChildNode(ByVal name As String) As MyXMLNode
-        Dim xmlDoc As XmlDocument = Me._node.OwnerDocument
-        Return New MyXMLNode(Me._node.AppendChild(xmlDoc.CreateNode(XmlNodeType.Element, name, "")))
-    End Function
-
     Public Sub AddGraphicsInfoTag(ByVal dgmObj As DiagramObject)
         Dim graphicsInfoNode As MyXMLNode = Me.AddChildNode("graphicsinfo")
         graphicsInfoNode.SetAttribute("x", dgmObj.Left)
@@ -139,25 +134,6 @@ Friend Class MyXMLNode
         Next
     End Sub
 
-    ''' <summary>
-    ''' The parent's uuid must already be in g_uuidList, and this node must already carry a uuid
-    ''' attribute. AddElementCommonAttributes must therefore run first for both. parent_uuid is
-    ''' written even when empty.
-    ''' </summary>
-    Public Sub AddParentInfoAttribute(ByVal parentID As Integer, ByVal suffix As String)
-        Dim parentUUID As String = Common.g_uuidList.GetUUID(parentID)
-        Me.AddUUIDAttribute("parent_uuid", parentUUID)
-        If parentUUID = "" Then Return
-        Dim relationNode As MyXMLNode = Me.GetRelationNode
-        If relationNode Is Nothing Then Return
-        Dim containerNode As MyXMLNode = relationNode.AddChildNode("container" & suffix)
-        Dim childUUID As String = Me._node.Attributes.Item("uuid").Value
-        containerNode.AddUUIDAttribute("parent_uuid", parentUUID)
-        containerNode.AddUUIDAttribute("child_uuid", childUUID)
-        containerNode.SetAttribute("parent_id", Common.g_idList.Item(parentUUID))
-        containerNode.SetAttribute("child_id", Common.g_idList.Item(childUUID))
-    End Sub
-
     Private Function GetRelationNode() As MyXMLNode
         ' The relation node is a sibling under this node's parent. Without it, only parent_uuid is
         ' written.
@@ -194,30 +170,10 @@ Friend Class MyXMLNode
         extensionsNode.SetInnerXml(extensions.Replace(My.Resources.XMLNS, ""))
     End Sub
 
-    Public Sub AddElementCommonAttributes(ByVal elem As EA.Element)
-        Dim syncuuid As String = TaggedValues.GetTaggedValue(elem, "SyncUUID", "")
-        ' SyncUUID wins over the GUID for uuid, but id is still looked up by GUID. The uuid is
-        ' registered so children can find it as their parent.
-        If syncuuid = "" Then syncuuid = elem.ElementGUID
-        Me.SetAttribute("uuid", syncuuid)
-        Common.g_uuidList.Add(elem.ElementID, syncuuid)
-        Me.SetAttribute("id", Common.g_idList.Item(elem.ElementGUID))
-        Me.SetAttribute("name", elem.Name)
-        Me.SetAttribute("text", elem.Notes)
-    End Sub
-
     Public Sub AddConnectorCommonAttributes(ByVal conn As Connector)
         Me.AddConnectorIDAttributes(conn)
         Me.SetAttribute("name", conn.Name)
         Me.SetAttribute("text", conn.Notes)
-    End Sub
-
-    Private Sub AddConnectorIDAttributes(ByVal conn As Connector)
-        Dim syncuuid As String = conn.GetTaggedValue("SyncUUID")
-        ' As for elements, SyncUUID wins for uuid while the GUID keys the id lookup.
-        If syncuuid = "" Then syncuuid = conn.GUID
-        Me.SetAttribute("uuid", syncuuid)
-        Me.SetAttribute("id", Common.g_idList.Item(conn.GUID))
     End Sub
 
 End Class

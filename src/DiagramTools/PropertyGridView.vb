@@ -1,16 +1,16 @@
-Namespace MELLANEX
+Namespace DiagramTools
 ''' <summary>
 ''' Each row has three cells: 0 name, 1 value, 2 kind ("System" or "User"). The Set methods write
 ''' back only "User" rows.
 ''' </summary>
-Friend Class MyDataGridView
+Friend Class PropertyGridView
     Public Sub New()
         InitializeComponent()
 
     End Sub
-    Public Sub AddSystemAttributeItem(ByVal name As String, ByVal value As String, ByVal defaultvalue As String,
-                                      ByVal valueList As String, Optional ByVal enabled As Boolean = True,
-                                      Optional index As Integer = -1)
+    Public Sub AddSystemProperty(ByVal name As String, ByVal value As String, ByVal defaultvalue As String,
+                                 ByVal valueList As String, Optional ByVal enabled As Boolean = True,
+                                 Optional index As Integer = -1)
         AddAttributeItem(name, value, defaultvalue, valueList, "System", enabled, index)
     End Sub
     Public Sub AddUserAttributeItem(ByVal name As String, ByVal value As String, ByVal defaultvalue As String,
@@ -32,7 +32,7 @@ Friend Class MyDataGridView
         If Not valueList.Contains(value) Then
             Select Case valueList
                 Case "boolean"
-                    If (value = My.Resources.STRING_UNCHANGE) Then
+                    If (value = My.Resources.StringUnchange) Then
                         valueList = String.Format("{0},True,False", value)
                     End If
                 Case ""
@@ -88,7 +88,7 @@ Friend Class MyDataGridView
             row.Cells(1).Style.ForeColor = Color.Gray
         End If
         ' -1 appends. Any other value inserts at that row, such as an index returned by
-        ' DeleteAttributeItem.
+        ' RemoveRow.
         If index = -1 Then
             Me.Rows.Add(row)
         Else
@@ -99,7 +99,7 @@ Friend Class MyDataGridView
     ''' <summary>
     ''' The first row with a matching name wins. Returns "" when no row matches.
     ''' </summary>
-    Public Function GetAttributeValue(ByVal name As String) As String
+    Public Function GetValue(ByVal name As String) As String
         For Each row As DataGridViewRow In Me.Rows
             If row.Cells(0).Value <> name Then
                 Continue For
@@ -112,7 +112,7 @@ Friend Class MyDataGridView
     ''' Returns right after removing, so enumeration never continues over the changed collection.
     ''' Gives the row's former index, or -1 when absent.
     ''' </summary>
-    Public Function DeleteAttributeItem(ByVal name As String) As Integer
+    Public Function RemoveRow(ByVal name As String) As Integer
         For Each row As DataGridViewRow In Me.Rows
             If row.Cells(0).Value <> name Then
                 Continue For
@@ -123,45 +123,45 @@ Friend Class MyDataGridView
         Next
         Return -1
     End Function
-    Public Sub AddMyElementAttributesToList(ByRef elem As Element)
-        If g_myAttributesList Is Nothing Then
+    Public Sub LoadElementProperties(ByRef elem As ElementEditor)
+        If AppState.Diagrams Is Nothing Then
             Return
         End If
 
-        For Each attr As Attribute In g_myAttributesList
-            If attr.AttributeTarget <> "Element" Then
+        For Each attr As AttributeItem In AppState.Diagrams
+            If attr.Target <> "Element" Then
                 Continue For
             End If
             Dim value As String
             ' Without an element every row shows the unchanged marker, which the Set methods skip.
             If elem Is Nothing Then
-                value = My.Resources.STRING_UNCHANGE
+                value = My.Resources.StringUnchange
             Else
                 value = elem.GetTaggedValue(attr.Name)
             End If
-            AddUserAttributeItem(attr.Name, value, attr.DefaultValue, attr.Options)
+            AddUserAttributeItem(attr.Name, value, attr.Value, attr.Type)
         Next
 
     End Sub
-    Public Sub AddMyRequirmentAttributesToList(Optional ByRef requirement As MyRequirement = Nothing)
-        If g_myAttributesList Is Nothing Then
+    Public Sub LoadRequirementProperties(Optional ByRef requirement As ElementWrapper = Nothing)
+        If AppState.Diagrams Is Nothing Then
             Return
         End If
 
-        For Each attr As Attribute In g_myAttributesList
-            If attr.AttributeTarget <> "Requirement" Then
+        For Each attr As AttributeItem In AppState.Diagrams
+            If attr.Target <> "Requirement" Then
                 Continue For
             End If
             Dim value As String
             If requirement Is Nothing Then
-                value = My.Resources.STRING_UNCHANGE
+                value = My.Resources.StringUnchange
             Else
-                value = requirement.GetAttribute(attr.Name)
+                value = requirement.GetTaggedValue(attr.Name)
             End If
-            AddUserAttributeItem(attr.Name, value, attr.DefaultValue, attr.Options)
+            AddUserAttributeItem(attr.Name, value, attr.Value, attr.Type)
         Next
     End Sub
-    Public Sub SetMyRequirementAttribute(ByRef requirement As MyRequirement)
+    Public Sub SaveUserValuesToElement(ByRef requirement As ElementWrapper)
         For Each row As DataGridViewRow In Me.Rows
             If row.Cells(2).Value <> "User" Then
                 Continue For
@@ -169,19 +169,26 @@ Friend Class MyDataGridView
             ' A row still holding the unchanged marker is not written, leaving the stored value as
             ' it was.
             If Not row.Cells(1).Value Is Nothing AndAlso
-               row.Cells(1).Value.ToString = My.Resources.STRING_UNCHANGE Then
+               row.Cells(1).Value.ToString = My.Resources.StringUnchange Then
                 Continue For
             End If
-            requirement.SetAttribute(row.Cells(0).Value, row.Cells(1).Value, True)
+            ' A grid loaded for several kinds of element also holds rows of other targets.
+            If AppState.Diagrams.FindItem(row.Cells(0).Value).Target <> "Requirement" Then
+                Continue For
+            End If
+            requirement.SetTaggedValue(row.Cells(0).Value, row.Cells(1).Value, True)
         Next
     End Sub
-    Public Sub SetMyElementAttribute(ByRef element As Element)
+    Public Sub SaveUserValuesToSource(ByRef element As ElementEditor)
         For Each row As DataGridViewRow In Me.Rows
             If row.Cells(2).Value <> "User" Then
                 Continue For
             End If
             If Not row.Cells(1).Value Is Nothing AndAlso
-               row.Cells(1).Value.ToString = My.Resources.STRING_UNCHANGE Then
+               row.Cells(1).Value.ToString = My.Resources.StringUnchange Then
+                Continue For
+            End If
+            If AppState.Diagrams.FindItem(row.Cells(0).Value).Target <> "Element" Then
                 Continue For
             End If
             element.SetTaggedValue(row.Cells(0).Value, row.Cells(1).Value, True)

@@ -1,6 +1,6 @@
-Namespace MELLANEX
+Namespace DiagramTools
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-Partial Class MyDataGridView
+Partial Class PropertyGridView
     Inherits System.Windows.Forms.DataGridView
 
     <System.Diagnostics.DebuggerNonUserCode()>

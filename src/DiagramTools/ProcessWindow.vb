@@ -1,10 +1,10 @@
 Imports System.Windows.Forms
 
-Namespace MELLANEX
+Namespace DiagramTools
 ''' <summary>
 ''' Lets forms use the host process's main window as their owner.
 ''' </summary>
-Friend Class ParentWindow
+Friend Class ProcessWindow
     Implements IWin32Window
 
     Public ReadOnly Property Handle() As IntPtr Implements IWin32Window.Handle

@@ -1,0 +1,123 @@
+Namespace DiagramTools
+Partial Friend Class MellanexExporter
+
+    Private Sub RelationNode(conn As ConnectorWrapper)
+
+        ' Connectors without a stereotype are not exported.
+        If conn.Stereotype = "" Then
+            Exit Sub
+        End If
+
+        ' Both ends must be on the diagram, or be the classifier of an instance that is on it.
+        If neoJudge.Contains(conn.ClientId) = False Then
+            Exit Sub
+        End If
+
+        If neoJudge.Contains(conn.SupplierId) = False Then
+            Exit Sub
+        End If
+
+        Dim conNode As XmlNodeWrapper
+        Select Case conn.Stereotype
+            Case "Interaction"
+                Dim targetElem As EA.Element = AppState.GetCachedElement(conn.SupplierId)
+                ' Interactions are exported only when the target is an MELLANEX requirement or an
+                ' ExternalRequirement.
+                If AppState.IsRequirementElement(targetElem, False) = False And targetElem.Stereotype <> "ExternalRequirement" Then
+                    Exit Sub
+                End If
+
+                ' Walks back through DividedPoint elements so that source_uuid names the
+                ' requirement where the interaction starts, not the intermediate point.
+                Dim startRequirementID = GetRootClientId(conn)
+
+                If startRequirementID = -1 Then
+                    Exit Sub
+                End If
+
+                conNode = relationtype.AddElement("interaction")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                conNode.AddAttribute("source_uuid", AppState.Matrix.GetGuid(startRequirementID))
+                conNode.AddAttribute("target_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                ' AppState.Exporter is indexed by uuid, not by element ID.
+                conNode.AddAttribute("source_id", AppState.Exporter(AppState.Matrix.GetGuid(startRequirementID)))
+                conNode.AddAttribute("target_id", AppState.Exporter(AppState.Matrix.GetGuid(conn.SupplierId)))
+
+            Case "GroupPair"
+                conNode = relationtype.AddElement("requirementGroupPairing")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                conNode.AddAttribute("set1_uuid", TruingNamespace(conn.ClientId))
+                conNode.AddAttribute("set2_uuid", TruingNamespace(conn.SupplierId))
+
+            Case "RequirementPair"
+                conNode = relationtype.AddElement("requirementPairing")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                conNode.AddAttribute("set1_uuid", TruingNamespace(conn.ClientId))
+                conNode.AddAttribute("set2_uuid", TruingNamespace(conn.SupplierId))
+
+            Case "Participation"
+                conNode = relationtype.AddElement("containerRequirementGroupOwnRequirement")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                Dim clientElem As EA.Element = AppState.GetCachedElement(conn.ClientId)
+                ' The requirement group is always written as parent, whichever end it was drawn
+                ' from.
+                If clientElem.Stereotype.Contains("RequirementGroup") Then
+                    conNode.AddAttribute("parent_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                    conNode.AddAttribute("child_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                Else
+                    conNode.AddAttribute("parent_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                    conNode.AddAttribute("child_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                End If
+
+            Case "Leading"
+
+                conNode = relationtype.AddElement("constraintPairing")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                Dim clientElem As EA.Element = AppState.GetCachedElement(conn.ClientId)
+                ' The NFSR or SRInstance end is the constraint. The other end is a proxy element,
+                ' and its classifier GUID is used as the constraint target.
+                If clientElem.Stereotype.Contains("NFSR") Or clientElem.Stereotype.Contains("SRInstance") Then
+                    conNode.AddAttribute("constraint_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                    conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.SupplierId))
+                Else
+                    conNode.AddAttribute("constraint_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                    conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.ClientId))
+                End If
+
+            Case "FFI"
+                conNode = relationtype.AddElement("coexistenceTarget")
+
+                ' Add attributes
+                conNode.AddNamedText(conn)
+                conNode.AddAttribute("source_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                conNode.AddAttribute("target_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+
+            Case Else
+                ' Improve when add new connector
+                Exit Sub
+        End Select
+
+        ' Add extension node
+        conNode.AddExtensions(conn)
+
+        ' Add points node
+        WritePoints(conNode, conn)
+
+        ' Add tagged value node
+        conNode.AddTaggedValues(conn)
+
+
+    End Sub
+
+End Class
+End Namespace
