@@ -113,6 +113,7 @@ Friend Class DiagramLayout
             childRating.CopyFrom(rating)
 
             If childRating.SaveTaggedValues Then
+                AppState.InvalidateElement(child.ElementID)
             End If
 
             If AppState.Project.Enabled Then Call SetIsolatedFlag(child, "-1")
@@ -132,10 +133,9 @@ Friend Class DiagramLayout
                    "WHERE Object_Type = 'Object' AND Classifier = " & target.ElementID)
         End If
 
-        ' The value is mapped to SQL: "" becomes NULL, "-1" becomes an empty string, and anything
-        ' else is quoted.
-        Dim sqlValue As String = "'" & value & "'"
-        If value.Length = 0 Then sqlValue = "NULL"
+        ' "-1" becomes an empty string, which leaves the instances' ID tags as they are. Any other
+        ' value is passed as it is: UpdateAsilInDatabase quotes it itself.
+        Dim sqlValue As String = value
         If value = "-1" Then sqlValue = ""
         ' Tags are refreshed so the rating below is built from current values.
         target.TaggedValues.Refresh()

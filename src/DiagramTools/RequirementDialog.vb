@@ -8,7 +8,6 @@ Friend Class RequirementDialog
         _Adapter = New ElementWrapper(eaReq)
         If _Adapter.HasElements() = False Then Return False
         If _Adapter.IsSafetyGoal() Then
-            AttributeGrid.RemoveRow(My.Resources.StringAfterDecomp)
             Return True
         End If
         ' NFSR elements are rewrapped as a RequirementGroup; safety goals keep the plain wrapper.
@@ -59,6 +58,8 @@ Friend Class RequirementDialog
                 End If
             End If
             RefreshAfterDecompRow()
+            ' A safety goal has no "after decomposition" row; it is removed once the rows exist.
+            If _Adapter.IsSafetyGoal() Then AttributeGrid.RemoveRow(My.Resources.StringAfterDecomp)
             If _Adapter.BaseInstance <> "" Then ReferenceButton.Visible = True
             ' A braced GUID is 38 characters: 36 plus two braces. Any other non-empty value shows
             ' the button but leaves it disabled.

@@ -1,4 +1,5 @@
 Namespace DiagramTools
+<System.Runtime.InteropServices.ProgId("MELLANEX.ReviewView")>
 Public Class ReviewView
     Private TargetDiagram As MellanexDiagram
 
