@@ -38,15 +38,27 @@ Public Module TestHost
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
-    ''' <summary>A host with a new model file open; each window the add-in opens is answered with OK.</summary>
-    Public Function OpenNewModel() As Host
+    ''' <summary>
+    ''' A host with a new model file open, in modelling mode unless drawing is asked for in the mode
+    ''' dialog; each window the add-in opens is answered with OK.
+    ''' </summary>
+    Public Function OpenNewModel(Optional drawing As Boolean = False) As Host
         DialogDriver.Values.Clear()
         DialogDriver.Seen.Clear()
         DialogDriver.Hook = Nothing
         DialogDriver.Confirm = True
         DialogDriver.Delay = 0
+        If drawing Then DialogDriver.Values.Add(New KeyValuePair(Of String, String)("RadioButtonDrawing", "True"))
         Dim host As New Host
         host.Open(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".eadb"))
+        DialogDriver.Values.Clear()
         Return host
+    End Function
+
+    ''' <summary>The first column of each row the query returns from the host's model file.</summary>
+    Public Function Column(host As Host, sql As String) As List(Of String)
+        Dim xml As String = host.Repository.SQLQuery(sql)
+        If Not xml.Contains("<Row>") Then Return New List(Of String)
+        Return XDocument.Parse(xml).Descendants("Row").Select(Function(r) r.Elements().First().Value).ToList()
     End Function
 End Module
