@@ -39,8 +39,8 @@ Public Module TestHost
     End Sub
 
     ''' <summary>
-    ''' A host with a new model file open, in modelling mode unless drawing is asked for in the mode
-    ''' dialog; each window the add-in opens is answered with OK.
+    ''' A host with a new model file open, in the mode chosen in the mode dialog (modelling unless
+    ''' drawing is asked for); each window the add-in opens is answered with OK.
     ''' </summary>
     Public Function OpenNewModel(Optional drawing As Boolean = False) As Host
         DialogDriver.Values.Clear()
@@ -48,7 +48,7 @@ Public Module TestHost
         DialogDriver.Hook = Nothing
         DialogDriver.Confirm = True
         DialogDriver.Delay = 0
-        If drawing Then DialogDriver.Values.Add(New KeyValuePair(Of String, String)("RadioButtonDrawing", "True"))
+        DialogDriver.Values.Add(New KeyValuePair(Of String, String)(If(drawing, "RadioButtonDrawing", "RadioButtonModeling"), "True"))
         Dim host As New Host
         host.Open(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".eadb"))
         DialogDriver.Values.Clear()
