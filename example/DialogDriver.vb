@@ -61,7 +61,7 @@ Namespace Example
                     SetControl(found(0), pair.Value)
                 Else
                     For Each grid As DataGridView In AllControls(f).OfType(Of DataGridView)()
-                        For Each row As DataGridViewRow In grid.Rows
+                        For Each row As DataGridViewRow In grid.Rows.Cast(Of DataGridViewRow)().ToList()
                             If CStr(row.Cells(0).Value) = pair.Key Then
                                 grid.CurrentCell = row.Cells(1)
                                 row.Cells(1).Value = pair.Value

@@ -113,13 +113,16 @@ Namespace Example
             shape.Update()
         End Sub
 
-        ''' <summary>A new connector drawn between two elements. Nothing when the add-in refuses it.</summary>
+        ''' <summary>A new connector drawn between two elements on the current diagram. Nothing when the add-in refuses it.</summary>
         Public Function AddConnector(type As String, stereotype As String, clientId As Integer, supplierId As Integer) As EA.Connector
             If Not CBool(Addin.EA_OnPreNewConnector(Repository, Props("Type", type, "Stereotype", stereotype, "ClientID", clientId, "SupplierID", supplierId))) Then Return Nothing
             Dim client As EA.Element = Repository.GetElementByID(clientId)
             Dim connector As EA.Connector = CType(client.Connectors.AddNew("", If(stereotype = "", type, "MELLANEX::" & stereotype)), EA.Connector)
             connector.SupplierID = supplierId
             connector.Update()
+            Dim link As EA.DiagramLink = CType(Repository.GetCurrentDiagram().DiagramLinks.AddNew("", ""), EA.DiagramLink)
+            link.ConnectorID = connector.ConnectorID
+            link.Update()
             Addin.EA_OnPostNewConnector(Repository, Props("ConnectorID", connector.ConnectorID))
             Return Repository.GetConnectorByID(connector.ConnectorID)
         End Function

@@ -195,8 +195,17 @@ Namespace EA
             Data.SetValue("Backcolor", value)
         End Sub
 
+        ''' <summary>A new element also gets the tags its stereotype declares in the loaded technology, with their defaults.</summary>
         Public Function Update() As Boolean
+            Dim isNew As Boolean = Data.IsNew()
             Data.Save()
+            If isNew Then
+                For Each declared As KeyValuePair(Of String, String) In Data.Rep.StereotypeTags(Stereotype)
+                    Dim tag As TaggedValue = CType(TaggedValues.AddNew(declared.Key, ""), TaggedValue)
+                    tag.Value = declared.Value
+                    tag.Update()
+                Next
+            End If
             Return True
         End Function
     End Class

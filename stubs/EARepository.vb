@@ -566,6 +566,19 @@ CREATE TABLE t_xref(XrefID TEXT PRIMARY KEY, Name TEXT, Type TEXT, Description T
             Return result
         End Function
 
+        ''' <summary>The tags (name, default) declared for the stereotype and those it specializes, nearest first.</summary>
+        Friend Function StereotypeTags(stereotype As String) As List(Of KeyValuePair(Of String, String))
+            Dim tags As New List(Of KeyValuePair(Of String, String))
+            For Each name As String In Generalizations(BareName(stereotype))
+                Dim declaration As XmlElement = FindStereotype(name)
+                If declaration Is Nothing Then Continue For
+                For Each tag As XmlElement In declaration.SelectNodes("TaggedValues/Tag")
+                    If Not tags.Any(Function(t) t.Key = tag.GetAttribute("name")) Then tags.Add(New KeyValuePair(Of String, String)(tag.GetAttribute("name"), tag.GetAttribute("default")))
+                Next
+            Next
+            Return tags
+        End Function
+
         ''' <summary>True when stereotype is target or one of its generalizations.</summary>
         Friend Function IsStereotypeOf(stereotype As String, target As String) As Boolean
             Return Generalizations(stereotype).Contains(target)

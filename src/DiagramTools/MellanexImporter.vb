@@ -885,9 +885,9 @@ Friend Class MellanexImporter
     End Sub
 
     Private Function GetAttribute(ByVal node As XmlNode, ByVal name As String) As String
-        If node.Attributes.Item(name) Is Nothing Then Return ""
+        If node.Attributes(name) Is Nothing Then Return ""
         ' A missing attribute yields "", and bare LF line breaks become CRLF.
-        Return node.Attributes.Item(name).InnerText.Replace(vbLf, vbCrLf)
+        Return node.Attributes(name).InnerText.Replace(vbLf, vbCrLf)
     End Function
 
     Private Function GetProperty(ByVal node As XmlNode, ByVal name As String) As String
@@ -897,12 +897,12 @@ Friend Class MellanexImporter
         If propertiesNode Is Nothing Then Return ""
 
         For Each propertyNode As XmlNode In propertiesNode.ChildNodes
-            If propertyNode.Attributes.Item("name").InnerText <> name Then
+            If propertyNode.Attributes("name").InnerText <> name Then
                 Continue For
             End If
             ' Property values are returned as stored, without the line-break conversion
             ' GetAttribute applies.
-            Return propertyNode.Attributes.Item("value").InnerText
+            Return propertyNode.Attributes("value").InnerText
         Next
         Return ""
     End Function

@@ -1,0 +1,195 @@
+Imports Example
+
+Public Class DiagramJobsTests
+    Private fileName As String = ""
+    Private picks As String() = {}
+    Private clickName As String = ""
+
+    ''' <summary>
+    ''' Answers each window as a user would: types the file name into a file dialog, selects or ticks
+    ''' the named diagrams in a diagram tree, presses the named button, and otherwise presses OK.
+    ''' </summary>
+    Private Sub Answer(f As Form)
+        Dim all As List(Of Control) = DialogDriver.AllControls(f).ToList()
+        Dim label As Label = all.OfType(Of Label)().FirstOrDefault(Function(l) l.Text = "File name:")
+        If label IsNot Nothing Then all.OfType(Of ComboBox)().OrderBy(Function(c) Math.Abs(c.Top - label.Top)).First().Text = fileName
+        For Each tree As TreeView In all.OfType(Of TreeView)()
+            For Each node As TreeNode In Nodes(tree.Nodes).Where(Function(n) CInt(n.Tag) <> -1 AndAlso picks.Contains(n.Text))
+                If tree.CheckBoxes Then node.Checked = True Else tree.SelectedNode = node
+            Next
+        Next
+        Dim button As Button = all.OfType(Of Button)().FirstOrDefault(Function(b) clickName <> "" AndAlso b.Name = clickName AndAlso b.Visible)
+        If button Is Nothing Then
+            DialogDriver.Press(f)
+        Else
+            ' Clicked after this timer tick, so the windows the click opens are answered too.
+            f.BeginInvoke(New Action(AddressOf button.PerformClick))
+        End If
+    End Sub
+
+    Private Shared Function Nodes(nodeList As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return nodeList.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(Nodes(n.Nodes)))
+    End Function
+
+    ''' <summary>Stereotype and name of each element shown on the diagram, sorted.</summary>
+    Private Shared Function Shown(host As Host, diagramId As Integer) As List(Of String)
+        Return host.Repository.GetDiagramByID(diagramId).DiagramObjects.Cast(Of EA.DiagramObject)().Select(Function(o) host.Repository.GetElementByID(o.ElementID)).Select(Function(e) e.Stereotype & " " & e.Name).OrderBy(Function(t) t).ToList()
+    End Function
+
+    Private Const Links As String = "SELECT c.Stereotype || ' ' || s.Name || ' > ' || t.Name FROM t_connector c, t_object s, t_object t WHERE s.Object_ID = c.Start_Object_ID AND t.Object_ID = c.End_Object_ID ORDER BY c.Connector_ID"
+
+    ''' <summary>Two requirements joined by an Interaction on a new SRAD diagram of a drawing-mode model.</summary>
+    Private Function TwoRequirements(ByRef a As EA.Element, ByRef b As EA.Element) As Host
+        Dim host = OpenNewModel(drawing:=True)
+        host.AddDiagram("SRAD", "Reqs", host.AddPackage("Safety", 0).PackageID)
+        a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
+        b = host.AddElement("Requirement", "FSR", "Brake hold", 300, 10)
+        host.AddConnector("Association", "Interaction", a.ElementID, b.ElementID)
+        Return host
+    End Function
+
+    ''' <summary>
+    ''' Modelling mode: element classes on an ELSD, requirement instances with an Interaction on an
+    ''' SRSD, and an SRAD "Arch" that fills itself from both when it is first opened.
+    ''' </summary>
+    Private Function Architecture(ByRef package As Integer, ByRef arch As Integer) As Host
+        Dim host = OpenNewModel()
+        package = host.AddPackage("Safety", 0).PackageID
+        host.AddDiagram("ELSD", "Elements", package)
+        host.AddElement("Class", "", "ECU", 10, 10)
+        host.AddElement("Class", "", "Sensor", 200, 10)
+        Dim spec As Integer = host.AddDiagram("SRSD", "Spec", package).DiagramID
+        host.AddDiagram("RTD", "Tree", package)
+        Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
+        Dim b = host.AddElement("Requirement", "FSR", "Brake hold", 300, 10)
+        host.OpenDiagram(spec)
+        host.Drop(a.ElementID, 10, 100, 0)
+        host.Drop(b.ElementID, 300, 100, 0)
+        Dim instances = host.Repository.GetDiagramByID(spec).DiagramObjects.Cast(Of EA.DiagramObject)().Select(Function(o) o.ElementID).OrderBy(Function(id) id).ToList()
+        host.AddConnector("Association", "Interaction", instances(0), instances(1))
+        DialogDriver.Hook = AddressOf Answer
+        picks = {"Elements", "Spec"}
+        arch = host.AddDiagram("SRAD", "Arch", package).DiagramID
+        Return host
+    End Function
+
+    <Fact>
+    Public Sub XmlExportHoldsTheRelationsAndImportsBack()
+        OnUi(Sub()
+                 Dim a As EA.Element = Nothing, b As EA.Element = Nothing
+                 Dim host = TwoRequirements(a, b)
+                 host.AddConnector("Association", "FFI", b.ElementID, a.ElementID)
+                 DialogDriver.Values.Add(New KeyValuePair(Of String, String)("TextBoxID", "FSR-1"))
+                 host.DoubleClickElement(a.ElementID)
+                 DialogDriver.Values(0) = New KeyValuePair(Of String, String)("TextBoxID", "FSR-2")
+                 host.DoubleClickElement(b.ElementID)
+                 fileName = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+                 DialogDriver.Hook = AddressOf Answer
+                 Assert.True(host.ClickMenu("Export Diagram to XML..."))
+                 host.Close()
+                 Dim relation = XDocument.Load(fileName).Descendants().Single(Function(e) e.Name.LocalName = "relation").Elements().ToList()
+                 Assert.Equal({"interaction", "coexistenceTarget"}, relation.Select(Function(e) e.Name.LocalName))
+                 Assert.Equal({a.ElementGUID, b.ElementGUID}, {relation(0).@source_uuid, relation(0).@target_uuid})
+                 Assert.Equal({b.ElementGUID, a.ElementGUID}, {relation(1).@source_uuid, relation(1).@target_uuid})
+
+                 Dim copy = OpenNewModel(drawing:=True)
+                 copy.Repository.SetTreeSelectedPackage(copy.AddPackage("Copy", 0).PackageID)
+                 DialogDriver.Hook = AddressOf Answer
+                 copy.ClickMenu("Import Diagrams from XML...")
+                 Dim imported = Column(copy, Links)
+                 copy.Close()
+                 Assert.Equal({"Interaction Brake on request > Brake hold", "FFI Brake hold > Brake on request"}, imported)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MergeCopiesSubDiagramElementsIntoTheDiagram()
+        OnUi(Sub()
+                 Dim package As Integer, arch As Integer
+                 Dim host = Architecture(package, arch)
+                 Dim filled = Shown(host, arch)
+                 clickName = "Cancel_Button" ' the new SCD asks for its SRAD diagrams on opening: none yet
+                 Dim system As Integer = host.AddDiagram("SCD", "System", package).DiagramID
+                 Dim empty = Shown(host, system)
+                 clickName = ""
+                 picks = {"Arch"}
+                 Assert.True(host.ClickMenu("Merge Sub-Diagrams"))
+                 Dim merged = Shown(host, system)
+                 Dim linked = Column(host, Links)
+                 host.Close()
+                 Dim expected = {"ElementInstance Element", "ElementInstance Element", "SRInstance Brake hold", "SRInstance Brake on request"}
+                 Assert.Equal(expected, filled)
+                 Assert.Empty(empty)
+                 Assert.Equal(expected, merged)
+                 Assert.Equal(3, linked.Where(Function(l) l = "Interaction Brake on request > Brake hold").Count())
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AddDividedPointSplitsTheInteraction()
+        OnUi(Sub()
+                 Dim a As EA.Element = Nothing, b As EA.Element = Nothing
+                 Dim host = TwoRequirements(a, b)
+                 DialogDriver.Hook = AddressOf Answer
+                 clickName = "ButtonAddDividedPoint"
+                 Dim interaction = CType(a.Connectors.GetAt(0), EA.Connector)
+                 Assert.True(host.DoubleClickConnector(interaction.ConnectorID))
+                 Dim linked = Column(host, Links)
+                 Dim points = Shown(host, host.Repository.GetCurrentDiagram().DiagramID)
+                 host.Close()
+                 Assert.Equal({"Interaction Brake on request > ", "Interaction  > Brake hold"}, linked)
+                 Assert.Contains("DividedPoint ", points)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReviewFilterNarrowsTheOpenDiagram()
+        OnUi(Sub()
+                 Dim a As EA.Element = Nothing, b As EA.Element = Nothing
+                 Dim host = TwoRequirements(a, b)
+                 Dim ecu = host.AddElement("Class", "", "ECU", 10, 200)
+                 Assert.True(host.ClickMenu("Show Review Window"))
+                 Dim window As Form = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.Controls.Count > 0 AndAlso f.Controls(0).GetType().Name = "ReviewView")
+                 Dim find = Function(name As String) window.Controls.Find(name, True)(0)
+                 CType(find("TabControlReview"), TabControl).SelectedTab = CType(find("TabPageFilter"), TabPage)
+                 Dim diagram = host.Repository.GetCurrentDiagram()
+                 find("TextBoxSearchTerm").Text = "hold"
+                 CType(find("ButtonApply"), Button).PerformClick()
+                 Dim byName = diagram.FilterElements
+                 find("TextBoxSearchTerm").Text = ""
+                 CType(find("CheckBoxSR"), CheckBox).Checked = False
+                 CType(find("ButtonApply"), Button).PerformClick()
+                 Dim byKind = diagram.FilterElements
+                 CType(find("ButtonReset"), Button).PerformClick()
+                 Dim reset = diagram.FilterElements
+                 host.Close()
+                 window.Close()
+                 Assert.Equal(CStr(b.ElementID), byName)
+                 Assert.Equal(CStr(ecu.ElementID), byKind)
+                 Assert.Equal("", reset)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OutputLineOfTheMergeSelectsItsElement()
+        OnUi(Sub()
+                 Dim package As Integer, arch As Integer
+                 Dim host = Architecture(package, arch)
+                 DialogDriver.Hook = Nothing
+                 DialogDriver.Values.Add(New KeyValuePair(Of String, String)("CheckBoxShowOutputWindow", "True"))
+                 host.ClickMenu("Options...")
+                 DialogDriver.Values.Clear()
+                 DialogDriver.Hook = AddressOf Answer
+                 picks = {"Arch"}
+                 host.AddDiagram("SCD", "System", package)
+                 host.ClickMenu("Merge Sub-Diagrams")
+                 Dim diagram = host.Repository.GetCurrentDiagram()
+                 Dim index = host.Repository.OutputLines.FindIndex(Function(l) l.Id <> 0 AndAlso diagram.GetDiagramObjectByID(l.Id, "") IsNot Nothing)
+                 host.DoubleClickOutput(index)
+                 Dim selected = diagram.SelectedObjects.Cast(Of EA.DiagramObject)().Select(Function(o) o.ElementID).ToList()
+                 Dim line = host.Repository.OutputLines(index)
+                 host.Close()
+                 Assert.Equal({line.Id}, selected)
+             End Sub)
+    End Sub
+End Class
