@@ -3,8 +3,11 @@ Imports System.Reflection
 Namespace Example
     ''' <summary>
     ''' Answers the windows that the add-in opens as a user would: it prints each window's caption and
-    ''' message, fills the controls named in Values, then, when Confirm is set, presses OK (the
-    ''' window's accept button, else its first button). Without Confirm the windows wait for the user.
+    ''' message, fills the controls named in Values (by control name, by the text of the label beside
+    ''' them, or by the first cell of a grid row; a tree gets its nodes of those texts ticked or
+    ''' selected), then, when Confirm is set, presses the button named in Values, else OK (the
+    ''' window's accept button, else its first button). A window still open after that is closed.
+    ''' Without Confirm the windows wait for the user.
     ''' </summary>
     Public Class DialogDriver
         Public Shared ReadOnly Values As New List(Of KeyValuePair(Of String, String))
@@ -15,6 +18,7 @@ Namespace Example
         Public Shared Hook As Action(Of Form)
         Public Shared ReadOnly Seen As New List(Of String)
         Private Shared ReadOnly opened As New Dictionary(Of Form, Date)
+        Private Shared ReadOnly pressed As New Dictionary(Of Form, Date)
         <ThreadStatic> Private Shared timer As Timer
 
         Public Shared Sub Start()
@@ -25,22 +29,26 @@ Namespace Example
         End Sub
 
         Private Shared Sub Tick(sender As Object, e As EventArgs)
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If Not f.Modal OrElse Not f.Visible Then Continue For
+            Dim modal As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList()
+            For Each f As Form In modal
                 If Not opened.ContainsKey(f) Then
                     opened(f) = Date.Now
                     Dim text As String = f.Text & ": " & MessageOf(f)
                     Seen.Add(text)
                     Console.WriteLine("[window] " & text)
+                ElseIf Hook Is Nothing AndAlso Not Confirm Then
                     Continue For
-                End If
-                If opened(f) = Date.MaxValue OrElse (Date.Now - opened(f)).TotalMilliseconds < Delay Then Continue For
-                opened(f) = Date.MaxValue
-                If Hook IsNot Nothing Then
-                    Hook(f)
-                ElseIf Confirm Then
-                    Fill(f)
-                    Press(f)
+                ElseIf pressed.ContainsKey(f) Then
+                    ' Still open a second after its button, with no window above it: it is closed.
+                    If Hook Is Nothing AndAlso f Is modal.Last() AndAlso (Date.Now - pressed(f)).TotalMilliseconds > 1000 Then f.Close()
+                ElseIf (Date.Now - opened(f)).TotalMilliseconds >= Delay Then
+                    pressed(f) = Date.Now
+                    If Hook IsNot Nothing Then
+                        Hook(f)
+                    Else
+                        Fill(f)
+                        Press(f)
+                    End If
                 End If
             Next
         End Sub
@@ -57,8 +65,11 @@ Namespace Example
         Public Shared Sub Fill(f As Form)
             For Each pair In Values
                 Dim found As Control() = f.Controls.Find(pair.Key, True)
+                Dim label As Label = AllControls(f).OfType(Of Label)().FirstOrDefault(Function(l) l.Text = pair.Key)
                 If found.Length > 0 Then
                     SetControl(found(0), pair.Value)
+                ElseIf label IsNot Nothing Then
+                    AllControls(f).Where(Function(c) TypeOf c Is ComboBox OrElse TypeOf c Is TextBox).OrderBy(Function(c) Math.Abs(c.Top - label.Top)).First().Text = pair.Value
                 Else
                     For Each grid As DataGridView In AllControls(f).OfType(Of DataGridView)()
                         For Each row As DataGridViewRow In grid.Rows.Cast(Of DataGridViewRow)().ToList()
@@ -73,7 +84,9 @@ Namespace Example
         End Sub
 
         Private Shared Sub SetControl(c As Control, value As String)
-            If TypeOf c Is CheckBox Then
+            If TypeOf c Is Button Then
+                Return ' pressed instead of OK
+            ElseIf TypeOf c Is CheckBox Then
                 CType(c, CheckBox).Checked = CBool(value)
             ElseIf TypeOf c Is RadioButton Then
                 CType(c, RadioButton).Checked = CBool(value)
@@ -81,6 +94,11 @@ Namespace Example
                 Dim list As CheckedListBox = CType(c, CheckedListBox)
                 For i As Integer = 0 To list.Items.Count - 1
                     list.SetItemChecked(i, value.Split(","c).Contains(list.Items(i).ToString()))
+                Next
+            ElseIf TypeOf c Is TreeView Then
+                Dim tree As TreeView = CType(c, TreeView)
+                For Each node As TreeNode In Nodes(tree.Nodes).Where(Function(n) value.Split(","c).Contains(n.Text))
+                    If tree.CheckBoxes Then node.Checked = True Else tree.SelectedNode = node
                 Next
             ElseIf TypeOf c Is ListBox Then
                 CType(c, ListBox).SelectedItem = CType(c, ListBox).Items.Cast(Of Object).FirstOrDefault(Function(o) o.ToString() = value)
@@ -91,15 +109,21 @@ Namespace Example
             End If
         End Sub
 
+        ''' <summary>Clicks after the current timer tick, so the windows the click opens are answered too.</summary>
         Public Shared Sub Press(f As Form)
-            Dim accept As IButtonControl = f.AcceptButton
+            Dim accept As IButtonControl = AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Visible AndAlso Values.Any(Function(v) v.Key = b.Name))
+            If accept Is Nothing Then accept = f.AcceptButton
             If accept Is Nothing Then accept = AllControls(f).OfType(Of Button)().OrderBy(Function(b) b.TabIndex).FirstOrDefault()
             If accept IsNot Nothing Then
-                accept.PerformClick()
+                f.BeginInvoke(New Action(AddressOf accept.PerformClick))
             Else
                 f.DialogResult = DialogResult.OK
             End If
         End Sub
+
+        Private Shared Function Nodes(list As TreeNodeCollection) As IEnumerable(Of TreeNode)
+            Return list.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(Nodes(n.Nodes)))
+        End Function
 
         Public Shared Function AllControls(c As Control) As IEnumerable(Of Control)
             Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))

@@ -1,35 +1,13 @@
 Imports Example
 
 Public Class DiagramJobsTests
-    Private fileName As String = ""
-    Private picks As String() = {}
-    Private clickName As String = ""
-
-    ''' <summary>
-    ''' Answers each window as a user would: types the file name into a file dialog, selects or ticks
-    ''' the named diagrams in a diagram tree, presses the named button, and otherwise presses OK.
-    ''' </summary>
-    Private Sub Answer(f As Form)
-        Dim all As List(Of Control) = DialogDriver.AllControls(f).ToList()
-        Dim label As Label = all.OfType(Of Label)().FirstOrDefault(Function(l) l.Text = "File name:")
-        If label IsNot Nothing Then all.OfType(Of ComboBox)().OrderBy(Function(c) Math.Abs(c.Top - label.Top)).First().Text = fileName
-        For Each tree As TreeView In all.OfType(Of TreeView)()
-            For Each node As TreeNode In Nodes(tree.Nodes).Where(Function(n) CInt(n.Tag) <> -1 AndAlso picks.Contains(n.Text))
-                If tree.CheckBoxes Then node.Checked = True Else tree.SelectedNode = node
-            Next
+    ''' <summary>Fills the next windows as a user would: the named control, label or tree gets the value.</summary>
+    Private Shared Sub Answer(ParamArray pairs() As String)
+        DialogDriver.Values.Clear()
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            DialogDriver.Values.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
         Next
-        Dim button As Button = all.OfType(Of Button)().FirstOrDefault(Function(b) clickName <> "" AndAlso b.Name = clickName AndAlso b.Visible)
-        If button Is Nothing Then
-            DialogDriver.Press(f)
-        Else
-            ' Clicked after this timer tick, so the windows the click opens are answered too.
-            f.BeginInvoke(New Action(AddressOf button.PerformClick))
-        End If
     End Sub
-
-    Private Shared Function Nodes(nodeList As TreeNodeCollection) As IEnumerable(Of TreeNode)
-        Return nodeList.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(Nodes(n.Nodes)))
-    End Function
 
     ''' <summary>Stereotype and name of each element shown on the diagram, sorted.</summary>
     Private Shared Function Shown(host As Host, diagramId As Integer) As List(Of String)
@@ -67,8 +45,7 @@ Public Class DiagramJobsTests
         host.Drop(b.ElementID, 300, 100, 0)
         Dim instances = host.Repository.GetDiagramByID(spec).DiagramObjects.Cast(Of EA.DiagramObject)().Select(Function(o) o.ElementID).OrderBy(Function(id) id).ToList()
         host.AddConnector("Association", "Interaction", instances(0), instances(1))
-        DialogDriver.Hook = AddressOf Answer
-        picks = {"Elements", "Spec"}
+        Answer("TreeViewDiagram", "Elements,Spec")
         arch = host.AddDiagram("SRAD", "Arch", package).DiagramID
         Return host
     End Function
@@ -79,12 +56,12 @@ Public Class DiagramJobsTests
                  Dim a As EA.Element = Nothing, b As EA.Element = Nothing
                  Dim host = TwoRequirements(a, b)
                  host.AddConnector("Association", "FFI", b.ElementID, a.ElementID)
-                 DialogDriver.Values.Add(New KeyValuePair(Of String, String)("TextBoxID", "FSR-1"))
+                 Answer("TextBoxID", "FSR-1")
                  host.DoubleClickElement(a.ElementID)
-                 DialogDriver.Values(0) = New KeyValuePair(Of String, String)("TextBoxID", "FSR-2")
+                 Answer("TextBoxID", "FSR-2")
                  host.DoubleClickElement(b.ElementID)
-                 fileName = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
-                 DialogDriver.Hook = AddressOf Answer
+                 Dim fileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+                 Answer("File name:", fileName)
                  Assert.True(host.ClickMenu("Export Diagram to XML..."))
                  host.Close()
                  Dim relation = XDocument.Load(fileName).Descendants().Single(Function(e) e.Name.LocalName = "relation").Elements().ToList()
@@ -94,7 +71,7 @@ Public Class DiagramJobsTests
 
                  Dim copy = OpenNewModel(drawing:=True)
                  copy.Repository.SetTreeSelectedPackage(copy.AddPackage("Copy", 0).PackageID)
-                 DialogDriver.Hook = AddressOf Answer
+                 Answer("File name:", fileName)
                  copy.ClickMenu("Import Diagrams from XML...")
                  Dim imported = Column(copy, Links)
                  copy.Close()
@@ -108,11 +85,10 @@ Public Class DiagramJobsTests
                  Dim package As Integer, arch As Integer
                  Dim host = Architecture(package, arch)
                  Dim filled = Shown(host, arch)
-                 clickName = "Cancel_Button" ' the new SCD asks for its SRAD diagrams on opening: none yet
+                 Answer("Cancel_Button", "") ' the new SCD asks for its SRAD diagrams on opening: none yet
                  Dim system As Integer = host.AddDiagram("SCD", "System", package).DiagramID
                  Dim empty = Shown(host, system)
-                 clickName = ""
-                 picks = {"Arch"}
+                 Answer("TreeViewDiagram", "Arch")
                  Assert.True(host.ClickMenu("Merge Sub-Diagrams"))
                  Dim merged = Shown(host, system)
                  Dim linked = Column(host, Links)
@@ -130,8 +106,7 @@ Public Class DiagramJobsTests
         OnUi(Sub()
                  Dim a As EA.Element = Nothing, b As EA.Element = Nothing
                  Dim host = TwoRequirements(a, b)
-                 DialogDriver.Hook = AddressOf Answer
-                 clickName = "ButtonAddDividedPoint"
+                 Answer("ButtonAddDividedPoint", "")
                  Dim interaction = CType(a.Connectors.GetAt(0), EA.Connector)
                  Assert.True(host.DoubleClickConnector(interaction.ConnectorID))
                  Dim linked = Column(host, Links)
@@ -175,12 +150,9 @@ Public Class DiagramJobsTests
         OnUi(Sub()
                  Dim package As Integer, arch As Integer
                  Dim host = Architecture(package, arch)
-                 DialogDriver.Hook = Nothing
-                 DialogDriver.Values.Add(New KeyValuePair(Of String, String)("CheckBoxShowOutputWindow", "True"))
+                 Answer("CheckBoxShowOutputWindow", "True")
                  host.ClickMenu("Options...")
-                 DialogDriver.Values.Clear()
-                 DialogDriver.Hook = AddressOf Answer
-                 picks = {"Arch"}
+                 Answer("TreeViewDiagram", "Arch")
                  host.AddDiagram("SCD", "System", package)
                  host.ClickMenu("Merge Sub-Diagrams")
                  Dim diagram = host.Repository.GetCurrentDiagram()
