@@ -195,12 +195,13 @@ Namespace EA
             Data.SetValue("Backcolor", value)
         End Sub
 
-        ''' <summary>A new element also gets the tags its stereotype declares in the loaded technology, with their defaults.</summary>
+        ''' <summary>A new element, or one given another stereotype, also gets the tags its stereotype declares in the loaded technology that it lacks, with their defaults.</summary>
         Public Function Update() As Boolean
-            Dim isNew As Boolean = Data.IsNew()
+            Dim isNew As Boolean = Data.IsNew() OrElse Data.IsChanged("Stereotype")
             Data.Save()
             If isNew Then
                 For Each declared As KeyValuePair(Of String, String) In Data.Rep.StereotypeTags(Stereotype)
+                    If TaggedValues.GetByName(declared.Key) IsNot Nothing Then Continue For
                     Dim tag As TaggedValue = CType(TaggedValues.AddNew(declared.Key, ""), TaggedValue)
                     tag.Value = declared.Value
                     tag.Update()

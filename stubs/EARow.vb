@@ -61,6 +61,10 @@ Namespace EA
             Return Id = 0
         End Function
 
+        Friend Function IsChanged(column As String) As Boolean
+            Return _changed.Contains(column, StringComparer.OrdinalIgnoreCase)
+        End Function
+
         Friend Sub Save()
             If IsNew() Then
                 If OwnerColumn IsNot Nothing AndAlso GetInt(OwnerColumn) = 0 AndAlso Owner IsNot Nothing Then SetValue(OwnerColumn, Owner())

@@ -545,7 +545,7 @@ ErrorHandler:
             Return False
         End If
 
-        ' A second Interaction between the same pair is refused.
+        ' A second outgoing Interaction from the same client is refused.
         If oMultiNewInteraction.HasInteractionConnector(Info) Then
             Dialogs.ShowWarning(My.Resources.ErrorDuplicateInteraction)
             Return False

@@ -83,7 +83,7 @@ Class MellanexOptions
 			Return False
 		End If
 
-		PersistSettings()
+		SaveXref()
 		Return True
 	End Function
 
