@@ -211,11 +211,14 @@ Namespace EA
         End Function
     End Class
 
-    Public Class TaggedValue
+    ''' <summary>A tag of an element (t_objectproperties) or of a connector (t_connectortag).</summary>
+    Public MustInherit Class TagBase
         Friend ReadOnly Data As RowData
+        Private ReadOnly _valueColumn As String
 
-        Friend Sub New(rep As Repository, row As Dictionary(Of String, Object))
-            Data = New RowData(rep, "t_objectproperties", "PropertyID", "ea_guid", row)
+        Friend Sub New(rep As Repository, table As String, valueColumn As String, row As Dictionary(Of String, Object))
+            Data = New RowData(rep, table, "PropertyID", "ea_guid", row)
+            _valueColumn = valueColumn
         End Sub
 
         Public ReadOnly Property Name As String
@@ -233,10 +236,10 @@ Namespace EA
 
         Public Property Value As String
             Get
-                Return Data.GetStr("Value")
+                Return Data.GetStr(_valueColumn)
             End Get
             Set(value As String)
-                Data.SetValue("Value", value)
+                Data.SetValue(_valueColumn, value)
             End Set
         End Property
 
@@ -253,6 +256,14 @@ Namespace EA
             Data.Save()
             Return True
         End Function
+    End Class
+
+    Public Class TaggedValue
+        Inherits TagBase
+
+        Friend Sub New(rep As Repository, row As Dictionary(Of String, Object))
+            MyBase.New(rep, "t_objectproperties", "Value", row)
+        End Sub
     End Class
 
     Public Class Connector
@@ -379,47 +390,11 @@ Namespace EA
     End Class
 
     Public Class ConnectorTag
-        Friend ReadOnly Data As RowData
+        Inherits TagBase
 
         Friend Sub New(rep As Repository, row As Dictionary(Of String, Object))
-            Data = New RowData(rep, "t_connectortag", "PropertyID", "ea_guid", row)
+            MyBase.New(rep, "t_connectortag", "VALUE", row)
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return Data.GetStr("Property")
-            End Get
-        End Property
-
-        ''' <summary>A tag that no profile defines has its own name as qualified name.</summary>
-        Public ReadOnly Property FQName As String
-            Get
-                Return Name
-            End Get
-        End Property
-
-        Public Property Value As String
-            Get
-                Return Data.GetStr("VALUE")
-            End Get
-            Set(value As String)
-                Data.SetValue("VALUE", value)
-            End Set
-        End Property
-
-        Public Property Notes As String
-            Get
-                Return Data.GetStr("Notes")
-            End Get
-            Set(value As String)
-                Data.SetValue("Notes", value)
-            End Set
-        End Property
-
-        Public Function Update() As Boolean
-            Data.Save()
-            Return True
-        End Function
     End Class
 
     Public Class Package
