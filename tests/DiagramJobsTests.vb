@@ -1,14 +1,6 @@
 Imports Example
 
 Public Class DiagramJobsTests
-    ''' <summary>Fills the next windows as a user would: the named control, label or tree gets the value.</summary>
-    Private Shared Sub Answer(ParamArray pairs() As String)
-        DialogDriver.Values.Clear()
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            DialogDriver.Values.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
-        Next
-    End Sub
-
     ''' <summary>Stereotype and name of each element shown on the diagram, sorted.</summary>
     Private Shared Function Shown(host As Host, diagramId As Integer) As List(Of String)
         Return host.Repository.GetDiagramByID(diagramId).DiagramObjects.Cast(Of EA.DiagramObject)().Select(Function(o) host.Repository.GetElementByID(o.ElementID)).Select(Function(e) e.Stereotype & " " & e.Name).OrderBy(Function(t) t).ToList()

@@ -3,14 +3,6 @@ Imports Example
 Public Class DialogJobsTests
     Private Const AfterDecomposition As String = "ASIL after decomposition"
 
-    ''' <summary>Fills the next windows as a user would: the named control or grid row gets the value.</summary>
-    Private Shared Sub Answer(ParamArray pairs() As String)
-        DialogDriver.Values.Clear()
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            DialogDriver.Values.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
-        Next
-    End Sub
-
     ''' <summary>A model in the given mode with a diagram of this kind open.</summary>
     Private Shared Function NewModel(drawing As Boolean, Optional kind As String = "SRSD") As Host
         Dim host = OpenNewModel(drawing)

@@ -1,13 +1,6 @@
 Imports Example
 
 Public Class ProjectJobsTests
-    Private Shared Sub Answer(ParamArray pairs() As String)
-        DialogDriver.Values.Clear()
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            DialogDriver.Values.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
-        Next
-    End Sub
-
     Private Shared Function Tag(host As Host, elementId As Integer, name As String) As String
         Return CType(host.Repository.GetElementByID(elementId).TaggedValues.GetByName(name), EA.TaggedValue).Value
     End Function

@@ -43,17 +43,24 @@ Public Module TestHost
     ''' drawing is asked for); each window the add-in opens is answered with OK.
     ''' </summary>
     Public Function OpenNewModel(Optional drawing As Boolean = False) As Host
-        DialogDriver.Values.Clear()
         DialogDriver.Seen.Clear()
         DialogDriver.Hook = Nothing
         DialogDriver.Confirm = True
         DialogDriver.Delay = 0
-        DialogDriver.Values.Add(New KeyValuePair(Of String, String)(If(drawing, "RadioButtonDrawing", "RadioButtonModeling"), "True"))
+        Answer(If(drawing, "RadioButtonDrawing", "RadioButtonModeling"), "True")
         Dim host As New Host
         host.Open(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".eadb"))
         DialogDriver.Values.Clear()
         Return host
     End Function
+
+    ''' <summary>Fills the next windows as a user would: each named control, label, tree or grid row gets its value.</summary>
+    Public Sub Answer(ParamArray pairs() As String)
+        DialogDriver.Values.Clear()
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            DialogDriver.Values.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
+        Next
+    End Sub
 
     ''' <summary>The first column of each row the query returns from the host's model file.</summary>
     Public Function Column(host As Host, sql As String) As List(Of String)
