@@ -19,6 +19,7 @@ Actions:
   open-diagram ID | modify-diagram ID | close-diagram ID
   delete-object ELEMENT | delete-connector ID
   output-dblclick LINE                   double-click a line of the output tab (0-based)
+Actions joined by + run one after the other in one session (the output tab lasts a session).
 Options:
   --diagram ID     the current (open) diagram     --select ID,ID   objects selected on it
   --connector ID   the connector selected on it   --package ID     the package selected in the tree
@@ -62,55 +63,62 @@ Windows that the add-in docks in the host (the review window) stay open until th
             If options.ContainsKey("--diagram") Then host.OpenDiagram(CInt(options("--diagram")))
             If options.ContainsKey("--select") Then rep.SelectObjects(options("--select").Split(","c).Select(Function(s) CInt(s)).ToArray())
             If options.ContainsKey("--connector") Then rep.SelectConnector(CInt(options("--connector")))
-            Dim a As List(Of String) = words.Skip(2).ToList()
             Dim package As Integer = If(options.ContainsKey("--package"), CInt(options("--package")), 0)
-            Select Case words(1)
-                Case "list"
-                    List(rep)
-                Case "menus"
-                    For Each m In host.Menus()
-                        Console.WriteLine("{0,-9} {1,-14} {2,-40} {3}", m(0), m(1), m(2), If(m(3) = "True", "enabled", "disabled"))
-                    Next
-                Case "menu"
-                    If Not host.ClickMenu(a(0)) Then Console.WriteLine("No enabled menu item: " & a(0))
-                Case "add-package"
-                    Console.WriteLine("Package " & host.AddPackage(a(0), package).PackageID)
-                Case "add-diagram"
-                    If package = 0 Then package = CType(rep.Models.GetAt(0), EA.Package).PackageID
-                    Console.WriteLine("Diagram " & host.AddDiagram(a(0), a(1), package).DiagramID)
-                Case "add-element"
-                    Dim e As EA.Element = host.AddElement(a(0), a(1), a(2), If(a.Count > 3, CInt(a(3)), 10), If(a.Count > 4, CInt(a(4)), 10))
-                    Console.WriteLine(If(e Is Nothing, "Refused", "Element " & e.ElementID))
-                Case "add-connector"
-                    Dim c As EA.Connector = host.AddConnector(a(0), a(1), CInt(a(2)), CInt(a(3)))
-                    Console.WriteLine(If(c Is Nothing, "Refused", "Connector " & c.ConnectorID))
-                Case "drop"
-                    host.Drop(CInt(a(0)), CInt(a(1)), CInt(a(2)), If(a.Count > 3, CInt(a(3)), 0))
-                Case "dblclick-element"
-                    Console.WriteLine("Handled: " & host.DoubleClickElement(CInt(a(0))))
-                Case "dblclick-connector"
-                    Console.WriteLine("Handled: " & host.DoubleClickConnector(CInt(a(0))))
-                Case "open-diagram"
-                    host.OpenDiagram(CInt(a(0)))
-                Case "modify-diagram"
-                    host.ModifyDiagram(CInt(a(0)))
-                Case "close-diagram"
-                    host.CloseDiagram(CInt(a(0)))
-                Case "delete-object"
-                    host.DeleteObject(CInt(a(0)))
-                Case "delete-connector"
-                    host.DeleteConnector(CInt(a(0)))
-                Case "output-dblclick"
-                    host.DoubleClickOutput(CInt(a(0)))
-                Case Else
-                    Console.WriteLine(Usage)
-                    Return 2
-            End Select
+            ' Actions joined by "+" run one after the other in the same session.
+            Dim actions As New List(Of List(Of String)) From {New List(Of String)}
+            For Each word As String In words.Skip(1)
+                If word = "+" Then actions.Add(New List(Of String)) Else actions.Last().Add(word)
+            Next
+            For Each action As List(Of String) In actions
+                Dim a As List(Of String) = action.Skip(1).ToList()
+                Select Case action(0)
+                    Case "list"
+                        List(rep)
+                    Case "menus"
+                        For Each m In host.Menus()
+                            Console.WriteLine("{0,-9} {1,-14} {2,-40} {3}", m(0), m(1), m(2), If(m(3) = "True", "enabled", "disabled"))
+                        Next
+                    Case "menu"
+                        If Not host.ClickMenu(a(0)) Then Console.WriteLine("No enabled menu item: " & a(0))
+                    Case "add-package"
+                        Console.WriteLine("Package " & host.AddPackage(a(0), package).PackageID)
+                    Case "add-diagram"
+                        If package = 0 Then package = CType(rep.Models.GetAt(0), EA.Package).PackageID
+                        Console.WriteLine("Diagram " & host.AddDiagram(a(0), a(1), package).DiagramID)
+                    Case "add-element"
+                        Dim e As EA.Element = host.AddElement(a(0), a(1), a(2), If(a.Count > 3, CInt(a(3)), 10), If(a.Count > 4, CInt(a(4)), 10))
+                        Console.WriteLine(If(e Is Nothing, "Refused", "Element " & e.ElementID))
+                    Case "add-connector"
+                        Dim c As EA.Connector = host.AddConnector(a(0), a(1), CInt(a(2)), CInt(a(3)))
+                        Console.WriteLine(If(c Is Nothing, "Refused", "Connector " & c.ConnectorID))
+                    Case "drop"
+                        host.Drop(CInt(a(0)), CInt(a(1)), CInt(a(2)), If(a.Count > 3, CInt(a(3)), 0))
+                    Case "dblclick-element"
+                        Console.WriteLine("Handled: " & host.DoubleClickElement(CInt(a(0))))
+                    Case "dblclick-connector"
+                        Console.WriteLine("Handled: " & host.DoubleClickConnector(CInt(a(0))))
+                    Case "open-diagram"
+                        host.OpenDiagram(CInt(a(0)))
+                    Case "modify-diagram"
+                        host.ModifyDiagram(CInt(a(0)))
+                    Case "close-diagram"
+                        host.CloseDiagram(CInt(a(0)))
+                    Case "delete-object"
+                        host.DeleteObject(CInt(a(0)))
+                    Case "delete-connector"
+                        host.DeleteConnector(CInt(a(0)))
+                    Case "output-dblclick"
+                        If CInt(a(0)) < rep.OutputLines.Count Then host.DoubleClickOutput(CInt(a(0))) Else Console.WriteLine("No output line " & a(0))
+                    Case Else
+                        Console.WriteLine(Usage)
+                        Return 2
+                End Select
+            Next
             For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
                 If Not DialogDriver.Confirm Then Application.Run(window)
             Next
-            For Each line In rep.OutputLines
-                Console.WriteLine("[output {0}] {1}", line.Id, line.Text)
+            For n As Integer = 0 To rep.OutputLines.Count - 1
+                Console.WriteLine("[output line {0}, ID {1}] {2}", n, rep.OutputLines(n).Id, rep.OutputLines(n).Text)
             Next
             host.Close()
             Return 0
