@@ -33,6 +33,11 @@ Namespace Example
             For Each f As Form In modal
                 If Not opened.ContainsKey(f) Then
                     opened(f) = Date.Now
+                    ' Forgotten once closed, so that the host's clean-up at file close collects it.
+                    AddHandler f.FormClosed, Sub()
+                                                 opened.Remove(f)
+                                                 pressed.Remove(f)
+                                             End Sub
                     Dim text As String = f.Text & ": " & MessageOf(f)
                     Seen.Add(text)
                     Console.WriteLine("[window] " & text)
