@@ -618,6 +618,8 @@ Namespace EA
                             shape.Data.OwnerColumn = "Diagram_ID"
                             shape.Data.Owner = Function() DiagramID
                             shape.Data.SetValue("Diagram_ID", DiagramID)
+                            ' The host gives each new object its own diagram unique ID in its style.
+                            shape.Data.SetValue("ObjectStyle", "DUID=" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpperInvariant() & ";")
                             Return shape
                         End Function,
                         Sub(item) rep.DeleteDiagramObject(DirectCast(item, DiagramObject).InstanceID))
