@@ -51,8 +51,11 @@ Namespace Example
                     If Hook IsNot Nothing Then
                         Hook(f)
                     Else
-                        Fill(f)
-                        Press(f)
+                        ' Filled after this tick, so a window that a filled control opens is answered too.
+                        f.BeginInvoke(New Action(Sub()
+                                                     Fill(f)
+                                                     Press(f)
+                                                 End Sub))
                     End If
                 End If
             Next
