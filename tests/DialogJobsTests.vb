@@ -3,13 +3,6 @@ Imports Example
 Public Class DialogJobsTests
     Private Const AfterDecomposition As String = "ASIL after decomposition"
 
-    ''' <summary>A model in the given mode with a diagram of this kind open.</summary>
-    Private Shared Function NewModel(drawing As Boolean, Optional kind As String = "SRSD") As Host
-        Dim host = OpenNewModel(drawing)
-        host.AddDiagram(kind, "Spec", host.AddPackage("Safety", 0).PackageID)
-        Return host
-    End Function
-
     ''' <summary>Adds a user attribute in Definitions > User Attributes..., as a user fills the window.</summary>
     Private Shared Sub AddAttribute(host As Host, name As String, target As String, value As String)
         DialogDriver.Hook = Sub(f)
@@ -39,13 +32,6 @@ Public Class DialogJobsTests
         Return rows
     End Function
 
-    Private Shared Function Tag(host As Host, id As Integer, name As String) As String
-        For Each t As EA.TaggedValue In host.Repository.GetElementByID(id).TaggedValues
-            If t.Name = name Then Return t.Value
-        Next
-        Return Nothing
-    End Function
-
     ''' <summary>The instance of the element that a drop from the tree made on a second SRSD diagram.</summary>
     Private Shared Function DropInstance(host As Host, classifier As EA.Element) As EA.Element
         host.AddDiagram("SRSD", "Instances", classifier.PackageID)
@@ -56,7 +42,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub ElementDialogEditsTheElementAndItsInstances()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=False)
+                 Dim host = ModelWithDiagram(drawing:=False)
                  Dim unit = host.AddElement("Class", "Element", "Brake Unit", 10, 10)
                  AddAttribute(host, "Supplier", "Element", "")
                  Dim instance = DropInstance(host, unit)
@@ -75,7 +61,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub RequirementDialogWritesIdAndAsil()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=True)
+                 Dim host = ModelWithDiagram(drawing:=True)
                  Dim requirement = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Answer("TextBoxID", "FSR-7", "ASIL", "ASIL C")
                  Assert.True(host.DoubleClickElement(requirement.ElementID))
@@ -88,7 +74,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub UserAttributeIsStoredAndShownForItsTargetOnly()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=True)
+                 Dim host = ModelWithDiagram(drawing:=True)
                  Dim requirement = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim unit = host.AddElement("Class", "Element", "Brake Unit", 200, 10)
                  AddAttribute(host, "Supplier", "Requirement", "ACME")
@@ -109,7 +95,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub UpdatePropertiesWritesOnlyTheChangedRowToSelectedObjectsOfItsTarget()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=True)
+                 Dim host = ModelWithDiagram(drawing:=True)
                  Dim first = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim second = host.AddElement("Requirement", "TSR", "Brake hold", 200, 10)
                  Dim other = host.AddElement("Requirement", "FSR", "Brake release", 400, 10)
@@ -133,7 +119,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub SafetyGoalDialogHasNoAfterDecompositionRow()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=True)
+                 Dim host = ModelWithDiagram(drawing:=True)
                  Dim goal = host.AddElement("Requirement", "SG", "No unintended braking", 10, 10)
                  Dim requirement = host.AddElement("Requirement", "FSR", "Brake on request", 200, 10)
                  Dim goalRows = DialogRows(host, goal.ElementID)
@@ -148,7 +134,7 @@ Public Class DialogJobsTests
     <Fact>
     Public Sub SavedRequirementIdReachesItsInstancesUnquoted()
         OnUi(Sub()
-                 Dim host = NewModel(drawing:=False, kind:="RTD")
+                 Dim host = ModelWithDiagram(drawing:=False, kind:="RTD")
                  Dim requirement = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim instance = DropInstance(host, requirement)
                  Answer("TextBoxID", "FSR-7")

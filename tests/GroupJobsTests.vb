@@ -1,17 +1,6 @@
 Imports Example
 
 Public Class GroupJobsTests
-    Private Shared Function Tag(host As Host, id As Integer, name As String) As String
-        Return CType(host.Repository.GetElementByID(id).TaggedValues.GetByName(name), EA.TaggedValue).Value
-    End Function
-
-    ''' <summary>A drawing-mode model with an SRAD diagram open.</summary>
-    Private Shared Function DrawingModel() As Host
-        Dim host = OpenNewModel(drawing:=True)
-        host.AddDiagram("SRAD", "Reqs", host.AddPackage("Safety", 0).PackageID)
-        Return host
-    End Function
-
     ''' <summary>Left, top, right and bottom of the element's shape on the current diagram.</summary>
     Private Shared Function Box(host As Host, id As Integer) As Integer()
         Dim shape = host.Repository.GetCurrentDiagram().GetDiagramObjectByID(id, "")
@@ -21,7 +10,7 @@ Public Class GroupJobsTests
     <Fact>
     Public Sub GroupDialogWritesItsFieldsAndProposesAnIdForTheSubtype()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Answer("CheckBoxAutoID", "True")
                  host.ClickMenu("Options...")
                  Dim group = host.AddElement("UseCase", "RequirementGroup", "Group", 10, 10)
@@ -45,7 +34,7 @@ Public Class GroupJobsTests
     <Fact>
     Public Sub DividedPointKeepsItsTypeAndRemoveRejoinsTheInteraction()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim b = host.AddElement("Requirement", "FSR", "Brake hold", 300, 10)
                  Dim interaction = host.AddConnector("Association", "Interaction", a.ElementID, b.ElementID)
@@ -74,7 +63,7 @@ Public Class GroupJobsTests
     <Fact>
     Public Sub DecompositionRuleWritesTheAsilOfBothGroups()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Dim first = host.AddElement("UseCase", "RequirementGroup", "Main", 10, 10)
                  Dim second = host.AddElement("UseCase", "RequirementGroup", "Backup", 300, 10)
                  Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 200)

@@ -1,21 +1,10 @@
 Imports Example
 
 Public Class ProjectJobsTests
-    Private Shared Function Tag(host As Host, elementId As Integer, name As String) As String
-        Return CType(host.Repository.GetElementByID(elementId).TaggedValues.GetByName(name), EA.TaggedValue).Value
-    End Function
-
-    ''' <summary>A drawing-mode model with an SRAD diagram open.</summary>
-    Private Shared Function DrawingModel() As Host
-        Dim host = OpenNewModel(drawing:=True)
-        host.AddDiagram("SRAD", "Reqs", host.AddPackage("Safety", 0).PackageID)
-        Return host
-    End Function
-
     <Fact>
     Public Sub NestedRequirementIdIsBuiltFromTheOptions()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Answer("CheckBoxAutoID", "True", "CheckBoxInheritID", "True", "TextBoxIDSeparatorOfMe", "-", "TextBoxIDSeparatorOfParent", ".", "TextBoxIDLength", "3")
                  Assert.True(host.ClickMenu("Options..."))
                  Dim parent = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
@@ -32,7 +21,7 @@ Public Class ProjectJobsTests
     <Fact>
     Public Sub DefinedSearchListsTheRequirementsOfAType()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Dim brake = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  host.AddElement("Requirement", "TSR", "Valve opens", 10, 100)
                  Dim filter = XDocument.Parse(host.Repository.DefinedSearches.Single()).Descendants("RootTable").Single().@Filter
@@ -71,7 +60,7 @@ Public Class ProjectJobsTests
     <Fact>
     Public Sub InteractionRuleRefusesSelfAndSecondOutgoing()
         OnUi(Sub()
-                 Dim host = DrawingModel()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
                  Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim b = host.AddElement("Requirement", "FSR", "Brake hold", 300, 10)
                  Dim c = host.AddElement("Requirement", "FSR", "Brake light", 300, 200)

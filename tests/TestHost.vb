@@ -54,6 +54,19 @@ Public Module TestHost
         Return host
     End Function
 
+    ''' <summary>A new model with a diagram of this kind open, in a package of its own.</summary>
+    Public Function ModelWithDiagram(drawing As Boolean, Optional kind As String = "SRSD") As Host
+        Dim host = OpenNewModel(drawing)
+        host.AddDiagram(kind, "Spec", host.AddPackage("Safety", 0).PackageID)
+        Return host
+    End Function
+
+    ''' <summary>The value of the element's tag of this name, or Nothing when it has none.</summary>
+    Public Function Tag(host As Host, id As Integer, name As String) As String
+        Dim found As EA.TaggedValue = CType(host.Repository.GetElementByID(id).TaggedValues.GetByName(name), EA.TaggedValue)
+        Return If(found Is Nothing, Nothing, found.Value)
+    End Function
+
     ''' <summary>Fills the next windows as a user would: each named control, label, tree or grid row gets its value.</summary>
     Public Sub Answer(ParamArray pairs() As String)
         DialogDriver.Values.Clear()
