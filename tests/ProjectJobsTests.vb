@@ -109,4 +109,26 @@ Public Class ProjectJobsTests
                  Assert.Equal({"ASIL C"}, calculated)
              End Sub)
     End Sub
+    <Fact>
+    Public Sub DefaultSettingsSurviveTheirFirstSave()
+        Dim model As String = Nothing
+        OnUi(Sub()
+                 Dim host = ModelWithDiagram(drawing:=True, kind:="SRAD")
+                 host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
+                 model = host.Repository.ConnectionString
+                 host.Close()
+             End Sub)
+        ' Two later starts with fresh user settings: the first saves them when its dialog closes, the second reads them.
+        Dim settings As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        For Each action As String In {"dblclick-element 2", "add-element Decision DividedPoint Point"}
+            Dim start As New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, String.Format("""{0}"" ""{1}"" {2} --diagram 1 --ok", GetType(Program).Assembly.Location, model, action)) With {.UseShellExecute = False}
+            start.EnvironmentVariables("XDG_DATA_HOME") = settings
+            Process.Start(start).WaitForExit()
+        Next
+        Dim repository As New EA.Repository
+        repository.OpenFile(model)
+        Dim type As String = CType(repository.GetElementByID(3).TaggedValues.GetByName("type"), EA.TaggedValue).Value
+        repository.CloseFile()
+        Assert.Equal("fixed", type)
+    End Sub
 End Class
