@@ -437,9 +437,9 @@ Friend Class MellanexImporter
         End If
 
         '$UML:Element
-        'Element : MELLANEX ID
+        'Element : MELLANEX ID (an empty ID matches no element)
         result = New QueryResult(String.Format("SELECT o.Object_ID FROM t_object o, t_objectproperties p WHERE o.Object_ID = p.Object_ID AND p.Property = 'ID' AND p.Value = '{0}' AND o.Object_Type = '{1}' AND NOT o.Stereotype IS NULL", EscapeSql(id), EscapeSql(objectType)))
-        If result.HasRows() Then
+        If id <> "" AndAlso result.HasRows() Then
             element = AppState.GetCachedElement(CInt(result.GetValue("Row")))
             If element IsNot Nothing Then Return element
         End If
@@ -737,9 +737,9 @@ Friend Class MellanexImporter
             If connector.HasConnector() Then Return connector
         End If
 
-        '$UML:Association / Connector with MELLANEX ID
+        '$UML:Association / Connector with MELLANEX ID (an empty ID matches no connector)
         result = New QueryResult(String.Format("SELECT c.Connector_ID FROM t_connector c, t_connectorTag p WHERE C.Connector_ID = p.ElementID AND p.Property = 'ID' AND p.VALUE = '{0}' AND c.Connector_Type = 'Association' AND NOT c.Stereotype IS NULL", EscapeSql(id)))
-        If result.HasRows() Then
+        If id <> "" AndAlso result.HasRows() Then
             connector = New ConnectorWrapper(result.GetValue("Row"))
             If connector.HasConnector() Then Return connector
         End If
