@@ -199,14 +199,7 @@ Namespace EA
         Public Function Update() As Boolean
             Dim isNew As Boolean = Data.IsNew() OrElse Data.IsChanged("Stereotype")
             Data.Save()
-            If isNew Then
-                For Each declared As KeyValuePair(Of String, String) In Data.Rep.StereotypeTags(Stereotype)
-                    If TaggedValues.GetByName(declared.Key) IsNot Nothing Then Continue For
-                    Dim tag As TaggedValue = CType(TaggedValues.AddNew(declared.Key, ""), TaggedValue)
-                    tag.Value = declared.Value
-                    tag.Update()
-                Next
-            End If
+            If isNew Then Data.Rep.AddStereotypeTags(TaggedValues, Stereotype)
             Return True
         End Function
     End Class
@@ -383,8 +376,11 @@ Namespace EA
             End Get
         End Property
 
+        ''' <summary>As an element's: a new connector, or one given another stereotype, gets the tags its stereotype declares.</summary>
         Public Function Update() As Boolean
+            Dim isNew As Boolean = Data.IsNew() OrElse Data.IsChanged("Stereotype")
             Data.Save()
+            If isNew Then Data.Rep.AddStereotypeTags(TaggedValues, Stereotype)
             Return True
         End Function
     End Class

@@ -579,6 +579,16 @@ CREATE TABLE t_xref(XrefID TEXT PRIMARY KEY, Name TEXT, Type TEXT, Description T
             Return tags
         End Function
 
+        ''' <summary>Adds to an element's or a connector's tags those the stereotype declares that they lack, with their defaults.</summary>
+        Friend Sub AddStereotypeTags(tags As Collection, stereotype As String)
+            For Each declared As KeyValuePair(Of String, String) In StereotypeTags(stereotype)
+                If tags.GetByName(declared.Key) IsNot Nothing Then Continue For
+                Dim tag As TagBase = CType(tags.AddNew(declared.Key, ""), TagBase)
+                tag.Value = declared.Value
+                tag.Update()
+            Next
+        End Sub
+
         ''' <summary>True when stereotype is target or one of its generalizations.</summary>
         Friend Function IsStereotypeOf(stereotype As String, target As String) As Boolean
             Return Generalizations(stereotype).Contains(target)

@@ -47,11 +47,7 @@ Public Class DiagramJobsTests
         OnUi(Sub()
                  Dim a As EA.Element = Nothing, b As EA.Element = Nothing
                  Dim host = TwoRequirements(a, b)
-                 host.AddConnector("Association", "FFI", b.ElementID, a.ElementID)
-                 Answer("TextBoxID", "FSR-1")
-                 host.DoubleClickElement(a.ElementID)
-                 Answer("TextBoxID", "FSR-2")
-                 host.DoubleClickElement(b.ElementID)
+                 host.AddConnector("Association", "FFI", b.ElementID, a.ElementID) ' requirements and connectors without IDs
                  Dim fileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
                  Answer("File name:", fileName)
                  Assert.True(host.ClickMenu("Export Diagram to XML..."))
@@ -90,6 +86,22 @@ Public Class DiagramJobsTests
                  Assert.Empty(empty)
                  Assert.Equal(expected, merged)
                  Assert.Equal(3, linked.Where(Function(l) l = "Interaction Brake on request > Brake hold").Count())
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectorDialogStoresTheId()
+        OnUi(Sub()
+                 Dim a As EA.Element = Nothing, b As EA.Element = Nothing
+                 Dim host = TwoRequirements(a, b)
+                 Dim interaction = CType(a.Connectors.GetAt(0), EA.Connector)
+                 Answer("TextBoxID", "I-1", "TextBoxName", "Push")
+                 Assert.True(host.DoubleClickConnector(interaction.ConnectorID))
+                 Dim saved = host.Repository.GetConnectorByID(interaction.ConnectorID)
+                 Dim id = CType(saved.TaggedValues.GetByName("ID"), EA.ConnectorTag)
+                 host.Close()
+                 Assert.Equal("Push", saved.Name)
+                 Assert.Equal("I-1", id?.Value)
              End Sub)
     End Sub
 
