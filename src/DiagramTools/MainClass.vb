@@ -74,7 +74,9 @@ Public Class MainClass
 
     End Sub
     Sub EA_FileOpen(ByRef Repository As EA.Repository)
-        CheckDatabaseConnection(Repository)
+        ' After EA_OnContextItemChanged has checked the repository and asked for the project
+        ' mode, its result stands: a cancelled question keeps the add-in disabled for this file.
+        If Not bIsFileOpen Then CheckDatabaseConnection(Repository)
         If bLibraryTooOld Then Return
 
         AppState.Initialized = False
