@@ -80,12 +80,20 @@ Public Class DiagramJobsTests
                  Assert.True(host.ClickMenu("Merge Sub-Diagrams"))
                  Dim merged = Shown(host, system)
                  Dim linked = Column(host, Links)
+                 Assert.True(host.ClickMenu("Merge Sub-Diagrams")) ' again: nothing new to show
+                 Dim shownLinks = host.Repository.GetDiagramByID(system).DiagramLinks.Cast(Of EA.DiagramLink)().Select(Function(l) l.ConnectorID).ToList()
+                 host.DoubleClickOutput(host.Repository.OutputLines.FindLastIndex(Function(l) l.Text.StartsWith("Merging element Brake hold")))
+                 Dim selected = host.Repository.GetCurrentDiagram().SelectedObjects.Cast(Of EA.DiagramObject)().Select(Function(o) host.Repository.GetElementByID(o.ElementID).Name).ToList()
+                 Dim remerged = Shown(host, system)
                  host.Close()
                  Dim expected = {"ElementInstance Element", "ElementInstance Element", "SRInstance Brake hold", "SRInstance Brake on request"}
                  Assert.Equal(expected, filled)
                  Assert.Empty(empty)
                  Assert.Equal(expected, merged)
                  Assert.Equal(3, linked.Where(Function(l) l = "Interaction Brake on request > Brake hold").Count())
+                 Assert.Equal(expected, remerged)
+                 Assert.Equal(shownLinks.Distinct(), shownLinks)
+                 Assert.Equal({"Brake hold"}, selected)
              End Sub)
     End Sub
 

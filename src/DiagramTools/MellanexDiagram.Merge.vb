@@ -84,7 +84,6 @@ Partial Friend Class MellanexDiagram
         'インスタンス変換
         For Each row As Xml.XmlNode In queryResult
             Dim elmOrg As EA.Element = AppState.GetCachedElement(CInt(row("Object_ID").InnerText))
-            Log.WriteLog(String.Format(My.Resources.StringMergeInfoElement, elmOrg.Name, elmOrg.ElementID), elmOrg.ElementID)
             'Step1 すでにインスタンスが用意されているかを調べる
             Dim elementInstanceID As Integer = 0
             Dim sqlElementInstance As String = $"SELECT o1.Object_ID, o1.Name FROM t_object o1, t_object o2, t_diagramobjects td WHERE o1.Object_ID = td.Object_ID AND NOT o1.Classifier = 0 AND o1.Classifier = o2.Classifier AND o1.Stereotype = o2.Stereotype AND o1.Object_Type = o2.Object_Type AND td.Diagram_ID = {dgr.DiagramID} AND o2.Object_ID = {elmOrg.ElementID}"
@@ -96,7 +95,10 @@ Partial Friend Class MellanexDiagram
                 elementInstanceID = GetElementIdInDiagram(list, elmOrg, dgr.DiagramID)
             End If
 
+            ' Each "Merging element" line carries the ID of the object on this diagram, so a
+            ' double-click on it finds that object.
             If Not elementInstanceID = 0 Then
+                Log.WriteLog(String.Format(My.Resources.StringMergeInfoElement, elmOrg.Name, elementInstanceID), elementInstanceID)
                 Dim elmExist As EA.Element = AppState.GetCachedElement(elementInstanceID)
                 Dim elmName As String = elmExist.Name
                 If elmName = "" Then
@@ -119,6 +121,7 @@ Partial Friend Class MellanexDiagram
                 Else
                     elementInstanceID = CreateInstance(elmcol, elmOrg, classifierConverter)
                 End If
+                Log.WriteLog(String.Format(My.Resources.StringMergeInfoElement, elmOrg.Name, elementInstanceID), elementInstanceID)
             End If
 
             'Step2 ProxyConnector
@@ -211,18 +214,19 @@ Partial Friend Class MellanexDiagram
 
         'ConnectorはLayoutCacheに関係なく追加する
         Dim classifierConnIdConverter As New IdRemap
-        ' Every source link gets a new diagram link. A connector ID of 0 from
-        ' CreateInstanceConnector falls back to the original connector.
+        ' Each source link is copied onto this diagram's link of the target connector, which is
+        ' added when the diagram has none. A connector ID of 0 from CreateInstanceConnector falls
+        ' back to the original connector.
         For Each dgmlnkOrg In dgmSource.DiagramLinks
             Log.WriteLog($"{My.Resources.StringMergeConnector}{dgmlnkOrg.ConnectorId}", 0)
 
-            Dim dgmlnkCpyNew = AddLink()
+            Dim targetConnectorId As Integer = CreateInstanceConnector(idConverter, dgmlnkOrg.ConnectorId)
+            If targetConnectorId = 0 Then
+                targetConnectorId = dgmlnkOrg.ConnectorId
+            End If
+            Dim dgmlnkCpyNew = FindOrAddLink(targetConnectorId)
             With dgmlnkCpyNew
                 .CopyFrom(dgmlnkOrg)
-                .ConnectorId = CreateInstanceConnector(idConverter, dgmlnkOrg.ConnectorId)
-                If .ConnectorId = 0 Then
-                    .ConnectorId = dgmlnkOrg.ConnectorId
-                End If
 
                 Dim conn As New ConnectorWrapper(dgmlnkOrg.ConnectorId)
                 ' The path is shifted by the client's offset, else the supplier's, else the global
