@@ -601,13 +601,13 @@ Namespace EA
             End Set
         End Property
 
-        ''' <summary>AddNew takes the position as "l=;r=;t=;b=;" (y down, as the user sees it).</summary>
+        ''' <summary>Back to front, higher Sequence first. AddNew takes the position as "l=;r=;t=;b=;" (y down, as the user sees it).</summary>
         Public ReadOnly Property DiagramObjects As Collection
             Get
                 If _diagramObjects Is Nothing Then
                     Dim rep As Repository = Data.Rep
                     _diagramObjects = New Collection(
-                        Function() rep.Rows("SELECT * FROM t_diagramobjects WHERE Diagram_ID = @p0 AND Diagram_ID <> 0 ORDER BY Sequence, Instance_ID", DiagramID).Select(Function(r) CObj(New DiagramObject(rep, r))),
+                        Function() rep.Rows("SELECT * FROM t_diagramobjects WHERE Diagram_ID = @p0 AND Diagram_ID <> 0 ORDER BY Sequence DESC, Instance_ID", DiagramID).Select(Function(r) CObj(New DiagramObject(rep, r))),
                         Function(name, type)
                             Dim shape As New DiagramObject(rep, Nothing)
                             shape.SetPosition(name)

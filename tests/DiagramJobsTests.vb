@@ -6,7 +6,7 @@ Public Class DiagramJobsTests
         Return host.Repository.GetDiagramByID(diagramId).DiagramObjects.Cast(Of EA.DiagramObject)().Select(Function(o) host.Repository.GetElementByID(o.ElementID)).Select(Function(e) e.Stereotype & " " & e.Name).OrderBy(Function(t) t).ToList()
     End Function
 
-    Private Const Links As String = "SELECT c.Stereotype || ' ' || s.Name || ' > ' || t.Name FROM t_connector c, t_object s, t_object t WHERE s.Object_ID = c.Start_Object_ID AND t.Object_ID = c.End_Object_ID ORDER BY c.Connector_ID"
+    Private Const Links As String = "SELECT COALESCE(c.Stereotype, c.Connector_Type) || ' ' || s.Name || ' > ' || t.Name FROM t_connector c, t_object s, t_object t WHERE s.Object_ID = c.Start_Object_ID AND t.Object_ID = c.End_Object_ID ORDER BY c.Connector_ID"
 
     ''' <summary>Two requirements joined by an Interaction on a new SRAD diagram of a drawing-mode model.</summary>
     Private Function TwoRequirements(ByRef a As EA.Element, ByRef b As EA.Element) As Host
@@ -64,6 +64,60 @@ Public Class DiagramJobsTests
                  Dim imported = Column(copy, Links)
                  copy.Close()
                  Assert.Equal({"Interaction Brake on request > Brake hold", "FFI Brake hold > Brake on request"}, imported)
+             End Sub)
+    End Sub
+
+    ''' <summary>Exports the current diagram to a new file.</summary>
+    Private Shared Function Export(host As Host) As String
+        Dim fileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        Answer("File name:", fileName)
+        Assert.True(host.ClickMenu("Export Diagram to XML..."))
+        Return fileName
+    End Function
+
+    ''' <summary>A new model with the file imported into its package "Copy".</summary>
+    Private Shared Function Import(fileName As String) As Host
+        Dim copy = OpenNewModel()
+        copy.Repository.SetTreeSelectedPackage(copy.AddPackage("Copy", 0).PackageID)
+        Answer("File name:", fileName)
+        copy.ClickMenu("Import Diagrams from XML...")
+        Return copy
+    End Function
+
+    <Fact>
+    Public Sub XmlRoundTripKeepsContainmentNestingAndAsil()
+        OnUi(Sub()
+                 Dim host = OpenNewModel()
+                 Dim package = host.AddPackage("Safety", 0).PackageID
+                 host.AddDiagram("ELSD", "Elements", package)
+                 Dim ecu = host.AddElement("Class", "", "ECU", 10, 10)
+                 host.AddDiagram("RTD", "Tree", package)
+                 Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
+                 Dim b = host.AddElement("Requirement", "FSR", "Brake hold", 10, 100)
+                 host.AddConnector("Nesting", "", b.ElementID, a.ElementID)
+                 Answer("TextBoxID", "FSR-1", "ASIL", "ASIL C")
+                 host.DoubleClickElement(a.ElementID)
+                 Answer("TextBoxID", "FSR-2", "ASIL", "ASIL B")
+                 host.DoubleClickElement(b.ElementID)
+                 Dim treeFile = Export(host)
+                 host.AddDiagram("SRSD", "Spec", package)
+                 host.Drop(ecu.ElementID, 10, 10, 0)
+                 host.Drop(a.ElementID, 20, 30, CType(host.Repository.GetCurrentDiagram().DiagramObjects.GetAt(0), EA.DiagramObject).ElementID)
+                 host.Drop(b.ElementID, 300, 30, 0)
+                 Dim specFile = Export(host)
+                 host.Close()
+
+                 Dim tree = Import(treeFile)
+                 Dim asils = Column(tree, "SELECT p.Value FROM t_object o, t_objectproperties p WHERE p.Object_ID = o.Object_ID AND o.Object_Type = 'Requirement' AND p.Property = 'ASIL' ORDER BY o.Name")
+                 tree.Close()
+                 Dim spec = Import(specFile)
+                 Dim nesting = Column(spec, Links)
+                 Dim containers = Column(spec, "SELECT p.Stereotype FROM t_object o, t_object p WHERE p.Object_ID = o.ParentID AND o.Stereotype = 'SRInstance'")
+                 spec.Close()
+                 Assert.Equal({"ASIL B", "ASIL C"}, asils)
+                 Assert.Equal({"Nesting Brake hold > Brake on request"}, nesting)
+                 Assert.Equal({"ElementInstance"}, containers)
+                 Assert.Contains(XDocument.Load(specFile).Descendants(), Function(e) e.Name.LocalName = "containerElementOwnRequirement")
              End Sub)
     End Sub
 

@@ -251,9 +251,9 @@ Friend Class MellanexImporter
         End If
 
         Dim instance = GetInstanceElement(element)
-        ' Weight is written only when a separate instance object exists, and a missing weight
-        ' becomes "undefined".
-        If element.ElementID <> instance.ElementID Then
+        ' Weight is written only when a separate instance object exists and the node has one, so
+        ' the ASIL set from the properties stays.
+        If element.ElementID <> instance.ElementID AndAlso GetAttribute(elementNode, "weight") <> "" Then
             'Weight
             Dim rating As New AsilRating(instance, Nothing)
             Dim weight As New AsilRating(GetAttribute(elementNode, "weight"), "undefined")

@@ -142,7 +142,7 @@ Partial Friend Class XmlNodeWrapper
         Dim relationNode As XmlNodeWrapper = Me.ParentNode
         If relationNode Is Nothing Then Return
         Dim containerNode As XmlNodeWrapper = relationNode.AddElement("container" & suffix)
-        Dim childUUID As String = Me._Node.Attributes.Item("uuid").Value
+        Dim childUUID As String = Me._Node.Attributes("uuid").Value
         containerNode.AddAttribute("parent_uuid", parentUUID)
         containerNode.AddAttribute("child_uuid", childUUID)
         containerNode.SetAttribute("parent_id", AppState.Exporter.Item(parentUUID))
@@ -150,7 +150,8 @@ Partial Friend Class XmlNodeWrapper
     End Sub
 
     Private Function ParentNode() As XmlNodeWrapper
-        Dim sp As Xml.XmlNode = (_Node.ParentNode.Item("relation"))
+        ' <relation> is a sibling of the <type> node that holds this element.
+        Dim sp As Xml.XmlNode = (_Node.ParentNode.ParentNode.Item("relation"))
         If sp Is Nothing Then
             Return Nothing
         End If
