@@ -48,19 +48,14 @@ Public Class DiagramJobsTests
                  Dim a As EA.Element = Nothing, b As EA.Element = Nothing
                  Dim host = TwoRequirements(a, b)
                  host.AddConnector("Association", "FFI", b.ElementID, a.ElementID) ' requirements and connectors without IDs
-                 Dim fileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
-                 Answer("File name:", fileName)
-                 Assert.True(host.ClickMenu("Export Diagram to XML..."))
+                 Dim fileName = Export(host)
                  host.Close()
                  Dim relation = XDocument.Load(fileName).Descendants().Single(Function(e) e.Name.LocalName = "relation").Elements().ToList()
                  Assert.Equal({"interaction", "coexistenceTarget"}, relation.Select(Function(e) e.Name.LocalName))
                  Assert.Equal({a.ElementGUID, b.ElementGUID}, {relation(0).@source_uuid, relation(0).@target_uuid})
                  Assert.Equal({b.ElementGUID, a.ElementGUID}, {relation(1).@source_uuid, relation(1).@target_uuid})
 
-                 Dim copy = OpenNewModel(drawing:=True)
-                 copy.Repository.SetTreeSelectedPackage(copy.AddPackage("Copy", 0).PackageID)
-                 Answer("File name:", fileName)
-                 copy.ClickMenu("Import Diagrams from XML...")
+                 Dim copy = Import(fileName, drawing:=True)
                  Dim imported = Column(copy, Links)
                  copy.Close()
                  Assert.Equal({"Interaction Brake on request > Brake hold", "FFI Brake hold > Brake on request"}, imported)
@@ -76,8 +71,8 @@ Public Class DiagramJobsTests
     End Function
 
     ''' <summary>A new model with the file imported into its package "Copy".</summary>
-    Private Shared Function Import(fileName As String) As Host
-        Dim copy = OpenNewModel()
+    Private Shared Function Import(fileName As String, Optional drawing As Boolean = False) As Host
+        Dim copy = OpenNewModel(drawing)
         copy.Repository.SetTreeSelectedPackage(copy.AddPackage("Copy", 0).PackageID)
         Answer("File name:", fileName)
         copy.ClickMenu("Import Diagrams from XML...")
