@@ -19,6 +19,7 @@ Namespace Example
         Public Shared ReadOnly Seen As New List(Of String)
         Private Shared ReadOnly opened As New Dictionary(Of Form, Date)
         Private Shared ReadOnly pressed As New Dictionary(Of Form, Date)
+        Private Shared ReadOnly docked As New List(Of Form)
         <ThreadStatic> Private Shared timer As Timer
 
         Public Shared Sub Start()
@@ -110,11 +111,22 @@ Namespace Example
                 Next
             ElseIf TypeOf c Is ListBox Then
                 CType(c, ListBox).SelectedItem = CType(c, ListBox).Items.Cast(Of Object).FirstOrDefault(Function(o) o.ToString() = value)
+            ElseIf TypeOf c Is TabControl Then
+                CType(c, TabControl).SelectedTab = CType(c, TabControl).TabPages.Cast(Of TabPage).FirstOrDefault(Function(p) p.Text = value OrElse p.Name = value)
             ElseIf TypeOf c Is ComboBox AndAlso CType(c, ComboBox).Items.Count > 0 Then
                 CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(value)
             Else
                 c.Text = value
             End If
+        End Sub
+
+        ''' <summary>Fills each window docked in the host since the last call, as a user would, and clicks its button named in Values.</summary>
+        Public Shared Sub FillDocked()
+            For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) Not x.Modal AndAlso Not docked.Contains(x)).ToList()
+                docked.Add(f)
+                Fill(f)
+                AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) Values.Any(Function(v) v.Key = b.Name))?.PerformClick()
+            Next
         End Sub
 
         ''' <summary>Clicks after the current timer tick, so the windows the click opens are answered too.</summary>

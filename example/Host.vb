@@ -135,6 +135,12 @@ Namespace Example
             End If
         End Sub
 
+        ''' <summary>The user selects the element's object on the current diagram.</summary>
+        Public Sub SelectElement(id As Integer)
+            Repository.SelectObjects(id)
+            Addin.EA_OnContextItemChanged(Repository, Repository.GetElementByID(id).ElementGUID, EA.ObjectType.otElement)
+        End Sub
+
         Public Function DoubleClickElement(id As Integer) As Boolean
             Return CBool(Addin.EA_OnContextItemDoubleClicked(Repository, Repository.GetElementByID(id).ElementGUID, EA.ObjectType.otElement))
         End Function

@@ -19,11 +19,15 @@ Actions:
   open-diagram ID | modify-diagram ID | close-diagram ID
   delete-object ELEMENT | delete-connector ID
   output-dblclick LINE                   double-click a line of the output tab (0-based)
+  select ELEMENT                         select the element's object on the current diagram
+  wait MS                                let time pass before the next action
 Actions joined by + run one after the other in one session (the output tab lasts a session).
+The current diagram's filter and selection, when set, are printed at the end.
 Options:
   --diagram ID     the current (open) diagram     --select ID,ID   objects selected on it
   --connector ID   the connector selected on it   --package ID     the package selected in the tree
-  --set NAME=VALUE fill a control or grid row of the windows the add-in opens (repeatable)
+  --set NAME=VALUE fill a control, tab or grid row of the windows the add-in opens (repeatable);
+                   in a docked window a button so named is clicked
   --ok             answer each window with OK after filling it; --wait MS keeps it open first
 Windows that the add-in docks in the host (the review window) stay open until they are closed."
 
@@ -109,10 +113,15 @@ Windows that the add-in docks in the host (the review window) stay open until th
                         host.DeleteConnector(CInt(a(0)))
                     Case "output-dblclick"
                         If CInt(a(0)) < rep.OutputLines.Count Then host.DoubleClickOutput(CInt(a(0))) Else Console.WriteLine("No output line " & a(0))
+                    Case "select"
+                        host.SelectElement(CInt(a(0)))
+                    Case "wait"
+                        Threading.Thread.Sleep(CInt(a(0)))
                     Case Else
                         Console.WriteLine(Usage)
                         Return 2
                 End Select
+                DialogDriver.FillDocked()
             Next
             For Each window As Form In Application.OpenForms.Cast(Of Form).ToList()
                 If Not DialogDriver.Confirm Then Application.Run(window)
@@ -120,6 +129,9 @@ Windows that the add-in docks in the host (the review window) stay open until th
             For n As Integer = 0 To rep.OutputLines.Count - 1
                 Console.WriteLine("[output line {0}, ID {1}] {2}", n, rep.OutputLines(n).Id, rep.OutputLines(n).Text)
             Next
+            Dim current As EA.Diagram = rep.GetCurrentDiagram()
+            If current IsNot Nothing AndAlso current.FilterElements <> "" Then Console.WriteLine("[filter of diagram {0}] {1}", current.DiagramID, current.FilterElements)
+            If current IsNot Nothing AndAlso current.SelectedObjects.Count > 0 Then Console.WriteLine("[selected on diagram {0}] {1}", current.DiagramID, String.Join(",", current.SelectedObjects.Cast(Of EA.DiagramObject).Select(Function(o) o.ElementID)))
             host.Close()
             Return 0
         End Function
