@@ -92,6 +92,32 @@ Public Class DialogJobsTests
              End Sub)
     End Sub
 
+    ''' <summary>A value with ':' is refused, on New as on OK; the entry, already renamed, is corrected and saved.</summary>
+    <Fact>
+    Public Sub RefusedAttributeValueIsCorrectedInPlace()
+        OnUi(Sub()
+                 Dim host = ModelWithDiagram(drawing:=True)
+                 DialogDriver.Hook = Sub(f)
+                                         DialogDriver.Hook = Nothing
+                                         Dim newButton = CType(f.Controls.Find("ButtonNew", True)(0), Button)
+                                         newButton.PerformClick()
+                                         Answer("TextBoxName", "Owner", "ComboBoxTarget", "Requirement", "TextBoxValue", "Bob:Alice")
+                                         DialogDriver.Fill(f)
+                                         f.BeginInvoke(New Action(Sub()
+                                                                      newButton.PerformClick() ' its warning is answered after this tick
+                                                                      Answer("TextBoxValue", "Bob")
+                                                                      DialogDriver.Fill(f)
+                                                                      DialogDriver.Press(f)
+                                                                  End Sub))
+                                     End Sub
+                 Assert.True(host.ClickMenu("User Attributes..."))
+                 DialogDriver.Values.Clear()
+                 Dim stored = Column(host, "SELECT Description FROM t_xref WHERE Name = 'MELLANEX_Options'").Single().Split(";"c)(14)
+                 host.Close()
+                 Assert.Equal("Owner:Requirement:Bob:#", stored)
+             End Sub)
+    End Sub
+
     <Fact>
     Public Sub UpdatePropertiesWritesOnlyTheChangedRowToSelectedObjectsOfItsTarget()
         OnUi(Sub()

@@ -31,6 +31,11 @@ Public Class ExcelExportTests
                  Dim owned As EA.Element = host.Repository.GetElementByID(fsr.ElementID)
                  owned.ParentID = ecu.ElementID
                  owned.Update()
+                 Dim valve = host.AddElement("Class", "Element", "Valve", 600, 10)
+                 Dim pump = host.AddElement("Class", "Element", "Pump", 600, 200)
+                 host.AddConnector("Association", "Interaction", tsr.ElementID, valve.ElementID) ' its outputs run into a loop of elements
+                 host.AddConnector("Association", "Interaction", valve.ElementID, pump.ElementID)
+                 host.AddConnector("Association", "Interaction", pump.ElementID, valve.ElementID)
                  Dim rows = Export(host, "ComboBoxTarget", "Requirements of the open diagram")
                  host.Close()
                  Assert.Equal("ID|Name|Type|ASIL|Description|OwnerElementID|OwnerElement|Groups|Inputs|Outputs", rows(1))

@@ -10,14 +10,15 @@ Public Class ReviewJobsTests
         Return host
     End Function
 
-    ''' <summary>Answers the next definitions window as a user adds an entry: New, the new entry selected and filled, OK.</summary>
+    ''' <summary>Answers the next definitions window as a user adds an entry: the first entry looked at, New, the new entry selected and filled, OK.</summary>
     Private Shared Sub AddNewEntry(ParamArray pairs() As String)
         Answer(pairs)
         DialogDriver.Hook = Sub(f)
                                 Dim found = f.Controls.Find("ButtonNew", True)
                                 If found.Length > 0 Then
-                                    CType(found(0), Button).PerformClick()
                                     Dim list = CType(f.Controls.Find("ListBoxType", True)(0), ListBox)
+                                    list.SelectedIndex = 0
+                                    CType(found(0), Button).PerformClick()
                                     list.SelectedIndex = list.Items.Count - 1
                                 End If
                                 DialogDriver.Fill(f)
@@ -105,6 +106,7 @@ Public Class ReviewJobsTests
                  Dim stored = Column(host, Options).Single().Split(";"c)(11)
                  host.Close()
                  Assert.EndsWith("#Watchdog==WD#", stored)
+                 Assert.StartsWith("Redundancy=255, 204, 204=RED#", stored) ' the entry looked at keeps its colour
              End Sub)
     End Sub
 

@@ -116,7 +116,7 @@ Friend Class AsilRating
     Public Shared Operator <(
        ac_Asil1 As AsilRating,
        ac_Asil2 As AsilRating) As Boolean
-        Return Not ac_Asil1 > ac_Asil2
+        Return ac_Asil1.ToNumber() < ac_Asil2.ToNumber()
     End Operator
 
     ''' <summary>

@@ -43,6 +43,7 @@ Class AttributeEditDialog
         ' Clearing the selection first runs checkInput on the item being edited before the new one
         ' takes over.
         clearInput()
+        If index <> -1 Then Exit Sub
         ' createNewName looks at the list box, so the name must be chosen before it is added
         ' there; with New1 and New2 present this gives New3.
         atr = atrs.AddItem(createNewName())
@@ -138,8 +139,9 @@ Class AttributeEditDialog
 
         ' Check: Is Name changed to an existing name?
         If ListBoxAttributes.Items(index) <> n Then
-            ' Only checked when the name changed, otherwise the item would find itself.
-            If atrs.FindItem(n) Is Nothing = False Then
+            ' Only checked when the name changed. The item itself may already carry the new name
+            ' from an earlier try that a later field refused, so it is not counted.
+            If atrs.FindItem(n) Is Nothing = False AndAlso atrs.FindItem(n) IsNot atr Then
                 MsgBox(My.Resources.ErrorDuplicateItem)
                 Return False
             End If
@@ -188,6 +190,8 @@ Class AttributeEditDialog
 
     Private Sub clearInput()
         ListBoxAttributes.SelectedIndex = -1
+        ' A refused check reselects the edited entry; its fields stay for correction.
+        If ListBoxAttributes.SelectedIndex <> -1 Then Return
         TextBoxName.Text = ""
         TextBoxValue.Text = ""
         ComboBoxTarget.Text = My.Resources.TypeRequirement

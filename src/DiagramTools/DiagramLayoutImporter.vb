@@ -438,9 +438,9 @@ Friend Class DiagramLayoutImporter
         Dim l_sSQLString As String
 
         If p_iLevel = 0 Then
-            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype = 'SRInstance') AND do.Diagram_ID = {0} AND NOT EXISTS (SELECT Connector_ID FROM t_connector c WHERE c.Start_Object_ID = o.Object_ID AND c.Connector_Type = 'Nesting')", p_xDiagramID.DiagramId)
+            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND NOT EXISTS (SELECT Connector_ID FROM t_connector c WHERE c.Start_Object_ID = o.Object_ID AND c.Connector_Type = 'Nesting')", p_xDiagramID.DiagramId)
         Else
-            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do, t_connector c WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype = 'SRInstance') AND do.Diagram_ID = {0} AND c.Start_Object_ID = o.Object_ID AND c.End_Object_ID = {1} AND c.Connector_Type = 'Nesting'", p_xDiagramID.DiagramId, p_iParentID)
+            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do, t_connector c WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND c.Start_Object_ID = o.Object_ID AND c.End_Object_ID = {1} AND c.Connector_Type = 'Nesting'", p_xDiagramID.DiagramId, p_iParentID)
 
         End If
 

@@ -1,8 +1,8 @@
 Namespace DiagramTools
 ''' <summary>
 ''' Local copy of one t_diagramobjects row. Only the tracked setters (position, ids, style,
-''' sequence) mark it changed, and only when the value actually differs. Priority, Alias, Caption
-''' and Tag are never saved.
+''' sequence) and ApplyTransform mark it changed, and only when the value actually differs.
+''' Priority, Alias, Caption and Tag are never saved.
 ''' </summary>
 Friend Class DiagramObjectData
 
@@ -14,7 +14,7 @@ Friend Class DiagramObjectData
     Private _diagramId As Integer
     Private _elementId As Integer
 
-    Private ReadOnly _instanceId As Integer
+    Private _instanceId As Integer
 
     Private _priority As Integer
 
@@ -229,6 +229,8 @@ Friend Class DiagramObjectData
 
         'send the query
         Database.ExecuteSql(SyncString)
+        ' The new row's id is kept, so the next save of this object updates that row.
+        If _instanceId = 0 Then _instanceId = CInt(New QueryResult("SELECT MAX(Instance_ID) AS Instance_ID FROM t_diagramobjects").ToString())
         Return True
 
     End Function
@@ -277,6 +279,9 @@ Friend Class DiagramObjectData
             _right = CInt(_left + (_right - shift.X) * transform.ScaleX)
             _bottom = CInt(_top + (_bottom - shift.Y) * transform.ScaleY)
         End If
+
+        ' A moved or resized object is marked changed, so Save writes it.
+        If shift.OffsetX <> 0 Or shift.OffsetY <> 0 Or Width <> oldWidth Or Height <> oldHeight Then _changed = True
 
         'Get the factor
         shift.ScaleX = Width / oldWidth

@@ -77,7 +77,8 @@ Friend Class DiagramPickerForm
 
     Private Sub RetrieveDiagram(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
         If Not _IsMultipleSelection Then ' simple 
-            SelectedValue = CStr(Me.TreeViewDiagram.SelectedNode.Tag)
+            ' With no node selected the value stays empty.
+            SelectedValue = CStr(Me.TreeViewDiagram.SelectedNode?.Tag)
         Else ' multiple
             ' Walks the whole tree, so ticked diagrams under unticked packages are still counted.
             ' Commas in the joined IDs become semicolons.

@@ -20,20 +20,24 @@ Friend Class ExcelDiagramWriter
 
         ' If Excel cannot be started, nothing is exported and no completion message is shown.
         If Open_Excel_Sheet() = False Then Exit Sub
-        Select Case reportType
-            Case "ALL"
-                Diagram_Overview_With_Multi_Column_Table_for_Each_Requirement_Type()
-            Case "Element"
-                Multi_Requirement_Table_for_Each_Element()
-            Case "Diagram", "Diagram-ByElement"
-                Multi_Requirement_Table_for_Diagram(reportType, itemGuid)
-            Case Else
-                ' Other report types start at row 1 without a section title row.
-                sheetrow = 1
-                Write_Requirement_Table(reportType, itemGuid)
-                Multi_Requirement_Table_Modify_Formatting()
-        End Select
-        Save_and_Close_Excel_Sheet()
+        ' Excel, started hidden, is shown and released also when writing fails.
+        Try
+            Select Case reportType
+                Case "ALL"
+                    Diagram_Overview_With_Multi_Column_Table_for_Each_Requirement_Type()
+                Case "Element"
+                    Multi_Requirement_Table_for_Each_Element()
+                Case "Diagram", "Diagram-ByElement"
+                    Multi_Requirement_Table_for_Diagram(reportType, itemGuid)
+                Case Else
+                    ' Other report types start at row 1 without a section title row.
+                    sheetrow = 1
+                    Write_Requirement_Table(reportType, itemGuid)
+                    Multi_Requirement_Table_Modify_Formatting()
+            End Select
+        Finally
+            Save_and_Close_Excel_Sheet()
+        End Try
         Dialogs.ShowInfo(My.Resources.MsgCompleteExecute) 'operation finished message
 
     End Sub
@@ -243,7 +247,7 @@ Friend Class ExcelDiagramWriter
                                         Case Else
                                             If notAllocated Then
                                                 If keys(column - 1) = My.Resources.HeaderBelongElement Or keys(column - 1) = My.Resources.HeaderBelongElementId Then
-                                                    Write_Cell_Value2(String.Format("{0})", My.Resources.StringNotAllocated), column)
+                                                    Write_Cell_Value2(String.Format("({0})", My.Resources.StringNotAllocated), column)
                                                     Continue For
                                                 End If
                                             End If
@@ -837,9 +841,12 @@ Friend Class ExcelDiagramWriter
     ''' <summary>
     ''' Follows Interaction connectors in one direction through elements that are not requirements,
     ''' and collects the first requirement reached on each path. The HashSet removes duplicates.
+    ''' Each element is visited once, so a loop of connectors ends.
     ''' </summary>
-    Private Sub Collect_Interaction_Partners(ByVal elementId As Integer, ByVal direction As String, ByRef names As HashSet(Of String))
+    Private Sub Collect_Interaction_Partners(ByVal elementId As Integer, ByVal direction As String, ByRef names As HashSet(Of String), Optional ByVal visited As HashSet(Of Integer) = Nothing)
 
+        If visited Is Nothing Then visited = New HashSet(Of Integer)
+        If Not visited.Add(elementId) Then Exit Sub
         Dim element As EA.Element = AppState.GetCachedElement(elementId)
         If AppState.IsRequirementElement(element, False) Then
             names.Add(Get_Display_Name(element))
@@ -847,9 +854,9 @@ Friend Class ExcelDiagramWriter
             For Each connector As EA.Connector In element.Connectors
                 If connector.Stereotype = "Interaction" Then
                     If connector.ClientID = element.ElementID And direction = "previous" Then
-                        Collect_Interaction_Partners(connector.SupplierID, direction, names)
+                        Collect_Interaction_Partners(connector.SupplierID, direction, names, visited)
                     ElseIf connector.SupplierID = element.ElementID And direction = "forward" Then
-                        Collect_Interaction_Partners(connector.ClientID, direction, names)
+                        Collect_Interaction_Partners(connector.ClientID, direction, names, visited)
                     End If
                 End If
             Next

@@ -23,9 +23,13 @@ Public Class MainClass
         Return TemplateBuilder.BuildTemplate()
     End Function
     Sub EA_OnPostInitialized(ByRef Repository As EA.Repository)
-        ' Upgrade runs before the options object is created, so settings it brings forward are
-        ' already in place.
-        My.Settings.Upgrade()
+        ' Settings of a previous version are brought forward once, before the options object is
+        ' created, so they are already in place; later starts keep the current ones.
+        If My.Settings.UpgradeRequired Then
+            My.Settings.Upgrade()
+            My.Settings.UpgradeRequired = False
+            My.Settings.Save()
+        End If
         AppState.Cache.LoadPositions()
         AppState.Project = New MellanexOptions
         CheckDatabaseConnection(Repository)

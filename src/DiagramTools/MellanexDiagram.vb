@@ -399,6 +399,7 @@ Partial Friend Class MellanexDiagram
             End If
 
             'Récupération de l'ensemble des options d'un élément
+            Dim isRowListed As Boolean = False
             For Each elt As Xml.XmlNode In sql_result
 
                 Dim DUID As String = ""
@@ -425,6 +426,7 @@ Partial Friend Class MellanexDiagram
 
                 'Si le style contient le même tag
                 If Not rowLine.StartsWith($"OPTIONS_{DUID}=") Then Continue For
+                isRowListed = True
 
                 'Récupération de la valeur du tag
                 Dim existingTagValue As String = rowLine.Substring(rowLine.IndexOf("=") + 1)
@@ -463,6 +465,9 @@ Partial Friend Class MellanexDiagram
                 newStyle &= ";"
 
             Next
+            ' The row of an object that the query does not list, one without a stereotype for
+            ' example, is kept as it is.
+            If Not isRowListed Then newStyle &= String.Format("{0};", rowLine)
 
         Next
 
@@ -933,8 +938,9 @@ Partial Friend Class MellanexDiagram
 
         Dim bf As New DiagramPickerForm()
         bf.Populate(pRequest, pIDElement, False)
-        ' Cancel maps to 0, which AddElementsFromDiagram treats as no selection.
-        If bf.ShowDialog(New ProcessWindow()) = DialogResult.Cancel Then Return 0
+        ' Cancel, or OK with no diagram chosen, maps to 0, which AddElementsFromDiagram treats as
+        ' no selection.
+        If bf.ShowDialog(New ProcessWindow()) = DialogResult.Cancel OrElse bf.SelectedValue = "" Then Return 0
         Return CInt(bf.SelectedValue)
 
     End Function

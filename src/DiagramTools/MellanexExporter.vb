@@ -70,19 +70,20 @@ Partial Friend Class MellanexExporter
 
     Private Sub ExportSave()
 
-        Dim saveDialog As SaveFileDialog = New SaveFileDialog
+        Using saveDialog As SaveFileDialog = New SaveFileDialog
 
-        ' ファイルの種類を設定
-        saveDialog.Filter = My.Resources.StringFilterXmlFile
+            ' ファイルの種類を設定
+            saveDialog.Filter = My.Resources.StringFilterXmlFile
 
-        ' ダイアログを表示する
-        If saveDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
-            Return
-        End If
+            ' ダイアログを表示する
+            If saveDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
+                Return
+            End If
 
-        ' 選択されたファイル名を取得する
-        targetFileName = saveDialog.FileName
+            ' 選択されたファイル名を取得する
+            targetFileName = saveDialog.FileName
 
+        End Using
     End Sub
 
     Public Sub ExportDiagram(reldia As MellanexDiagram)
@@ -323,6 +324,7 @@ Partial Friend Class MellanexExporter
         ' Top-level element: parent_uuid stays empty.
         If pEle.ParentID = 0 Then
             _bi.AddAttribute("parent_uuid", "")
+            _bi.AddExtensions(pEle)
             Return _bi
         End If
 

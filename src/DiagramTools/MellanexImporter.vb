@@ -34,9 +34,9 @@ Friend Class MellanexImporter
             Dialogs.ShowWarning(My.Resources.ErrorInvalidXml) : Exit Sub
         End If
         Dim version = GetAttribute(mellanexNode, "version")
-        ' A version other than "1.0" only warns, and the import continues.
+        ' A version other than "1.0" is refused, as a file without the mellanex node is.
         If version <> "1.0" Then
-            Dialogs.ShowWarning(My.Resources.ErrorInvalidXml)
+            Dialogs.ShowWarning(My.Resources.ErrorInvalidXml) : Exit Sub
         End If
 
         '     Check diagram nodes
@@ -384,7 +384,7 @@ Friend Class MellanexImporter
         For Each propertyNode As XmlNode In propertiesNode.ChildNodes
             Dim name, value As String
             name = GetAttribute(propertyNode, "name") : value = GetAttribute(propertyNode, "value")
-            If name = "SyncUUID" Then Exit Sub
+            If name = "SyncUUID" Then Continue For
 
             connector.SetTaggedValue(name, value, True)
         Next

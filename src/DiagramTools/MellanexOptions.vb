@@ -77,11 +77,12 @@ Class MellanexOptions
 		End If
 
 		'追加した場合で、まだ設定に手を加えていない場合に実行する
-		Dim SpecfyDialog As New ModeSpeficyDialog()
+		Using SpecfyDialog As New ModeSpeficyDialog()
 
-		If SpecfyDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
-			Return False
-		End If
+			If SpecfyDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
+				Return False
+			End If
+		End Using
 
 		SaveXref()
 		Return True
@@ -90,9 +91,13 @@ Class MellanexOptions
 	Private Sub ReadPropaty()
 		'ユーザー設定の読み込み
 		With My.Settings
-			' Upgrade brings over values saved under a previous application version before they
-			' are read.
-			.Upgrade()
+			' Values saved under a previous application version are brought over once, before
+			' they are read.
+			If .UpgradeRequired Then
+				.Upgrade()
+				.UpgradeRequired = False
+				.Save()
+			End If
 
 			CalculateAsil = .CalcurateASIL
 			CheckRule = .CheckRule

@@ -99,6 +99,8 @@ Friend Class QueryResult
     Public Function GetValue(ByVal p_sXPath As String) As String
         Dim l_xNode As XmlNode
         l_xNode = _xmlNode
+        ' A result without a Data element gives "" as well.
+        If l_xNode Is Nothing Then Return ""
         For Each li_tmp In p_sXPath.Split(","c)
             l_xNode = l_xNode.Item(li_tmp.Trim)
             ' A missing node on the path gives "" rather than Nothing.

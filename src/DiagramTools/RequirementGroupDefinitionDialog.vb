@@ -144,10 +144,10 @@ Friend Class RequirementGroupDefinitionDialog
     End Function
 
     Private Sub cleanFields()
-        reqColor = Drawing.Color.Empty
         ' This raises SelectedIndexChanged, which commits the selected entry's edits before the
-        ' fields below are blanked.
+        ' colour and the fields below are blanked.
         GroupListBox.SelectedIndex = -1
+        reqColor = Drawing.Color.Empty
         NameTextBox.Text = ""
         IdTextBox.Text = ""
         lastSelectedValue = -1

@@ -181,10 +181,10 @@ Friend Class TypeDefinitionDialog
     End Function
 
     Private Sub clearInfoBox()
-        Color1 = Color.Empty
-        ' Setting the selection to -1 raises SelectedIndexChanged while the text boxes still hold
-        ' the old values, so that handler saves them before they are cleared below.
+        ' Setting the selection to -1 raises SelectedIndexChanged while the text boxes and the
+        ' colour still hold the old values, so that handler saves them before they are cleared below.
         TypeListBox.SelectedIndex = -1
+        Color1 = Color.Empty
         DisplayNameTextBox.Text = ""
         NameTextBox.Text = ""
         IdTextBox.Text = ""
