@@ -55,10 +55,25 @@ Public Class DiagramJobsTests
                  Assert.Equal({a.ElementGUID, b.ElementGUID}, {relation(0).@source_uuid, relation(0).@target_uuid})
                  Assert.Equal({b.ElementGUID, a.ElementGUID}, {relation(1).@source_uuid, relation(1).@target_uuid})
 
+                 Dim file = XDocument.Load(fileName) ' a file whose relation lists SyncUUID before its other properties
+                 Dim properties = file.Descendants().First(Function(e) e.Name.LocalName = "interaction").Elements().Single(Function(e) e.Name.LocalName = "properties")
+                 properties.Elements().Single().SetAttributeValue("value", "I-9")
+                 properties.AddFirst(New XElement(properties.Name.Namespace + "property", New XAttribute("name", "SyncUUID"), New XAttribute("value", "{0}")))
+                 file.Save(fileName)
                  Dim copy = Import(fileName, drawing:=True)
                  Dim imported = Column(copy, Links)
+                 Dim ids = Column(copy, "SELECT VALUE FROM t_connectortag WHERE Property = 'ID' AND VALUE <> ''")
                  copy.Close()
                  Assert.Equal({"Interaction Brake on request > Brake hold", "FFI Brake hold > Brake on request"}, imported)
+                 Assert.Equal({"I-9"}, ids)
+
+                 file.Root.SetAttributeValue("version", "2.0")
+                 file.Save(fileName)
+                 Dim refused = Import(fileName, drawing:=True) ' of another version
+                 Dim none = Column(refused, Links)
+                 refused.Close()
+                 Assert.Empty(none)
+                 Assert.Contains(DialogDriver.Seen, Function(s) s.EndsWith("not a valid MELLANEX XML file."))
              End Sub)
     End Sub
 
@@ -86,6 +101,9 @@ Public Class DiagramJobsTests
                  Dim package = host.AddPackage("Safety", 0).PackageID
                  host.AddDiagram("ELSD", "Elements", package)
                  Dim ecu = host.AddElement("Class", "", "ECU", 10, 10)
+                 Dim extensions = CType(ecu.TaggedValues.AddNew("extensions", ""), EA.TaggedValue) ' as an earlier import keeps them
+                 extensions.Value = "<supplier name=""ACME"" />"
+                 extensions.Update()
                  host.AddDiagram("RTD", "Tree", package)
                  Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
                  Dim b = host.AddElement("Requirement", "FSR", "Brake hold", 10, 100)
@@ -113,6 +131,8 @@ Public Class DiagramJobsTests
                  Assert.Equal({"Nesting Brake hold > Brake on request"}, nesting)
                  Assert.Equal({"ElementInstance"}, containers)
                  Assert.Contains(XDocument.Load(specFile).Descendants(), Function(e) e.Name.LocalName = "containerElementOwnRequirement")
+                 Dim ecuNode = XDocument.Load(specFile).Descendants().Single(Function(e) e.Name.LocalName = "element")
+                 Assert.Contains(ecuNode.Descendants(), Function(e) e.Name.LocalName = "supplier")
              End Sub)
     End Sub
 
@@ -198,11 +218,16 @@ Public Class DiagramJobsTests
                  Dim byKind = diagram.FilterElements
                  CType(find("ButtonReset"), Button).PerformClick()
                  Dim reset = diagram.FilterElements
+                 host.CloseDiagram(diagram.DiagramID)
+                 DialogDriver.Seen.Clear()
+                 CType(find("ButtonApply"), Button).PerformClick() ' with no diagram open
+                 Dim warned = DialogDriver.Seen.ToList()
                  host.Close()
                  window.Close()
                  Assert.Equal(CStr(b.ElementID), byName)
                  Assert.Equal(CStr(ecu.ElementID), byKind)
                  Assert.Equal("", reset)
+                 Assert.Single(warned)
              End Sub)
     End Sub
 

@@ -70,12 +70,18 @@ Public Class GroupJobsTests
                  Dim b = host.AddElement("Requirement", "FSR", "Brake by backup", 300, 200)
                  Dim constraint = host.AddElement("Requirement", "NFSR", "Independent channels", 150, 300)
                  host.AddConnector("Association", "Participation", first.ElementID, a.ElementID)
+                 host.AddConnector("Association", "Participation", first.ElementID, a.ElementID) ' drawn twice
                  host.AddConnector("Association", "Participation", second.ElementID, b.ElementID)
                  host.AddConnector("Association", "GroupPair", first.ElementID, second.ElementID)
                  Dim proxy = CType(host.Repository.GetPackageByID(first.PackageID).Elements.AddNew("", "ProxyConnector"), EA.Element)
                  proxy.Update()
                  host.Repository.Execute("UPDATE t_object SET Classifier_guid = (SELECT ea_guid FROM t_connector WHERE Stereotype = 'GroupPair') WHERE Object_Type = 'ProxyConnector'")
                  Dim leading = host.AddConnector("Association", "Leading", proxy.ElementID, constraint.ElementID)
+                 host.AddConnector("Association", "Interaction", a.ElementID, b.ElementID) ' a second leading line, to a plain link, is no rival
+                 Dim plain = CType(host.Repository.GetPackageByID(first.PackageID).Elements.AddNew("", "ProxyConnector"), EA.Element)
+                 plain.Update()
+                 host.Repository.Execute($"UPDATE t_object SET Classifier_guid = (SELECT ea_guid FROM t_connector WHERE Stereotype = 'Interaction') WHERE Object_ID = {plain.ElementID}")
+                 host.AddConnector("Association", "Leading", plain.ElementID, constraint.ElementID)
                  Answer("ASIL", "ASIL D")
                  host.DoubleClickElement(constraint.ElementID)
                  Answer("ComboBoxRule", "ASIL D -> ASIL C & ASIL A")

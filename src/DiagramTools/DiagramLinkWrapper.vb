@@ -277,9 +277,11 @@ Friend Class DiagramLinkWrapper
 
         For Each diagramObject As DiagramObjectData In diagram.DiagramObjects
 
+            ' A connector from an object to itself takes both shapes from that object.
             If diagramObject.ElementId = connector.ClientId Then
                 startShape = New SegmentIntersector(diagramObject)
-            ElseIf diagramObject.ElementId = connector.SupplierId Then
+            End If
+            If diagramObject.ElementId = connector.SupplierId Then
                 endShape = New SegmentIntersector(diagramObject)
             End If
         Next

@@ -195,11 +195,12 @@ Partial Friend Class DiagramSelection
         Dim selection As IdSet
         Dim diagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()
 
-        'Set this diagram to the current dgm
-        SetDiagram(diagram)
-        If _diagram Is Nothing Then
+        ' Without an open MELLANEX diagram nothing is remembered and the user is told.
+        If Not diagram.IsMellanexDiagram() Then
             Dialogs.ShowWarning(My.Resources.MsgOpenTargetDiagram)
         Else
+            'Set this diagram to the current dgm
+            SetDiagram(diagram)
             If searchText = "" Then
                 query = String.Format("SELECT o.Object_ID , o.Object_Type, o.Stereotype FROM t_object o, t_diagramobjects do WHERE o.Object_ID = do.Object_ID AND do.Diagram_ID = {0}", _diagram.DiagramId)
             Else

@@ -96,6 +96,8 @@ Friend Class RequirementGroup
 
             'Ok, so newID is the owner of this reference
             If _leadingConnector IsNot Nothing Then
+                ' A plain-link candidate is no valid second reference and leaves the first one.
+                If New ConnectorWrapper(newId).IsPlainLink() Then Continue For
                 ' We have an conflicting reference.
                 ' There is either a descendant of ancestor with the same name!
                 ' We ignore both (Because we cannot sort it out)
@@ -244,8 +246,7 @@ Friend Class RequirementGroup
     End Function
 
     ''' <summary>
-    ''' Dictionary.Add throws ArgumentException on a repeated key, for example two Participation
-    ''' connectors to the same element.
+    ''' An element joined by several Participation connectors is listed once.
     ''' </summary>
     Private Function BuildGroup(ByVal rootpack As EA.Element, ByRef list As UniqueStringList, ByRef parentId As Integer) As Dictionary(Of Integer, String)
         Dim localDictionary As Dictionary(Of Integer, String) = New Dictionary(Of Integer, String)
@@ -303,6 +304,7 @@ Friend Class RequirementGroup
 
             Dim requirement As New AsilRating(element, Nothing)
 
+            If localDictionary.ContainsKey(element.ElementID) Then Continue For
             localDictionary.Add(element.ElementID, String.Format("  {0}: {1}", name, requirement))
         Next connector
 

@@ -153,7 +153,8 @@ Friend Class RequirementIdGenerator
         If _previousName.Contains(_prefix) Then name = name.Replace(_previousName, _prefix)
 
         ' Remove any indication of parents if present
-        name = name.Substring(name.IndexOf(_prefix)).Replace(_prefix, "REQID")
+        ' The prefix is found in any letter case, as the LIKE in GetNextId matches it.
+        name = Replace(name.Substring(name.IndexOf(_prefix, StringComparison.OrdinalIgnoreCase)), _prefix, "REQID", Compare:=CompareMethod.Text)
 
         ' Check if we have parents remaining
         If Not name.Contains(AppState.Project.SecondaryLabel) Then Return name.Replace("REQID", _prefix)
