@@ -172,7 +172,9 @@ exi:
 		Dim tagbuff As EA.ConnectorTag = eaConnector.TaggedValues.GetByName(tagName)
 		If tagbuff Is Nothing Then
 			If Not create Then Return False
+			' Written at once, so that a new tag with an empty value is kept too.
 			tagbuff = eaConnector.TaggedValues.AddNew(tagName, "")
+			tagbuff.Update()
 		End If
 		If tagbuff.Value = "<memo>" Then
 			If tagbuff.Notes = value Then

@@ -494,7 +494,7 @@ Friend Class DiagramLayout
             .ConnectorId = secondConnector.ConnectorId
             ' The second connector now runs from the new point (SOID) to the original end object
             ' (EOID) and takes the rest of the old path.
-            .Geometry = String.Format("{0}SX=0;SY=0;EX=0;EY=0;", newLink.BuildEdgeStyle(startX, startY, endX, endY))
+            .Geometry = String.Format("{0}SX=0;SY=0;EX=0;EY=0;", newLink.BuildEdgeStyle(pointX, pointY, endX, endY))
             .Style = String.Format("EOID={0};SOID={1};{2}", endDuid, pointDuid, AppState.StripIdentifiers(link.Style))
             .Path = remainingPath
             .Save()

@@ -49,10 +49,11 @@ Namespace DiagramTools
         End Sub
 
         Public Sub OpenEditDialog()
-            Dim dialog As ElementDialog = New ElementDialog()
-            dialog.SetElement(Me)
+            Using dialog As ElementDialog = New ElementDialog()
+                dialog.SetElement(Me)
 
-            dialog.ShowDialog(New ProcessWindow())
+                dialog.ShowDialog(New ProcessWindow())
+            End Using
 
             If AppState.IsRequirementOrDecisionPoint(element) Then
                 Dim traverser As ElementTraverser = New ElementTraverser()

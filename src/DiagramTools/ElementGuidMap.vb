@@ -23,18 +23,15 @@ Class ElementGuidMap
         'read the blocks
         Dim docX As New QueryResult("SELECT DISTINCT t_object.ea_guid, t_objectproperties.Value AS ID FROM t_object, t_objectproperties WHERE t_objectproperties.Property = 'ID' AND t_objectproperties.Object_ID = t_object.Object_ID")
 
-        ' If no block carries an ID property, the constructor returns before reading connectors,
-        ' so connector IDs are not mapped either.
-        If docX.IsEmpty() Then
-            Return
-        End If
-
         ' Key is the element GUID and value is the text of its 'ID' property. Since AddMapping
-        ' keeps the first value, a GUID with several 'ID' rows keeps the first row returned.
-        For Each XMLelem As XmlNode In docX
-            Dim guid As String = XMLelem("ea_guid").InnerText
-            AddMapping(guid, XMLelem("ID").InnerText)
-        Next
+        ' keeps the first value, a GUID with several 'ID' rows keeps the first row returned. With
+        ' no block carrying an ID property, the connectors are still read.
+        If Not docX.IsEmpty() Then
+            For Each XMLelem As XmlNode In docX
+                Dim guid As String = XMLelem("ea_guid").InnerText
+                AddMapping(guid, XMLelem("ID").InnerText)
+            Next
+        End If
 
         'read the connectors
         docX = New QueryResult("SELECT DISTINCT t_connector.ea_guid, t_connectortag.Value AS ID FROM t_connector, t_connectortag WHERE t_connectortag.Property = 'ID' AND t_connectortag.ElementID = t_connector.Connector_ID")

@@ -54,7 +54,9 @@ bad:
                 Return False
             End If
 
+            ' Written at once, so that a new tag with an empty value is kept too.
             tgv = DirectCast(elm.TaggedValues.AddNew(name, ""), EA.TaggedValue)
+            tgv.Update()
         End If
 
         'change the value of the tagged value

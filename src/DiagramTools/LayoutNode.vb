@@ -90,8 +90,8 @@ Friend Class LayoutNode
     ''' <param name="orgValue">OriginalString</param>
     ''' <returns>String mit veränderten Koordinaten</returns>
     Public Function ShiftCoordinates(ByVal orgValue As String) As String
-        ' Shifts every "x:y" part by the offsets and copies other parts unchanged. With OffsetX 3
-        ' and OffsetY -2, "10:20;A" becomes "13:18;A;". The result always ends with ";".
+        ' Shifts every "x:y" part by the offsets and copies other non-empty parts unchanged. With
+        ' OffsetX 3 and OffsetY -2, "10:20;A" becomes "13:18;A;". The result always ends with ";".
         If orgValue = "" Then
             Return ""
         End If
@@ -106,7 +106,7 @@ Friend Class LayoutNode
                 Dim linkeSeite As Integer = CType(teil.Split(CType(":", Char))(0), Integer)
                 Dim rechteSeite As Double = CType(teil.Split(CType(":", Char))(1), Double)
                 result = result & (String.Format("{0}:{1};", linkeSeite + _offsetX, rechteSeite + _offsetY))
-            Else
+            ElseIf teil <> "" Then
                 result = result & (String.Format("{0};", teil))
             End If
 

@@ -133,8 +133,9 @@ Public Class ReviewView
             If Not TargetDiagram.HasSelectedObjects() Then
                 Dialogs.ShowWarning(My.Resources.ErrorNotSelectInDiagram)
             Else
-                Dim dialog = New UpdateMultiPropertiesDialog()
-                dialog.ShowDialog(New ProcessWindow)
+                Using dialog = New UpdateMultiPropertiesDialog()
+                    dialog.ShowDialog(New ProcessWindow)
+                End Using
             End If
         End If
     End Sub
