@@ -119,7 +119,7 @@ Friend Class ASIL
     ''' <param name="secondASIL"></param>
     ''' <returns></returns>
     Public Shared Operator <(firstASIL As ASIL, secondASIL As ASIL) As Boolean
-        Return Not firstASIL > secondASIL
+        Return firstASIL.ToInteger < secondASIL.ToInteger
     End Operator
 
     Public Sub SetASILFrom(ByVal fromASIL As ASIL)
@@ -266,15 +266,15 @@ Friend Class ASIL
         Try
             Dim modified As Boolean = False
             If _asil1Tag Is Nothing Then Return False
-            ' Tags whose text already matches are not rewritten, so the result reports only real
-            ' changes.
-            If _asil1Tag.Value <> _asil1 Then
+            ' Tags whose text already matches, an empty tag counting as "undefined", are not
+            ' rewritten, so the result reports only real changes.
+            If EnsureASILText(_asil1Tag.Value) <> _asil1 Then
                 _asil1Tag.Value = EnsureASILText(_asil1)
                 _asil1Tag.Update
                 modified = True
             End If
             If _asil2Tag Is Nothing Then Return modified
-            If _asil2Tag.Value <> _asil2 Then
+            If EnsureASILText(_asil2Tag.Value) <> _asil2 Then
                 _asil2Tag.Value = EnsureASILText(_asil2)
                 _asil2Tag.Update
                 modified = True

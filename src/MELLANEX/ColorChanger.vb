@@ -187,12 +187,12 @@ Friend Class ColorChanger
     Public Sub ApplyFilterByTypeAndTerm(bSR As Boolean, bElement As Boolean, bReqGroup As Boolean, bNote As Boolean, bOther As Boolean, searchTerm As String)
 
         Dim dgm As Diagram = Diagram.CurrentDiagram()
-        SetDiagram(dgm)
 
-        If _diagram Is Nothing Then
+        If Not dgm.IsValid Then
             MyMsgBox.ShowError(My.Resources.MSG_OPEN_TARGETDIAGRAM)
             Exit Sub
         End If
+        SetDiagram(dgm)
 
         Dim Query As String
 

@@ -245,7 +245,8 @@ Friend Class DiagramLink
         For Each dgmObj As DiagramObject In dgm.DiagramObjects
             If dgmObj.ID = conn.ClientID Then
                 clientObj = New MyRectangle(dgmObj)
-            ElseIf dgmObj.ID = conn.SupplierID Then
+            End If
+            If dgmObj.ID = conn.SupplierID Then
                 supplierObj = New MyRectangle(dgmObj)
             End If
         Next

@@ -11,7 +11,7 @@ Class DiagramObject
     Private _sequence As Integer
     Private _diagramID As Integer
     Private _elementID As Integer
-    Private ReadOnly _instanceID As Integer
+    Private _instanceID As Integer
     Private _classifierID As Integer
     Private _style As String
     Private _modified As Boolean
@@ -206,6 +206,8 @@ Class DiagramObject
         End If
 
         SQLExecute.Run(sqlString)
+        ' The new row's ID is kept, so the next Update of this shape updates that row.
+        If _instanceID = 0 Then _instanceID = CInt(New SQLQuery("SELECT MAX(Instance_ID) AS Instance_ID FROM t_diagramobjects").GetValue("Row"))
         Return True
     End Function
 
@@ -223,7 +225,6 @@ Class DiagramObject
         If offset.OriginalX <> 0 Then
             ' Scales the distance from the origin, then shifts. For example, origin 100, Left 160,
             ' factor 0.5 and offset 20 give 150. The Double is rounded into the Integer field.
-            ' Writing fields directly does not set _modified.
             _left = offset.OriginalX + (_left - offset.OriginalX) * offset.FactorX + offset.OffsetX
             _top = offset.OriginalY + (_top - offset.OriginalY) * offset.FactorY + offset.OffsetY
         Else
@@ -244,6 +245,8 @@ Class DiagramObject
             _bottom = _top + (_bottom - ret.OriginalY) * offset.FactorY
         End If
 
+        ' A moved or resized shape is marked modified, so Update writes it.
+        If ret.OffsetX <> 0 Or ret.OffsetY <> 0 Or Width <> oldWidth Or Height <> oldHeight Then _modified = True
         ' Reports the ratio actually applied. For example, a width going from 200 to 100 gives
         ' 0.5.
         ret.FactorX = CDbl(Width / oldWidth)

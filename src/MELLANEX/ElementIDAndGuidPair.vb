@@ -26,18 +26,17 @@ Friend Class ElementIDAndGuidPair
                                       "WHERE t_objectproperties.Property = 'ID' " &
                                       "AND t_objectproperties.Object_ID = t_object.Object_ID")
         ' Elements are loaded before connectors and Add keeps the first value per GUID; if an
-        ' object has several distinct ID tag values, whichever row comes first is kept.
-        If myRequest.IsEmpty Then
-            'Requête vide
-            Exit Sub
+        ' object has several distinct ID tag values, whichever row comes first is kept. With no
+        ' element row, the connectors are still loaded.
+        If Not myRequest.IsEmpty Then
+            'Liste n'est pas vide
+            For Each myNode As Xml.XmlNode In myRequest
+                'Récupère les infos de l'élément
+                Dim myGUID As String = myNode.Item("ea_guid").InnerText
+                'Ajoute l'entrée dans le dictionaire
+                Add(myGUID, myNode.Item("ID").InnerText)
+            Next
         End If
-        'Liste n'est pas vide
-        For Each myNode As Xml.XmlNode In myRequest
-            'Récupère les infos de l'élément
-            Dim myGUID As String = myNode.Item("ea_guid").InnerText
-            'Ajoute l'entrée dans le dictionaire
-            Add(myGUID, myNode.Item("ID").InnerText)
-        Next
 
         'Récupère la liste des connecteurs
         myRequest = New SQLQuery("SELECT DISTINCT t_connector.ea_guid, t_connectortag.Value AS ID " &

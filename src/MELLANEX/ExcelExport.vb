@@ -297,7 +297,7 @@ Friend Class ExcelExport
                                 If isNotAllocated Then
                                     If (headerTags(j - 1) = My.Resources.HEADER_BELONGELEMENT Or
                                         headerTags(j - 1) = My.Resources.HEADER_BELONGELEMENTID) Then
-                                        PutText(String.Format("{0})", My.Resources.STRING_NOTALLOCATED), j)
+                                        PutText(String.Format("({0})", My.Resources.STRING_NOTALLOCATED), j)
                                         Continue For
                                     End If
                                 End If
@@ -1003,9 +1003,12 @@ Friend Class ExcelExport
 
     ''' <summary>
     ''' Follows Interaction connectors in one direction only, through non-requirement elements, and
-    ''' stops each path at the first requirement it reaches.
+    ''' stops each path at the first requirement it reaches. Each element is visited once, so a
+    ''' loop of connectors ends.
     ''' </summary>
-    Private Sub GetNextRequirementNames(elementID As Integer, direction As String, ByRef hash As HashSet(Of String))
+    Private Sub GetNextRequirementNames(elementID As Integer, direction As String, ByRef hash As HashSet(Of String), Optional visited As HashSet(Of Integer) = Nothing)
+        If visited Is Nothing Then visited = New HashSet(Of Integer)
+        If Not visited.Add(elementID) Then Exit Sub
         Dim elem As EA.Element = MyGetElementByID(elementID)
         If IsMELLANEXRequirement(elem) Then
             hash.Add(GetNameAndIdIfExists(elem))
@@ -1013,9 +1016,9 @@ Friend Class ExcelExport
             For Each c As EA.Connector In elem.Connectors
                 If c.Stereotype <> "Interaction" Then Continue For
                 If c.ClientID = elem.ElementID And direction = "previous" Then
-                    GetNextRequirementNames(c.SupplierID, direction, hash)
+                    GetNextRequirementNames(c.SupplierID, direction, hash, visited)
                 ElseIf c.SupplierID = elem.ElementID And direction = "forward" Then
-                    GetNextRequirementNames(c.ClientID, direction, hash)
+                    GetNextRequirementNames(c.ClientID, direction, hash, visited)
                 End If
             Next
         End If

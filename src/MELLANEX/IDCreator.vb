@@ -117,7 +117,8 @@ Friend Class IDCreator
     Private Function GetTargetIDFromIDString(ByVal text As String) As String
         'The ID of parent
         If _parentPrefix.Contains(_idPrefix) Then text = text.Replace(_parentPrefix, _idPrefix)
-        text = text.Substring(text.IndexOf(_idPrefix)).Replace(_idPrefix, "REQID")
+        ' The prefix is found in any letter case, as the LIKE in GetNextID matches it.
+        text = Replace(text.Substring(text.IndexOf(_idPrefix, StringComparison.OrdinalIgnoreCase)), _idPrefix, "REQID", Compare:=CompareMethod.Text)
 
         If Not text.Contains(g_option.AutoID_SeparatorOfParent) Then Return text.Replace("REQID", _idPrefix)
         Return Split(text, g_option.AutoID_SeparatorOfParent, -1)(0).Replace("REQID", _idPrefix)

@@ -47,8 +47,8 @@ Friend Class MyNFSR
 
     ''' <summary>
     ''' Looks for a "Leading" connector whose far end is a ProxyConnector that maps to a connector.
-    ''' Candidates whose line goes to an FFI are dropped and the scan goes on. A second candidate
-    ''' found while one is held clears both and ends the scan.
+    ''' Candidates whose line goes to an FFI are dropped and the scan goes on, also while one is
+    ''' held. Any other second candidate found while one is held clears both and ends the scan.
     ''' </summary>
     Public Sub SetPairingLine()
         For Each conn As EA.Connector In _eaElem.Connectors
@@ -75,6 +75,7 @@ Friend Class MyNFSR
 
             ' Two candidates are treated as no pairing at all.
             If _connPairing IsNot Nothing Then
+                If New Connector(primaryConnID).IsLineToFFI() Then Continue For
                 _connPairing = Nothing
                 _proxyConnectorElementID = 0
                 Exit For
@@ -247,8 +248,8 @@ Friend Class MyNFSR
                 pairName = MyGetElementByID(pairElement.ClassifierID).Name
             End If
             Dim pairAsil As ASIL = New ASIL(pairElement, Nothing)
-            ' Dictionary.Add throws if this element ID is already present, for example when a
-            ' member is linked by two Participation connectors.
+            ' A member linked by two Participation connectors is listed once.
+            If items.ContainsKey(pairElement.ElementID) Then Continue For
             items.Add(pairElement.ElementID, String.Format("  {0}: {1}", pairName, pairAsil))
         Next
 

@@ -228,6 +228,7 @@ Friend Class MyRequirement
         End If
 
         Me.AdviseChange()
+        Return True
     End Function
 
     ''' <summary>

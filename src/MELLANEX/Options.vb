@@ -64,9 +64,13 @@ Friend Class Options
 
     Private Sub LoadUserOptions()
         With My.Settings
-            ' Upgrade carries user settings over from a previous application version before they
-            ' are read.
-            .Upgrade()
+            ' User settings of a previous application version are carried over once, before
+            ' they are read.
+            If .UpgradeRequired Then
+                .Upgrade()
+                .UpgradeRequired = False
+                .Save()
+            End If
             AutoUpdateASIL = .CalcurateASIL
             CheckRule = .CheckRule
             ShowUserFriendlyName = .ShowDisplayName

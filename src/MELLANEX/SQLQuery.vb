@@ -72,6 +72,7 @@ Friend Class SQLQuery
         Dim path As String
 
         currentNode = _xmlNode
+        If currentNode Is Nothing Then Return ""
         For Each path In paths.Split(","c)
             currentNode = currentNode(path.Trim())
             If currentNode Is Nothing Then

@@ -312,6 +312,7 @@ Friend Class XMLExport
         ' ParentID 0 means the element has no owner.
         If elem.ParentID = 0 Then
             elemNode.AddUUIDAttribute("parent_uuid", "")
+            elemNode.AddExtensionsInfo(elem)
             Return elemNode
         End If
 

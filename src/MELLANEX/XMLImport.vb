@@ -39,6 +39,7 @@ Friend Class XMLImport
         Dim versionString As String = Me.GetAttribute(rootNode, "version")
         If versionString <> "1.0" Then
             ShowError(My.Resources.ERROR_INVALID_XML)
+            Return
         End If
         'ダイアグラムノード取得
         Dim diagramNodes As Xml.XmlNodeList = Me.GetDiagramNodeList
@@ -396,9 +397,8 @@ Friend Class XMLImport
     Private Sub SetEachTaggedValueFromPropertyNode(ByRef node As Xml.XmlNode, ByRef conn As Connector)
         For Each child As Xml.XmlNode In node.ChildNodes
             Dim name As String = Me.GetAttribute(child, "name")
-            ' Processing ends at a SyncUUID property, so it and any later property are not
-            ' written. SyncUUID is set from the relation's uuid instead.
-            If name = "SyncUUID" Then Exit Sub
+            ' A SyncUUID property is skipped; SyncUUID is set from the relation's uuid instead.
+            If name = "SyncUUID" Then Continue For
             Dim value As String = Me.GetAttribute(child, "value")
             conn.SetTaggedValue(name, value, True)
         Next
