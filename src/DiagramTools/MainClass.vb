@@ -25,11 +25,7 @@ Public Class MainClass
     Sub EA_OnPostInitialized(ByRef Repository As EA.Repository)
         ' Settings of a previous version are brought forward once, before the options object is
         ' created, so they are already in place; later starts keep the current ones.
-        If My.Settings.UpgradeRequired Then
-            My.Settings.Upgrade()
-            My.Settings.UpgradeRequired = False
-            My.Settings.Save()
-        End If
+        My.Settings.UpgradeOnce()
         AppState.Cache.LoadPositions()
         AppState.Project = New MellanexOptions
         CheckDatabaseConnection(Repository)

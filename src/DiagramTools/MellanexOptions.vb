@@ -93,11 +93,7 @@ Class MellanexOptions
 		With My.Settings
 			' Values saved under a previous application version are brought over once, before
 			' they are read.
-			If .UpgradeRequired Then
-				.Upgrade()
-				.UpgradeRequired = False
-				.Save()
-			End If
+			.UpgradeOnce()
 
 			CalculateAsil = .CalcurateASIL
 			CheckRule = .CheckRule

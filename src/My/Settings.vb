@@ -10,6 +10,17 @@ Namespace My
             Next
         End Sub
 
+        ''' <summary>
+        ''' Brings the values saved under a previous application version forward once, at the first
+        ''' start of a version; later calls keep the current values.
+        ''' </summary>
+        Public Sub UpgradeOnce()
+            If Not UpgradeRequired Then Return
+            Upgrade()
+            UpgradeRequired = False
+            Save()
+        End Sub
+
     End Class
 
 End Namespace
