@@ -69,8 +69,10 @@ Public Class GroupJobsTests
                  Dim a = host.AddElement("Requirement", "FSR", "Brake on request", 10, 200)
                  Dim b = host.AddElement("Requirement", "FSR", "Brake by backup", 300, 200)
                  Dim constraint = host.AddElement("Requirement", "NFSR", "Independent channels", 150, 300)
+                 Dim point = host.AddElement("Decision", "DecisionPoint", "Select channel", 10, 300) ' a kind with no ASIL2 tag
                  host.AddConnector("Association", "Participation", first.ElementID, a.ElementID)
                  host.AddConnector("Association", "Participation", first.ElementID, a.ElementID) ' drawn twice
+                 host.AddConnector("Association", "Participation", first.ElementID, point.ElementID)
                  host.AddConnector("Association", "Participation", second.ElementID, b.ElementID)
                  host.AddConnector("Association", "GroupPair", first.ElementID, second.ElementID)
                  Dim proxy = CType(host.Repository.GetPackageByID(first.PackageID).Elements.AddNew("", "ProxyConnector"), EA.Element)
@@ -86,9 +88,9 @@ Public Class GroupJobsTests
                  host.DoubleClickElement(constraint.ElementID)
                  Answer("ComboBoxRule", "ASIL D -> ASIL C & ASIL A")
                  Assert.True(host.DoubleClickConnector(leading.ConnectorID))
-                 Dim ratings = {constraint, a, b}.Select(Function(e) Tag(host, e.ElementID, "ASIL") & "/" & Tag(host, e.ElementID, "ASIL2")).ToList()
+                 Dim ratings = {constraint, a, b, point}.Select(Function(e) Tag(host, e.ElementID, "ASIL") & "/" & Tag(host, e.ElementID, "ASIL2")).ToList()
                  host.Close()
-                 Assert.Equal({"ASIL D/undefined", "ASIL C/ASIL D", "ASIL A/ASIL D"}, ratings)
+                 Assert.Equal({"ASIL D/undefined", "ASIL C/ASIL D", "ASIL A/ASIL D", "ASIL C/ASIL D"}, ratings)
              End Sub)
     End Sub
 

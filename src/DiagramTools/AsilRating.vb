@@ -7,7 +7,8 @@ Friend Class AsilRating
 
 #Region "members"
     ReadOnly mv_oASILTag As TaggedValue
-    ReadOnly mv_oASILTag2 As TaggedValue
+    Dim mv_oASILTag2 As TaggedValue
+    ReadOnly mv_oElement As Element
     Dim mv_sASIL As String = "undefined"
     Dim mv_sASIL2 As String = "undefined"
 
@@ -49,8 +50,10 @@ Friend Class AsilRating
             If mv_oASILTag Is Nothing Then mv_oASILTag = ac_element.TaggedValues.AddNew("ASIL", "")
         Else
             mv_oASILTag = ac_element.TaggedValues.GetByName("ASIL")
-            ' "ASIL2" is not created when missing. SaveTaggedValues then writes only "ASIL".
+            ' A missing "ASIL2" is created by SaveTaggedValues, once a source has moved the level
+            ' into the second slot.
             mv_oASILTag2 = ac_element.TaggedValues.GetByName("ASIL2")
+            mv_oElement = ac_element
 
             If mv_oASILTag Is Nothing Then mv_oASILTag = ac_element.TaggedValues.AddNew("ASIL", "")
         End If
@@ -281,6 +284,12 @@ Friend Class AsilRating
             End If
 
 
+            If mv_oASILTag2 Is Nothing And Not mv_oElement Is Nothing And fb_valid(mv_sASIL2) Then
+                ' Another rating of the element may have created the tag since this one was read.
+                mv_oElement.TaggedValues.Refresh()
+                mv_oASILTag2 = mv_oElement.TaggedValues.GetByName("ASIL2")
+                If mv_oASILTag2 Is Nothing Then mv_oASILTag2 = mv_oElement.TaggedValues.AddNew("ASIL2", "")
+            End If
             If mv_oASILTag2 Is Nothing Then Return lb_Changed
 
             If Not mv_oASILTag2.Value = mv_sASIL2 Then

@@ -29,6 +29,8 @@ Friend Class SimpleDialog
             Return
         End If
 
+        ' Set here as well, since the divided-point button reaches this path without a click on OK.
+        DialogResult = DialogResult.OK
         Me.Close()
     End Sub
 
