@@ -7,7 +7,7 @@ Friend Class AsilRating
 
 #Region "members"
     ReadOnly mv_oASILTag As TaggedValue
-    Dim mv_oASILTag2 As TaggedValue
+    ReadOnly mv_oASILTag2 As TaggedValue
     ReadOnly mv_oElement As Element
     Dim mv_sASIL As String = "undefined"
     Dim mv_sASIL2 As String = "undefined"
@@ -287,8 +287,7 @@ Friend Class AsilRating
             If mv_oASILTag2 Is Nothing And Not mv_oElement Is Nothing And fb_valid(mv_sASIL2) Then
                 ' Another rating of the element may have created the tag since this one was read.
                 mv_oElement.TaggedValues.Refresh()
-                mv_oASILTag2 = mv_oElement.TaggedValues.GetByName("ASIL2")
-                If mv_oASILTag2 Is Nothing Then mv_oASILTag2 = mv_oElement.TaggedValues.AddNew("ASIL2", "")
+                Return ElementTagHelper.SetTaggedValue(mv_oElement, "ASIL2", mv_sASIL2, True) Or lb_Changed
             End If
             If mv_oASILTag2 Is Nothing Then Return lb_Changed
 
