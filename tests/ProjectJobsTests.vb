@@ -110,6 +110,29 @@ Public Class ProjectJobsTests
              End Sub)
     End Sub
     <Fact>
+    Public Sub ElementKeepsADecomposedAsilOverRepeatedCalculations()
+        OnUi(Sub()
+                 Dim host = OpenNewModel(drawing:=True)
+                 Dim package = host.AddPackage("Safety", 0).PackageID
+                 host.AddDiagram("MELLANEX", "Types", package)
+                 Dim requirement = host.AddElement("Requirement", "FSR", "Brake on request", 10, 10)
+                 Answer("ASIL", "ASIL D", "ASIL after decomposition", "ASIL B")
+                 host.DoubleClickElement(requirement.ElementID)
+                 Dim diagram = host.AddDiagram("SRAD", "Reqs", package)
+                 Dim ecu = host.AddElement("Class", "", "ECU", 10, 10)
+                 host.Drop(requirement.ElementID, 20, 40, ecu.ElementID)
+                 host.ModifyDiagram(diagram.DiagramID) ' the drop's own change, which the add-in passes over
+                 Dim ratings As New List(Of String)
+                 For Each pass As Integer In {1, 2}
+                     Threading.Thread.Sleep(1100)
+                     host.ModifyDiagram(diagram.DiagramID)
+                     ratings.Add(Tag(host, ecu.ElementID, "ASIL") & "/" & Tag(host, ecu.ElementID, "ASIL2"))
+                 Next
+                 host.Close()
+                 Assert.Equal({"ASIL B/ASIL D", "ASIL B/ASIL D"}, ratings)
+             End Sub)
+    End Sub
+    <Fact>
     Public Sub DefaultSettingsSurviveTheirFirstSave()
         Dim model As String = Nothing
         OnUi(Sub()

@@ -403,8 +403,8 @@ Class ElementTraverser
 
         ' GET the higher ASIL of its subelements
         Dim tempNSprop As New AsilRating(currentElement, Nothing)
-        ' Starting from undefined lets any child with a level replace it.
-        tempNSprop.Level = "undefined"
+        ' Starting from undefined in both slots lets any child with a level replace it.
+        tempNSprop.CopyFrom(New AsilRating())
 
         For Each _child As Element In currentElement.Elements
             ' skip the child the call comes from
