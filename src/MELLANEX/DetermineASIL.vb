@@ -22,7 +22,7 @@ Class DetermineASIL
         _updatedElementIDList = New IDList
         For Each item As Xml.XmlNode In ds
             Dim elem = MyGetElementByID(CInt(item.Item("Object_ID").InnerText))
-            If CType(elem, EA.IDualElement).Locked Then
+            If elem.Locked Then
                 Continue For
             End If
             UpdateASIL(elem, New ASIL, 0, True)
@@ -42,7 +42,7 @@ Class DetermineASIL
     ''' <remarks> </remarks>
     Private Sub UpdateASIL(ByRef elem As EA.Element, childASIL As ASIL, childElementID As Integer, updateChildren As Boolean)
         ' Besides repeats, this also stops the walk from looping when parent links form a cycle.
-        If _updatedElementIDList.Contains(CType(elem, EA.IDualElement).ElementID) Then
+        If _updatedElementIDList.Contains(elem.ElementID) Then
             ' Element wurde bereits aktualisert
             Exit Sub
         End If
@@ -50,7 +50,7 @@ Class DetermineASIL
         Dim calculateASIL As ASIL = GetBestASIL(elem, childElementID, updateChildren)
         ' For an MELLANEX element with no children, the passed child ASIL is taken even when it is
         ' lower.
-        If childASIL > calculateASIL Or (IsMELLANEXElement(elem) And CType(elem, EA.IDualElement).Elements.Count = 0) Then
+        If childASIL > calculateASIL Or (IsMELLANEXElement(elem) And elem.Elements.Count = 0) Then
             calculateASIL = childASIL
         End If
 
@@ -63,16 +63,16 @@ Class DetermineASIL
 
         If (IsMELLANEXElement(elem)) Then
             If updateASILElement.Update Then    ' if Attribute have changed
-                AdviseElementChange(CType(elem, EA.IDualElement).ElementID)
+                AdviseElementChange(elem.ElementID)
             End If
         End If
 
         ' Parent-Element aktualisieren
-        If CType(elem, EA.IDualElement).ParentID <> 0 And Not updateChildren Then
-            Dim parent = MyGetElementByID(CType(elem, EA.IDualElement).ParentID)
-            UpdateASIL(parent, updateASILElement, CType(elem, EA.IDualElement).ElementID, False)
+        If elem.ParentID <> 0 And Not updateChildren Then
+            Dim parent = MyGetElementByID(elem.ParentID)
+            UpdateASIL(parent, updateASILElement, elem.ElementID, False)
         End If
-        _updatedElementIDList.Add(CType(elem, EA.IDualElement).ElementID)
+        _updatedElementIDList.Add(elem.ElementID)
     End Sub
 
     ''' <summary>
@@ -87,8 +87,8 @@ Class DetermineASIL
         If IsASILObject(elem) Then Return ReturnMyASIL(elem)
         Dim bestASIL = New ASIL(elem)
         bestASIL.OriginalASIL = "undefined"
-        For Each child As EA.Element In CType(elem, EA.IDualElement).Elements
-            If CType(child, EA.IDualElement).ElementID = ignoreElementID Then Continue For ' Ignoriere das Element welches beim Rekrusiven aufruf übergeben wurde
+        For Each child As EA.Element In elem.Elements
+            If child.ElementID = ignoreElementID Then Continue For ' Ignoriere das Element welches beim Rekrusiven aufruf übergeben wurde
             ' This tests elem, not child, so an isolated element skips every child.
             If TaggedValues.GetTaggedValue(elem, "isolated") = "true" Then Continue For
             ' Below a non-MELLANEX element, only ASIL-object children count.
@@ -107,9 +107,9 @@ Class DetermineASIL
             Return bestASIL
         End If
         If bestASIL.Update Then
-            AdviseElementChange(CType(elem, EA.IDualElement).ElementID)
+            AdviseElementChange(elem.ElementID)
         End If
-        _updatedElementIDList.Add(CType(elem, EA.IDualElement).ElementID)
+        _updatedElementIDList.Add(elem.ElementID)
         Return bestASIL
     End Function
 
