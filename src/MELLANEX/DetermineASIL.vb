@@ -93,9 +93,9 @@ Class DetermineASIL
             If TaggedValues.GetTaggedValue(elem, "isolated") = "true" Then Continue For
             ' Below a non-MELLANEX element, only ASIL-object children count.
             If Not IsASILObject(child) AndAlso Not IsMELLANEXElement(elem) Then Continue For
-            Dim tmpASIL = GetBestASIL(child, 0, updateChildren)
-            If tmpASIL > bestASIL Then
-                bestASIL.SetASILFrom(tmpASIL)
+            Dim childBestASIL = GetBestASIL(child, 0, updateChildren)
+            If childBestASIL > bestASIL Then
+                bestASIL.SetASILFrom(childBestASIL)
             End If
         Next
         ' With updateChildren set, each non-ASIL-object descendant stores its children's maximum
