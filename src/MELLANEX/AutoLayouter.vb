@@ -271,8 +271,8 @@ Friend Class AutoLayouter
             Dim targetWidth As Integer = dgmObj.Width
             Dim targetHeight As Integer = dgmObj.Height
             ' level is a horizontal offset in diagram units, not a depth. Each child goes
-            ' levelHeight further right: 250, or 120 below a small shape.
-            Dim levelHeight As Integer = 250
+            ' levelIndent further right: 250, or 120 below a small shape.
+            Dim levelIndent As Integer = 250
             Dim lvl As Integer = level
             Dim marginLeft As Integer = 20
 
@@ -283,10 +283,10 @@ Friend Class AutoLayouter
                 ' margin, and a shape only ever moves right. Example: level 2 from lvl 0 gives
                 ' Left 520, and its children are offset from 750.
                 If diagram.ParentID = 0 And _levelInfoByType.ContainsKey(el("Stereotype").InnerText) Then
-                    Dim tmpLvl As Integer = _levelInfoByType(el("Stereotype").InnerText) * levelHeight
-                    If tmpLvl + marginLeft > .Left Then
-                        .Left = tmpLvl + marginLeft
-                        lvl = tmpLvl
+                    Dim typeIndent As Integer = _levelInfoByType(el("Stereotype").InnerText) * levelIndent
+                    If typeIndent + marginLeft > .Left Then
+                        .Left = typeIndent + marginLeft
+                        lvl = typeIndent
                     End If
                 End If
                 .Top = _yPos
@@ -295,7 +295,7 @@ Friend Class AutoLayouter
                     ' ダイアモンドのような場合は位置調整
                     .Top -= 15
                     .Left -= 40
-                    levelHeight = 120
+                    levelIndent = 120
                 End If
                 .Right = .Left + targetWidth
                 .Bottom = .Top - targetHeight
@@ -308,7 +308,7 @@ Friend Class AutoLayouter
                 _pathInfo.Add(el("Connector_ID").InnerText, dgmObj.CreatePathInfo(parent))
             End If
 
-            Dim childNum As Integer = LayoutRequirements(diagram, dgmObj, lvl + levelHeight)
+            Dim childNum As Integer = LayoutRequirements(diagram, dgmObj, lvl + levelIndent)
             ' Only leaves move _yPos down, so a parent shares its row with its first child.
             ' Example: a 30-high leaf at -35 moves the next row to -75.
             If childNum = 0 Then
