@@ -180,7 +180,7 @@ Friend Class Diagram
 
         '既存情報更新
         Dim result As String = ""
-        Dim isFindOnOff As Boolean = False
+        Dim hasDifferentValue As Boolean = False
         ' StyleEx is a ";"-separated list. Entries without "OPTIONS_" are copied unchanged and
         ' empty entries are dropped. An OPTIONS_ entry is written back only when its DUID matches
         ' a queried object, so entries for other DUIDs are removed from the diagram style.
@@ -212,25 +212,25 @@ Friend Class Diagram
                         'DUIDマッチなのでタグが相違があるか見る
                         Dim currentOptions = diagramStyle.Substring(diagramStyle.IndexOf("=") + 1)
                         Dim newOptions = ""
-                        Dim ignoredTagAppeared As Boolean = False
+                        Dim tagAppeared As Boolean = False
                         result = $"{result}OPTIONS_{DUID}="
                         For Each currentOption In currentOptions.Split(":"c)
                             If currentOption = "" Then
                                 'do nothing
                             ElseIf currentOption.StartsWith($"{tag}=") Then
-                                ignoredTagAppeared = True
+                                tagAppeared = True
                                 result = $"{result}#NEWVALUE#"
                                 Dim value As String = currentOption.Split("="c)(1)
                                 If Not value = onoffStr Then
                                     '現在の値と異なっているならフラグ
-                                    isFindOnOff = True
+                                    hasDifferentValue = True
                                 End If
                             Else
                                 result = $"{result}{currentOption}:"
                             End If
                         Next
                         '元々のValueに設定されていない場合も追記をいれる
-                        If Not ignoredTagAppeared Then
+                        If Not tagAppeared Then
                             result = $"{result}#NEWVALUE#"
                         End If
                         result = $"{result};"
@@ -262,8 +262,8 @@ Friend Class Diagram
         ' If any matched object already held a value for the tag different from the requested one,
         ' every placeholder is removed, so the tag disappears from all entries. Otherwise each
         ' placeholder becomes the opposite of onoffStr. Example: "OPTIONS_x=T=1:A=0:;" with tag T
-        ' and onoff True keeps isFindOnOff False and becomes "OPTIONS_x=T=0:A=0:;".
-        If isFindOnOff Then
+        ' and onoff True keeps hasDifferentValue False and becomes "OPTIONS_x=T=0:A=0:;".
+        If hasDifferentValue Then
             result = result.Replace("#NEWVALUE#", "")
         Else
             If onoff Then
@@ -524,9 +524,9 @@ Friend Class Diagram
         End If
         Cursor.Current = Cursors.WaitCursor
 
-        Dim dst As New Diagram(reqDiagramId)
+        Dim src As New Diagram(reqDiagramId)
         Dim idConverter As New IDConverter
-        CopyDiagramObjectsAndLinks(dst, idConverter, list, targetIsElements, isCopyInstances, Nothing, commentLevel)
+        CopyDiagramObjectsAndLinks(src, idConverter, list, targetIsElements, isCopyInstances, Nothing, commentLevel)
         Return True
     End Function
 
