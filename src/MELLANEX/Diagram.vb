@@ -163,7 +163,7 @@ Friend Class Diagram
         Reload()
     End Sub
 
-    Public Sub SwitchShowInfomation(tag As String, onoff As Boolean)
+    Public Sub SwitchShowInformation(tag As String, onoff As Boolean)
         Dim onoffStr As String
         If (onoff = True) Then
             onoffStr = "1"

@@ -101,9 +101,9 @@ Friend Class ExcelExport
 
         ' This runs before any query, so the rows below read the model after the parent update.
         If Not g_option.UseInstance Then
-            Dim modelAjuster As New ModelAdjuster
+            Dim adjuster As New ModelAdjuster
             Dim targetDiagram As New Diagram(searchTerm)
-            modelAjuster.UpdateRequirementParent(targetDiagram)
+            adjuster.UpdateRequirementParent(targetDiagram)
         End If
 
         PutHeader(My.Resources.TYPE_REQUIREMENT)

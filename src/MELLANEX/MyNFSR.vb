@@ -57,8 +57,8 @@ Friend Class MyNFSR
                 Continue For
             End If
             ' This element may sit at either end of the connector, so take the opposite end.
-            Dim paringElementID = If(conn.ClientID = _eaElem.ElementID, conn.SupplierID, conn.ClientID)
-            Dim pairElement As EA.Element = MyGetElementByID(paringElementID)
+            Dim pairingElementID = If(conn.ClientID = _eaElem.ElementID, conn.SupplierID, conn.ClientID)
+            Dim pairElement As EA.Element = MyGetElementByID(pairingElementID)
             If pairElement Is Nothing Then
                 Continue For
             End If

@@ -78,11 +78,11 @@ Friend Class MyRectangle
     ''' cases fall back to a bounding-box test.
     ''' </summary>
     Private Function IsCrossing(startPoint As System.Drawing.Point, endPoint As System.Drawing.Point, borderLineStartPoint As System.Drawing.Point, borderLineEndPoint As System.Drawing.Point) As Boolean
-        Dim v As Integer = GetVectorOriantation(startPoint, endPoint, borderLineStartPoint)
-        Dim u As Integer = GetVectorOriantation(startPoint, endPoint, borderLineEndPoint)
+        Dim v As Integer = GetVectorOrientation(startPoint, endPoint, borderLineStartPoint)
+        Dim u As Integer = GetVectorOrientation(startPoint, endPoint, borderLineEndPoint)
 
-        Dim s As Integer = GetVectorOriantation(borderLineStartPoint, borderLineEndPoint, startPoint)
-        Dim t As Integer = GetVectorOriantation(borderLineStartPoint, borderLineEndPoint, endPoint)
+        Dim s As Integer = GetVectorOrientation(borderLineStartPoint, borderLineEndPoint, startPoint)
+        Dim t As Integer = GetVectorOrientation(borderLineStartPoint, borderLineEndPoint, endPoint)
 
         If (v <> u And s <> t) Then
             Return True
@@ -132,15 +132,15 @@ Friend Class MyRectangle
     End Function
 
 
-    Private Function GetVectorOriantation(pointA As System.Drawing.Point, pointB As System.Drawing.Point, pointC As System.Drawing.Point) As Integer
+    Private Function GetVectorOrientation(pointA As System.Drawing.Point, pointB As System.Drawing.Point, pointC As System.Drawing.Point) As Integer
         ' The sign of the cross product: 0 is collinear, and 1 and 2 are the two turn directions.
-        Dim vectorOriantation As Integer = (pointB.Y - pointA.Y) * (pointC.X - pointB.X) - (pointB.X - pointA.X) * (pointC.Y - pointB.Y)
+        Dim vectorOrientation As Integer = (pointB.Y - pointA.Y) * (pointC.X - pointB.X) - (pointB.X - pointA.X) * (pointC.Y - pointB.Y)
 
-        If (vectorOriantation = 0) Then
+        If (vectorOrientation = 0) Then
             Return 0
         End If
 
-        If (vectorOriantation > 0) Then
+        If (vectorOrientation > 0) Then
             Return 1
         End If
 

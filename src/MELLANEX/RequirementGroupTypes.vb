@@ -1,13 +1,13 @@
 Namespace MELLANEX
 ''' <summary>
-''' Serialized form is "name=colour=ID#" per group. ToString and UpdateDefition must keep the same
+''' Serialized form is "name=colour=ID#" per group. ToString and UpdateDefinition must keep the same
 ''' layout.
 ''' </summary>
 Friend Class RequirementGroupTypes
     Sub New(ByVal definitionText As String)
         ' Blank or whitespace-only text falls back to the built-in default groups.
         If definitionText.Trim = "" Then definitionText = My.Resources.STRING_DEFAULT_REQGROUP
-        UpdateDefition(definitionText)
+        UpdateDefinition(definitionText)
     End Sub
 
     Public Overrides Function ToString() As String
@@ -19,7 +19,7 @@ Friend Class RequirementGroupTypes
         Return res
     End Function
 
-    Public Sub UpdateDefition(ByVal definitionText As String)
+    Public Sub UpdateDefinition(ByVal definitionText As String)
         _groups.Clear()
         Dim definitions As String() = definitionText.Split("#"c)
         For Each defstr In definitions

@@ -567,14 +567,14 @@ Friend Class XMLImport
         CreateOrUpdateConnector(sourceElement, relationNode, attributeName2, stereotype)
 
     End Sub
-    Private Sub CreateOrUpdateConnector(ByVal sourceElement As EA.Element, ByVal relationNode As Xml.XmlNode, targetSideAttibuteNameOrUuid As String, connectorStereotype As String)
+    Private Sub CreateOrUpdateConnector(ByVal sourceElement As EA.Element, ByVal relationNode As Xml.XmlNode, targetSideAttributeNameOrUuid As String, connectorStereotype As String)
         Dim targetUuid As String
         ' A braced GUID is 38 characters (36 plus braces), and no attribute name is that long, so
         ' length tells the two apart.
-        If targetSideAttibuteNameOrUuid.Length = 38 Then 'if uuid, length is 38.
-            targetUuid = targetSideAttibuteNameOrUuid
+        If targetSideAttributeNameOrUuid.Length = 38 Then 'if uuid, length is 38.
+            targetUuid = targetSideAttributeNameOrUuid
         Else
-            targetUuid = Me.GetAttribute(relationNode, targetSideAttibuteNameOrUuid)
+            targetUuid = Me.GetAttribute(relationNode, targetSideAttributeNameOrUuid)
         End If
         Dim targetID As Integer = _elementUuidList.GetElementIDFromUUID(targetUuid)
         If targetID = -1 Then Exit Sub
@@ -660,7 +660,7 @@ Friend Class XMLImport
     ''' DividedPoint and its ID is returned as the new client. Otherwise the source's own ID is
     ''' returned.
     ''' </summary>
-    Public Function ConfirmDividedPoint(targetConnector As Connector, sourceElement As EA.Element, targetElemntID As Integer, pointsNode As Xml.XmlNode) As Integer
+    Public Function ConfirmDividedPoint(targetConnector As Connector, sourceElement As EA.Element, targetElementID As Integer, pointsNode As Xml.XmlNode) As Integer
         Dim targetInteraction As Connector = Nothing
         For Each con As EA.Connector In sourceElement.Connectors
             If con.ConnectorID = targetConnector.ID Then Continue For
