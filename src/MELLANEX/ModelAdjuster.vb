@@ -190,8 +190,8 @@ Class ModelAdjuster
 
         '   Synchronize instance tagged values
         parent.TaggedValues.Refresh()
-        Dim pasil As ASIL = New ASIL(parent, Nothing)
-        Call SynchronizeInstanceTaggedValues(parent, strID, pasil, GetTaggedValue(parent, "isolated", ""))
+        Dim parentASIL As ASIL = New ASIL(parent, Nothing)
+        Call SynchronizeInstanceTaggedValues(parent, strID, parentASIL, GetTaggedValue(parent, "isolated", ""))
     End Sub
 
     ''' <summary>
@@ -399,8 +399,8 @@ Class ModelAdjuster
                                         ByVal outgoingConn As Connector)
         dgm.Save()
 
-        Dim diagrammidx As Integer = 0
-        Dim diagrammidy As Integer = 0
+        Dim midX As Integer = 0
+        Dim midY As Integer = 0
         Dim existingLink As DiagramLink = Nothing
         Dim preDUID As String = ""
         Dim outDUID As String = ""
@@ -435,11 +435,11 @@ Class ModelAdjuster
                     If i < CInt(pathArray.Length / 2) - 1 Then
                         existingLink.Path += String.Format("{0};", pathArray(i))
                     ElseIf i = CInt(pathArray.Length / 2) - 1 Then
-                        ' An empty middle item leaves diagrammidx at 0, so the fallback below
+                        ' An empty middle item leaves midX at 0, so the fallback below
                         ' applies.
                         If pathArray(i) = "" Then Continue For
-                        diagrammidx = pathArray(i).Split(":"c)(0)
-                        diagrammidy = pathArray(i).Split(":"c)(1)
+                        midX = pathArray(i).Split(":"c)(0)
+                        midY = pathArray(i).Split(":"c)(1)
                     Else
                         midPath += String.Format("{0};", pathArray(i))
                     End If
@@ -451,9 +451,9 @@ Class ModelAdjuster
         If existingLink Is Nothing Then Exit Sub
         ' A middle x of 0 counts as no bend point, so the centre falls back to halfway between the
         ' two end objects; centres at x 100 and 300 give x 200.
-        If diagrammidx = 0 Then
-            diagrammidx = (preLeft + outLeft) / 2
-            diagrammidy = (preTop + outTop) / 2
+        If midX = 0 Then
+            midX = (preLeft + outLeft) / 2
+            midY = (preTop + outTop) / 2
         End If
 
         '   Add to diagram object
@@ -462,20 +462,20 @@ Class ModelAdjuster
             .ID = dividedElementID
             ' Builds a 15 by 15 box around the centre; a centre of 150,-100 gives Left 143, Right
             ' 158, Top -93, Bottom -108.
-            .Left = diagrammidx - 7
-            .Right = diagrammidx + 8
-            .Top = diagrammidy + 7
-            .Bottom = diagrammidy - 8
+            .Left = midX - 7
+            .Right = midX + 8
+            .Top = midY + 7
+            .Bottom = midY - 8
             .Sequence = 1
             .Update()
         End With
         Dim divDUID As String = GetDUID(dividedDgmObj.Style)
 
         '   Add to diagram link
-        Dim tempLink As DiagramLink = dgm.CreateNewDiagramLink()
-        With tempLink
+        Dim newLink As DiagramLink = dgm.CreateNewDiagramLink()
+        With newLink
             .ConnectorID = outgoingConn.ID
-            .Geometry = String.Format("{0}SX=0;SY=0;EX=0;EY=0;", tempLink.GetEdgeString(preLeft, preTop, outLeft, outTop))
+            .Geometry = String.Format("{0}SX=0;SY=0;EX=0;EY=0;", newLink.GetEdgeString(preLeft, preTop, outLeft, outTop))
             ' The new link runs from the divided point (SOID) to the supplier (EOID) and takes the
             ' rest of the old link's style.
             .Style = String.Format("EOID={0};SOID={1};{2}", outDUID, divDUID, RemoveDOIDfromStyle(existingLink.Style))
@@ -515,8 +515,7 @@ Class ModelAdjuster
     ''' </summary>
     Public Function ReplaceNFSRToInstance(ByRef elem As EA.Element, ByRef dgm As Diagram) As Boolean
         Dim p As Package = New Package(elem.PackageID)
-        Dim noname As String = elem.Name
-        Dim instanceElem As EA.Element = p.CreateElement(noname, "MELLANEX::NFSR")
+        Dim instanceElem As EA.Element = p.CreateElement(elem.Name, "MELLANEX::NFSR")
         instanceElem.Update()
 
         Dim classifierId As Integer
@@ -533,11 +532,11 @@ Class ModelAdjuster
             Exit For
         Next
 
-        Dim newDiagramID As Integer = FindRelatedDiagramAndAddNewDiagramObject(classifierId, instanceElem.ElementID)
-        If newDiagramID <> 0 Then
+        Dim relatedPackageID As Integer = FindRelatedDiagramAndAddNewDiagramObject(classifierId, instanceElem.ElementID)
+        If relatedPackageID <> 0 Then
             ' The returned value is a diagram's PackageID, so the new classifier moves into the
             ' package of the last related diagram.
-            instanceElem.PackageID = newDiagramID
+            instanceElem.PackageID = relatedPackageID
             instanceElem.Update()
         End If
 
@@ -565,10 +564,10 @@ Class ModelAdjuster
         ' last diagram visited.
         If q.IsEmpty() Then Return 0
 
-        Dim relatedDiagramID As Integer = 0
+        Dim relatedPackageID As Integer = 0
         For Each node As XmlNode In q
             Dim dgm As Diagram = New Diagram(node.InnerText)
-            relatedDiagramID = dgm.PackageID
+            relatedPackageID = dgm.PackageID
             Dim dgmobj As DiagramObject = dgm.CreateNewDiagramObject()
             dgmobj.ID = elementIDtoAdd
             dgmobj.Right = 150
@@ -576,7 +575,7 @@ Class ModelAdjuster
             dgmobj.Sequence = 1
             dgmobj.Update()
         Next
-        Return relatedDiagramID
+        Return relatedPackageID
     End Function
 End Class
 End Namespace
