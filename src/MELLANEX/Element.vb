@@ -57,13 +57,13 @@ Friend Class Element
     'Open a dialog about the element
     Public Sub ShowPropertyDialog()
         'Start an element dialog
-        Dim elemDialog1 As ElementDialog = New ElementDialog
+        Dim elemDialog As ElementDialog = New ElementDialog
 
         'In that dialog, set information about the element, which should be edited
-        elemDialog1.SetTargetElement(Me)
+        elemDialog.SetTargetElement(Me)
 
         'Show the dialog
-        elemDialog1.ShowDialog(New ParentWindow())
+        elemDialog.ShowDialog(New ParentWindow())
 
         'If the element is an ASIL object, the ASIL is determined again considering new connection.
         If Common.IsASILObject(_eaElem) Then
@@ -112,25 +112,25 @@ Friend Class Element
             Exit Sub
         End If
         'Update the infromation of object properties
-        Dim queryA As String = String.Format("'{0}'", ID.Replace("'", "''"))
+        Dim idValue As String = String.Format("'{0}'", ID.Replace("'", "''"))
         ' An empty ID is stored as SQL NULL rather than as an empty string. Single quotes are
         ' doubled, so a'b is written as 'a''b'.
         If ID.Length = 0 Then
-            queryA = "NULL"
+            idValue = "NULL"
         End If
         ' These statements change the tables directly rather than through the automation objects,
         ' so each instance is then passed to AdviseElementChange below.
-        SQLExecute.Run(String.Format("UPDATE t_objectproperties SET Value = {0} WHERE Property = 'ID' AND Object_ID IN (SELECT Object_ID FROM t_object WHERE Classifier = {1})", queryA, _eaDefinition.ElementID))
+        SQLExecute.Run(String.Format("UPDATE t_objectproperties SET Value = {0} WHERE Property = 'ID' AND Object_ID IN (SELECT Object_ID FROM t_object WHERE Classifier = {1})", idValue, _eaDefinition.ElementID))
         'Update the information of object itself
         SQLExecute.Run(String.Format("UPDATE t_object SET Name = '{0}', Alias = '{1}' WHERE Object_Type = 'Object' AND Classifier = {2}", _eaDefinition.Name.Replace("'", "''"), _eaDefinition.Alias.Replace("'", "''"), _eaDefinition.ElementID))
 
         'Notify the change to each instance
-        Dim sqlA = String.Format("SELECT Object_ID FROM t_object WHERE Object_Type = 'Object' AND Classifier = {0}", _eaDefinition.ElementID)
-        Dim sqlAQuery As New SQLQuery(sqlA)
-        If sqlAQuery.IsEmpty() Then
+        Dim instanceSql = String.Format("SELECT Object_ID FROM t_object WHERE Object_Type = 'Object' AND Classifier = {0}", _eaDefinition.ElementID)
+        Dim instanceQuery As New SQLQuery(instanceSql)
+        If instanceQuery.IsEmpty() Then
             Exit Sub
         End If
-        For Each eaNode As Xml.XmlNode In sqlAQuery
+        For Each eaNode As Xml.XmlNode In instanceQuery
             Common.AdviseElementChange(CInt(eaNode.InnerText))
         Next
     End Sub
@@ -210,8 +210,8 @@ Friend Class Element
     ''' Replaces A -&gt; this -&gt; B with one Interaction A -&gt; B and then deletes this element.
     ''' </summary>
     Public Sub ConcatConnectorsAndDeleteIntermediateElement()
-        Dim sqlF = String.Format("SELECT d.Diagram_ID FROM t_diagram d WHERE EXISTS (SELECT 1 FROM t_diagramobjects do1 WHERE do1.Diagram_ID = d.Diagram_ID AND do1.Object_ID = {0})", _eaElem.ElementID)
-        Dim sqlQuery As New SQLQuery(sqlF)
+        Dim diagramSql = String.Format("SELECT d.Diagram_ID FROM t_diagram d WHERE EXISTS (SELECT 1 FROM t_diagramobjects do1 WHERE do1.Diagram_ID = d.Diagram_ID AND do1.Object_ID = {0})", _eaElem.ElementID)
+        Dim sqlQuery As New SQLQuery(diagramSql)
 
         If sqlQuery.ContainsAnyValue() Then
             ' Every diagram showing the element is saved before the connector is added and
