@@ -652,21 +652,21 @@ Friend Class ExcelExport
         Dim levelIndex As Integer = level * 5 + 1
         ' For an SRInstance, the ID, name and type come from its classifier, but ASIL and
         ' description come from the instance itself.
-        Dim elem2 As EA.Element = elem
+        Dim definition As EA.Element = elem
         If elem.Stereotype.Contains("SRInstance") Then
-            elem2 = MyGetElementByID(elem.ClassifierID)
+            definition = MyGetElementByID(elem.ClassifierID)
         End If
 
-        Dim id As String = TaggedValues.GetTaggedValue(elem2, "ID")
+        Dim id As String = TaggedValues.GetTaggedValue(definition, "ID")
         If id.Length > 0 Then
             PutText(g_option.IDPrefix & id, levelIndex)
         Else
             PutText("", levelIndex)
         End If
         levelIndex += 1
-        PutText(elem2.Name, levelIndex)
+        PutText(definition.Name, levelIndex)
         levelIndex += 1
-        Dim requirementType As String = elem2.Stereotype
+        Dim requirementType As String = definition.Stereotype
         If g_option.ShowUserFriendlyName Then
             requirementType = g_option.RequirementTypes.GetDisplayName(requirementType)
         End If
@@ -696,8 +696,6 @@ Friend Class ExcelExport
         If GetText(_row, level * 5 + 1).Length <> 0 Or _lastLevel > level Then
             _row += 1
         End If
-
-        Dim levelIndex As Integer = level * 5 + 1
 
         If _lastLevel > level Then
             CombineColumns(level, 5)
