@@ -87,13 +87,11 @@ Friend Class DiagramLink
 
     'Get information about start/end point
     Public Function GetStartPoint() As Point
-        Dim startPointCopied As New Point(_startPoint.X, _startPoint.Y)
-        Return startPointCopied
+        Return New Point(_startPoint.X, _startPoint.Y)
     End Function
 
     Public Function GetEndPoint() As Point
-        Dim endPointCopied As New Point(_endPoint.X, _endPoint.Y)
-        Return endPointCopied
+        Return New Point(_endPoint.X, _endPoint.Y)
     End Function
 
     Public Function GetFirstPathPoint() As Point

@@ -249,8 +249,8 @@ Class DiagramObject
         If ret.OffsetX <> 0 Or ret.OffsetY <> 0 Or Width <> oldWidth Or Height <> oldHeight Then _modified = True
         ' Reports the ratio actually applied. For example, a width going from 200 to 100 gives
         ' 0.5.
-        ret.FactorX = CDbl(Width / oldWidth)
-        ret.FactorY = CDbl(Height / oldHeight)
+        ret.FactorX = Width / oldWidth
+        ret.FactorY = Height / oldHeight
         Return ret
     End Function
 

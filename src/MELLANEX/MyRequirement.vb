@@ -247,7 +247,6 @@ Friend Class MyRequirement
                 Continue For
             End If
 
-            Dim oldValue As String = _taggedValuesInitial(pair.Name)
             If (_taggedValuesInitial(pair.Name) = pair.Value) And (pair.Value <> "<memo>") Then
                 Continue For
             End If

@@ -38,9 +38,9 @@ Class OffsetList
             .OffsetY = dgmObj.Top - top
             ' New size over old size, capped at 1, so shapes only shrink. Old width 200 and new
             ' 100 give 0.5, while new 300 gives 1.
-            .FactorX = CDbl(dgmObj.Width / (right - left))
+            .FactorX = dgmObj.Width / (right - left)
             If .FactorX > 1.0 Then .FactorX = 1.0
-            .FactorY = CDbl(dgmObj.Height / (top - bottom))
+            .FactorY = dgmObj.Height / (top - bottom)
             If .FactorY > 1.0 Then .FactorY = 1.0
         End With
         _list.Add(id, offsetItem)
