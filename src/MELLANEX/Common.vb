@@ -82,8 +82,8 @@ Module Common
                     Return originalName
                 End If
 
-                Dim T = g_option.RequirementTypes.GetDisplayName(originalName)
-                Return If(T = "", originalName, T)
+                Dim displayName = g_option.RequirementTypes.GetDisplayName(originalName)
+                Return If(displayName = "", originalName, displayName)
         End Select
     End Function
 

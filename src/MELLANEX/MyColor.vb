@@ -26,11 +26,11 @@ Friend Class MyColor
 
         'Initialise la variable
         Dim converter As New ColorConverter
-        Dim _color As String = converter.ConvertToString(Color)
+        Dim colorText As String = converter.ConvertToString(Color)
         ' ColorConverter separates components with the current culture's list separator, for
         ' example "255; 128; 0"; replacing it with "," makes the stored text independent of
         ' culture.
-        Return _color.Replace(CultureInfo.CurrentCulture.TextInfo.ListSeparator, ",")
+        Return colorText.Replace(CultureInfo.CurrentCulture.TextInfo.ListSeparator, ",")
 
     End Function
 #End Region
@@ -79,13 +79,13 @@ Friend Class MyColor
     ''' <param name="col">Color à convertir</param>
     Public Shared Widening Operator CType(ByVal col As Drawing.Color) As MyColor
         'Initialise la variable
-        Dim me_col As New MyColor
+        Dim result As New MyColor
 
         'Rempli l'objet
-        me_col.Color = col
+        result.Color = col
 
         'Retour
-        Return me_col
+        Return result
     End Operator
 #End Region
 

@@ -886,11 +886,11 @@ Friend Class XMLImport
         Dim parentOrder As Integer = -1
         Dim childDO As DiagramObject = Nothing
 
-        For Each [dO] As DiagramObject In _currentDiagram.DiagramObjects
-            If [dO].ID = parentID Then
-                parentOrder = [dO].Sequence
-            ElseIf [dO].ID = childID Then
-                childDO = [dO]
+        For Each dgmObj As DiagramObject In _currentDiagram.DiagramObjects
+            If dgmObj.ID = parentID Then
+                parentOrder = dgmObj.Sequence
+            ElseIf dgmObj.ID = childID Then
+                childDO = dgmObj
             Else
                 Continue For
             End If
