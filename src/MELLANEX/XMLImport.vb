@@ -580,11 +580,11 @@ Friend Class XMLImport
         If targetID = -1 Then Exit Sub
         Dim targetElement As EA.Element = MyGetElementByID(targetID)
 
-        Dim sourceUuid As String = Me.GetAttribute(relationNode, "uuid")
+        Dim connectorUuid As String = Me.GetAttribute(relationNode, "uuid")
         Dim id As String = Me.GetAttribute(relationNode, "id")
         Dim points As Xml.XmlNode = relationNode("points")
 
-        Dim conn As Connector = FindOrCreateConnector(sourceElement, sourceUuid, id)
+        Dim conn As Connector = FindOrCreateConnector(sourceElement, connectorUuid, id)
         ' This must be decided before ConfirmDividedPoint rewires the source's other Interaction.
         Dim needToUpdateSourceElementID As Boolean = IsNeedToUpdateSourceElementID(conn, sourceElement.ElementID)
         Dim checkedSourceElementID As Integer = ConfirmDividedPoint(conn, sourceElement, targetID, points)
@@ -604,9 +604,9 @@ Friend Class XMLImport
         End With
 
         conn.SetTaggedValue("id", id, False)
-        _connectorUuidList.Add(conn.ID, sourceUuid)
-        If sourceUuid <> conn.GUID Then
-            conn.SetTaggedValue("SyncUUID", sourceUuid, True)
+        _connectorUuidList.Add(conn.ID, connectorUuid)
+        If connectorUuid <> conn.GUID Then
+            conn.SetTaggedValue("SyncUUID", connectorUuid, True)
         End If
         Me.SaveExtensionsInfo(relationNode, conn)
         Me.SetTaggedValuesFromPropertiesNode(relationNode, conn)
