@@ -130,13 +130,13 @@ Friend Class ColorChanger
         For Each conn As EA.Connector In elem.Connectors
 
             ' 制約図上の要求と, 要求と要素の link のみを返す
-            Dim bDone As Boolean = False
+            Dim bFollow As Boolean = False
             ' For a requirement, the directional passes follow only Interaction connectors; other
             ' connectors are skipped there but still collected in the "" pass. For other elements
-            ' bDone stays False, so directional passes add nothing beyond elem.
+            ' bFollow stays False, so directional passes add nothing beyond elem.
             If IsMELLANEXRequirement(elem, False) OrElse elem.HasStereotype("MELLANEX::ExternalRequirement") OrElse elem.Stereotype = "DividedPoint" Then
                 If conn.Stereotype = "Interaction" Then
-                    bDone = True
+                    bFollow = True
                 Else
                     If direction <> "" Then
                         Continue For
@@ -152,7 +152,7 @@ Friend Class ColorChanger
                 If elementIDs.Contains(conn.SupplierID) Then
                     Continue For
                 End If
-                If bDone Then
+                If bFollow Then
                     newelm = MyGetElementByID(conn.SupplierID)
                     GetRelatedRequirement(newelm, elementIDs, direction)
                 End If
@@ -161,7 +161,7 @@ Friend Class ColorChanger
                 If elementIDs.Contains(conn.ClientID) Then
                     Continue For
                 End If
-                If bDone Then
+                If bFollow Then
                     newelm = MyGetElementByID(conn.ClientID)
                     GetRelatedRequirement(newelm, elementIDs, direction)
                 End If
