@@ -26,7 +26,7 @@ Friend Class IDCreator
         req = New MyRequirement(elem)
         ' The parent prefix must be known first, because the search and the result both depend on
         ' it.
-        newID = GetNextID(GetParentID())
+        newID = GetNextID(GetParentPrefix())
         req.ID = newID
         Return req.Update(True)
     End Function
@@ -94,7 +94,7 @@ Friend Class IDCreator
         Return FormatID(_parentPrefix, 1)
     End Function
 
-    Private Function GetParentID() As String
+    Private Function GetParentPrefix() As String
         Dim result As SQLQuery, resultText As String
 
         If Not (g_option.AutoID_AddParentID) Then Return ""
