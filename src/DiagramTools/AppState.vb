@@ -72,7 +72,7 @@ Module AppState
                 Dim ls_query As String
 
                 ' get type of diagram-query
-                If Project.Enabled Then
+                If Project.IsInstanceModel Then
                     ls_query = My.Resources.Resources.QueryDiagramModeling
                 Else
                     ls_query = My.Resources.Resources.QueryDiagramDrawing
@@ -90,7 +90,7 @@ Module AppState
                 Return ls_query
 
             Case "NFSR"
-                If Project.Enabled Then
+                If Project.IsInstanceModel Then
                     Return My.Resources.Resources.QueryNfsrModeling
                 Else
                     Return My.Resources.Resources.QueryNfsrDrawing

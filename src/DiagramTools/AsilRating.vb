@@ -29,7 +29,7 @@ Friend Class AsilRating
     ''' </summary>
     Public Sub New(ByRef ac_element As Element, Optional ByVal ac_default As Element = Nothing)
         On Error Resume Next
-        If AppState.Project.Enabled And ac_element.Type = "Object" Then
+        If AppState.Project.IsInstanceModel And ac_element.Type = "Object" Then
             If ac_element.Stereotype = "ElementInstance" Then
                 mv_sType = "ElementInstance"
                 mv_oASILTag = ac_element.TaggedValues.GetByName("ASIL")

@@ -188,7 +188,7 @@ Class DecompositionDialog
         ' Refreshing and saving happen only when SaveTaggedValues reports a change.
         If deleteDefaultNotification Then
             nfsrItem.RefreshElements()
-            If (AppState.Project.Enabled) And (nfsrItem.IsLinkedToOtherElement()) Then
+            If (AppState.Project.IsInstanceModel) And (nfsrItem.IsLinkedToOtherElement()) Then
                 nfsrItem.Save(False)
             End If
         End If
@@ -283,9 +283,9 @@ Class DecompositionDialog
             Dim asilInstance As New AsilRating(eaBuffInstance, Nothing)
             asilInstance.CopyFrom(nfsrASIL)
             Dim deleteDefaultNotification As Boolean = asilInstance.SaveTaggedValues()
-            ' In drawing mode, changed instances are invalidated. With Enabled set,
+            ' In drawing mode, changed instances are invalidated. With IsInstanceModel set,
             ' the ASIL is written to the classifier instead.
-            If Not AppState.Project.Enabled Then
+            If Not AppState.Project.IsInstanceModel Then
                 If deleteDefaultNotification Then
                     AppState.InvalidateElement(eaBuffInstance.ElementID)
                 End If

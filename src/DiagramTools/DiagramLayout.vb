@@ -116,7 +116,7 @@ Friend Class DiagramLayout
                 AppState.InvalidateElement(child.ElementID)
             End If
 
-            If AppState.Project.Enabled Then Call SetIsolatedFlag(child, "-1")
+            If AppState.Project.IsInstanceModel Then Call SetIsolatedFlag(child, "-1")
             ' Grandchildren receive the original rating, not the child's.
             Call SyncNestedElements(child, rating, force)
         Next link

@@ -89,7 +89,7 @@ Namespace DiagramTools
         End Sub
 
         Private Sub UpdateInstances()
-            If AppState.Project.Enabled = False Then Return
+            If AppState.Project.IsInstanceModel = False Then Return
             Dim idValue As String = String.Format("'{0}'", AppState.EscapeQuotes(TaggedId))
             ' An empty ID is stored as NULL, not as an empty string.
             If TaggedId.Length = 0 Then idValue = "NULL"

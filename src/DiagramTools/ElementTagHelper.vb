@@ -156,7 +156,7 @@ bad:
     ''' </summary>
 
     Public Sub UpdateAsilInDatabase(ByRef elm As EA.Element, ByVal data As String, ByVal state As AsilRating, Optional ByVal ifflowOK As String = "")
-        If Not AppState.Project.Enabled Then
+        If Not AppState.Project.IsInstanceModel Then
             Return
         End If
 

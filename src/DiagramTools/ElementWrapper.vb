@@ -173,7 +173,7 @@ Friend Class ElementWrapper
 
         ' アイテムが削除されたかチェックを行う
         Dim layout As New DiagramLayout
-        If AppState.Project.ExportEnabledFlag = True Then
+        If AppState.Project.InheritAsil = True Then
             layout.SyncNestedElements(_linkedElement, Link, False)
         End If
 
@@ -192,7 +192,7 @@ Friend Class ElementWrapper
         Link.SaveTaggedValues()
 
         ' 見た目の更新
-        If AppState.Project.Enabled = True Then
+        If AppState.Project.IsInstanceModel = True Then
             ' ステレオタイプ名称の変換
             Dim colorValue As Integer = -1
             Dim colorEntry As ColorEntry = AppState.Project.SrTypes(Stereotype)
@@ -207,7 +207,7 @@ Friend Class ElementWrapper
         ' after confirmation, unless forceUpdate skips the dialog.
         If _initialId <> Id Then
             ' 別の構成要素と置き換えた場合の接続線の作成(RPCの作成)
-            If AppState.Project.ShowAllRelations = True Then
+            If AppState.Project.UseParentIds = True Then
                 If _linkedElement.Connectors.Count > 0 Then
                     If forceUpdate = True OrElse Dialogs.ConfirmYesNo(My.Resources.MsgUpdateRelatedId) = True Then
                         layout.CollectNestedIds(_linkedElement, New IdSet)

@@ -73,7 +73,7 @@ Friend Class ExcelDiagramWriter
 
         'Write requirement tables for one diagram
         sheetrow = 1
-        If Not AppState.Project.Enabled Then
+        If Not AppState.Project.IsInstanceModel Then
             Dim layout As New DiagramLayout()
             Dim diagram As New MellanexDiagram(itemGUID)
             layout.LayoutDiagram(diagram)
@@ -253,7 +253,7 @@ Friend Class ExcelDiagramWriter
                                             End If
                                             If keys(column - 1).Contains("ID") Then
                                                 If field.InnerText.Length > 0 Then
-                                                    Write_Cell_Value2(AppState.Project.OptionsTitle & field.InnerText, column)
+                                                    Write_Cell_Value2(AppState.Project.IdPrefix & field.InnerText, column)
                                                 Else
                                                     Write_Cell_Value2("", column)
                                                 End If
@@ -502,7 +502,7 @@ Friend Class ExcelDiagramWriter
         'write ID in first column
         element_linebyelement_temp = ElementTagHelper.GetTaggedValue(classifier, "ID", "")
         If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(AppState.Project.OptionsTitle & element_linebyelement_temp, requirement_column)
+            Write_Cell_Value2(AppState.Project.IdPrefix & element_linebyelement_temp, requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
@@ -656,7 +656,7 @@ Friend Class ExcelDiagramWriter
         'write ID in first column
         element_linebyelement_temp = ElementTagHelper.GetTaggedValue(element, "ID", "")
         If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.OptionsTitle, element_linebyelement_temp), requirement_column)
+            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.IdPrefix, element_linebyelement_temp), requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
@@ -886,7 +886,7 @@ Friend Class ExcelDiagramWriter
 
         Dim id As String
         ' An unnamed instance is shown under its classifier's display name.
-        If AppState.Project.Enabled And element.Name = "" And element.ClassifierID <> 0 Then
+        If AppState.Project.IsInstanceModel And element.Name = "" And element.ClassifierID <> 0 Then
             Dim classifier As EA.Element = AppState.GetCachedElement(element.ClassifierID)
             Return Get_Display_Name(classifier)
         Else
@@ -895,7 +895,7 @@ Friend Class ExcelDiagramWriter
                 Return element.Name
             Else
                 ' For example, name "Pump", prefix "R" and ID "7" give "Pump (R7)".
-                Return String.Format("{0} ({1}{2})", element.Name, AppState.Project.OptionsTitle, id)
+                Return String.Format("{0} ({1}{2})", element.Name, AppState.Project.IdPrefix, id)
             End If
         End If
 

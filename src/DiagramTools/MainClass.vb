@@ -144,7 +144,7 @@ Public Class MainClass
                         Return New String() {My.Resources.MenuSelectElements, My.Resources.MenuShowId, My.Resources.MenuShowType, My.Resources.MenuShowDescription}
                     Case "-MELLANEX"
                         ' Merge is offered only when the project option is enabled.
-                        If AppState.Project.Enabled Then
+                        If AppState.Project.IsInstanceModel Then
                             Return New String() {My.Resources.MenuSwitch, My.Resources.MenuAutoLayout, My.Resources.MenuUpdateProperties, My.Resources.MenuMergeDiagram}
                         End If
                         Return New String() {My.Resources.MenuSwitch, My.Resources.MenuAutoLayout, My.Resources.MenuUpdateProperties}
@@ -577,7 +577,7 @@ ErrorHandler:
         ' currentElement is reset here, so the requirement used below is always the connector's
         ' client.
         currentElement = Nothing
-        If AppState.Project.ShowAllRelations Then
+        If AppState.Project.UseParentIds Then
             If currentElement Is Nothing Then
                 currentElement = Repository.GetElementByID(link.ClientId)
                 ' Numbering happens only when the client is a requirement element.
@@ -592,7 +592,7 @@ ErrorHandler:
 
         End If
         ' The supplier's nested elements are synchronised only when the export flag is set.
-        If AppState.Project.ExportEnabledFlag Then
+        If AppState.Project.InheritAsil Then
             Dim oDiagramLayout As New DiagramLayout
             Dim currentElement1 As EA.Element = Repository.GetElementByID(link.SupplierId)
             oDiagramLayout.SyncNestedElements(currentElement1, New AsilRating(currentElement1, Nothing), False)
@@ -619,11 +619,11 @@ ErrorHandler:
     Function EA_OnPreNewElement(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
         If bLibraryTooOld Then Return True
 
-        ' The timestamp is taken before the Enabled check, so any new element suppresses layout
+        ' The timestamp is taken before the IsInstanceModel check, so any new element suppresses layout
         ' for the next second.
         lastModificationTime = Date.Now
 
-        If Not AppState.Project.Enabled Then Return True
+        If Not AppState.Project.IsInstanceModel Then Return True
 
         '要求のノードが追加されたならば
         If Info.Get("Type").Value <> "Requirement" Then Return True
@@ -680,7 +680,7 @@ ErrorHandler:
         ' connector handler clears it again before returning. It is not cleared here, so it keeps
         ' the last new requirement until the next new element, connector or file event.
         If currentElement Is Nothing Then Return False
-        If Not AppState.Project.Enabled Then Return False
+        If Not AppState.Project.IsInstanceModel Then Return False
         If currentElement.Stereotype <> "NFSR" Then Return False
 
         Dim oDiagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()

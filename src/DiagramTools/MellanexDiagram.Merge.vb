@@ -6,7 +6,7 @@ Partial Friend Class MellanexDiagram
         ' "Element" or "ElementInstance"; False selects all others, including those without a
         ' stereotype. Outside instance mode, objects already on the target diagram are excluded.
         Dim sqlCopy As String = $"SELECT t1.Object_ID, o.Classifier, t1.RectTop, t1.RectBottom, t1.RectLeft, t1.RectRight, t1.ObjectStyle, t1.Sequence, o.Stereotype, o.ParentID FROM t_diagramobjects t1, t_object o WHERE t1.Object_ID = o.Object_ID AND t1.Diagram_ID = {dgmSource.DiagramId} AND ("
-        If AppState.Project.Enabled Then
+        If AppState.Project.IsInstanceModel Then
             If Not targetIsElements Then
                 sqlCopy += "o.Stereotype IS NULL OR NOT "
             End If
@@ -26,7 +26,7 @@ Partial Friend Class MellanexDiagram
             offsetList = New LayoutCache
         End If
 
-        If AppState.Project.Enabled Then
+        If AppState.Project.IsInstanceModel Then
             Return CopyInUseInstanceMode(queryResult, dgmSource, idConverter, list, targetIsElements, isCopyInstances, offsetList, commentLevel, classifierConverter)
         End If
 
@@ -325,7 +325,7 @@ Partial Friend Class MellanexDiagram
     ''' is not copyable, otherwise a new instance added to the collection.
     ''' </summary>
     Public Function CreateInstance(ByRef collection As EA.Collection, ByRef fromElement As EA.Element, ByRef classifierConverter As IdRemap) As Integer
-        If AppState.Project.Enabled = False Then
+        If AppState.Project.IsInstanceModel = False Then
             Return fromElement.ElementID
         End If
 
@@ -373,7 +373,7 @@ Partial Friend Class MellanexDiagram
 
         ' Only a classifier whose stereotype is a defined requirement type gives a colour; other
         ' classifiers keep the default appearance.
-        If newElement.ClassifierID <> 0 AndAlso AppState.Project.Verbose = True Then
+        If newElement.ClassifierID <> 0 AndAlso AppState.Project.ColorizeInstances = True Then
             Dim classifier As EA.Element = AppState.GetCachedElement(newElement.ClassifierID)
             Dim typeDef As ColorEntry = CType(AppState.Project.SrTypes(classifier.Stereotype), ColorEntry)
             If Not typeDef Is Nothing Then

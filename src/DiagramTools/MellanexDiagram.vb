@@ -598,7 +598,7 @@ Partial Friend Class MellanexDiagram
         Log.PrepareOutput()
 
         'Vérification du mode du modèle avant de lancer tout import
-        If Not AppState.Project.Enabled Then
+        If Not AppState.Project.IsInstanceModel Then
 
             Dialogs.ShowWarning(My.Resources.ErrorInvalidModelMode)
 
@@ -653,7 +653,7 @@ Partial Friend Class MellanexDiagram
 
                 Dim layout As New DiagramLayout()
                 ' Outside extended mode these kinds are only laid out; nothing is imported.
-                If Not AppState.Project.Enabled Then
+                If Not AppState.Project.IsInstanceModel Then
 
                     layout.LayoutDiagram(Me)
                     Return
@@ -670,9 +670,9 @@ Partial Friend Class MellanexDiagram
 
                 End If
 
-                ' Enabled is always True here, so an empty diagram is first moved into a new
+                ' IsInstanceModel is always True here, so an empty diagram is first moved into a new
                 ' package named after it.
-                If AppState.Project.Enabled Then CreatePackage()
+                If AppState.Project.IsInstanceModel Then CreatePackage()
                 ClearElementCache()
 
                 ' An empty SRSD diagram gets its package but no import, since only SRAD and SCD
@@ -759,7 +759,7 @@ Partial Friend Class MellanexDiagram
                 posY = ImportDiagramElements(subDiagram, remap, collection, True, True, cache, pStep, Nothing)
                 ' The second pass, with the fourth argument False, runs only in extended mode. Its
                 ' return value is ignored, so posY comes from the first pass.
-                If AppState.Project.Enabled Then ImportDiagramElements(subDiagram, remap, collection, False, True, cache, pStep, Nothing)
+                If AppState.Project.IsInstanceModel Then ImportDiagramElements(subDiagram, remap, collection, False, True, cache, pStep, Nothing)
                 collection.UpdateAll()
 
                 ' A 20-unit gap separates sub-diagrams. A first pass ending at 340 makes the next
@@ -773,7 +773,7 @@ Partial Friend Class MellanexDiagram
             ReloadDiagram2()
             ' Arranging follows the reload, and the nesting update below uses a fresh collection
             ' built after both.
-            If AppState.Project.Enabled Then ArrangeDiagram()
+            If AppState.Project.IsInstanceModel Then ArrangeDiagram()
 
             elements = New ElementCollection(Me, False)
             elements.UpdateNestingStyles(True)
@@ -1019,7 +1019,7 @@ Partial Friend Class MellanexDiagram
         End If
 
         ' Outside extended mode the search ends after the three direct lookups.
-        If Not AppState.Project.Enabled Then Return 0
+        If Not AppState.Project.IsInstanceModel Then Return 0
 
         'Vérifie si l'ExternalRequirement est relié par des interactions
         If pElement.Stereotype <> "ExternalRequirement" Then Return 0

@@ -200,7 +200,7 @@ Partial Friend Class MellanexExporter
             ' In instance mode, tagged values and parent requirements are read from the
             ' classifier, not the drawn instance.
             Dim Instans As EA.Element = tempele
-            If AppState.Project.Enabled And tempele.Stereotype.Contains("Instance") Then
+            If AppState.Project.IsInstanceModel And tempele.Stereotype.Contains("Instance") Then
                 Instans = AppState.GetCachedElement(tempele.ClassifierID)
             End If
             targeBi.AddTaggedValues(Instans)
@@ -289,7 +289,7 @@ Partial Friend Class MellanexExporter
 
         ' In instance mode, weight and parent come from the instance branch in CreateItemElement.
         ' ExternalRequirement (Decision) elements always write their own.
-        If AppState.Project.Enabled = False Or pEle.Type = "Decision" Then
+        If AppState.Project.IsInstanceModel = False Or pEle.Type = "Decision" Then
             _bi.AddWeight(pEle)
             _bi.AddParent(pEle, neoJudge.Contains(pEle.ParentID))
         End If

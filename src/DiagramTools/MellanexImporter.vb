@@ -142,7 +142,7 @@ Friend Class MellanexImporter
             If diagram Is Nothing Then
                 'Create new diagram
                 package = PackageHandle.SelectedPackage
-                If AppState.Project.Enabled Then
+                If AppState.Project.IsInstanceModel Then
                     diagram = package.AddDiagram("", "MELLANEX::SCD")
                 Else : diagram = package.AddDiagram("", "MELLANEX::MELLANEX")
                 End If
@@ -477,7 +477,7 @@ Friend Class MellanexImporter
     End Sub
 
     Private Function GetInstanceElement(ByVal element As EA.Element) As EA.Element
-        If AppState.Project.Enabled = False Then
+        If AppState.Project.IsInstanceModel = False Then
             Return element
         ElseIf ((element.Stereotype <> "Element") And (element.Stereotype <> "NFSR") And (Not element.HasStereotype("MELLANEX::SR"))) Then
             Return element

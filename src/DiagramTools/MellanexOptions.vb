@@ -4,23 +4,23 @@ Namespace DiagramTools
 ''' 'MELLANEX_Options', whose Description holds the remaining fields as a semicolon-separated string.
 ''' </summary>
 Class MellanexOptions
-	Public Property OptionsTitle As String
+	Public Property IdPrefix As String
 
-	Public Property ShowSubtypes As Boolean
+	Public Property AutoNumber As Boolean
 
-	Public Property ShowAllRelations As Boolean
+	Public Property UseParentIds As Boolean
 
-	Public Property ShowSeverity As Boolean
+	Public Property KeepAllParents As Boolean
 
-	Public Property PrimaryLabel As String
+	Public Property PrefixSeparator As String
 
-	Public Property SecondaryLabel As String
+	Public Property ParentSeparator As String
 
-	Public Property Level As Integer
+	Public Property NumberDigits As Integer
 
-	Public Property Enabled As Boolean
+	Public Property IsInstanceModel As Boolean
 
-	Public Property Verbose As Boolean
+	Public Property ColorizeInstances As Boolean
 
 	Public Property CalculateAsil As Boolean
 
@@ -30,7 +30,7 @@ Class MellanexOptions
 
 	Public Property DividedPointType As String
 
-	Public Property ExportEnabledFlag As Boolean
+	Public Property InheritAsil As Boolean
 
 	Public Property ShowReviewView As Boolean
 
@@ -40,13 +40,13 @@ Class MellanexOptions
 
 	Public Property SrTypes As ColorScheme
 
-	Public Property Scope As String
+	Public Property SrTypesInProject As String
 
 	Public Property GroupTypes As TagRegistry
 
-	Public Property Heading As String
+	Public Property GroupTypesInProject As String
 
-	Public Property Template As String
+	Public Property DataVersion As String
 
 	Public Property ShowReqId As Boolean
 
@@ -122,20 +122,20 @@ Class MellanexOptions
 			' Indexes follow BuildSettingString; fields 3 and 13 are written as fixed values and
 			' not read back. A ';' inside a value shifts every later field.
 			Dim Settings() As String = Split(xref.ToString(), ";")
-			OptionsTitle = Settings(0)
-			Enabled = CBool(Settings(1))
-			Scope = Settings(2)
-			ShowSubtypes = CBool(Settings(4))
-			ShowAllRelations = CBool(Settings(5))
-			SecondaryLabel = Settings(6)
-			Level = CInt(Settings(7))
-			Verbose = CBool(Settings(8))
-			ExportEnabledFlag = CBool(Settings(9))
-			ShowSeverity = CBool(Settings(10))
-			Heading = Settings(11)
-			PrimaryLabel = Settings(12)
+			IdPrefix = Settings(0)
+			IsInstanceModel = CBool(Settings(1))
+			SrTypesInProject = Settings(2)
+			AutoNumber = CBool(Settings(4))
+			UseParentIds = CBool(Settings(5))
+			ParentSeparator = Settings(6)
+			NumberDigits = CInt(Settings(7))
+			ColorizeInstances = CBool(Settings(8))
+			InheritAsil = CBool(Settings(9))
+			KeepAllParents = CBool(Settings(10))
+			GroupTypesInProject = Settings(11)
+			PrefixSeparator = Settings(12)
 			AppState.Diagrams = New KeyedEntryList(Settings(14))
-			Template = Settings(15)
+			DataVersion = Settings(15)
 col:
 		End If
 	End Sub
@@ -176,26 +176,26 @@ col:
 
 	Private Function BuildSettingString() As String
 		' Field order must match the indexes read in LoadSetting.
-		Return $"{OptionsTitle};{Enabled};{SrTypes};FALSE;{ShowSubtypes};{ShowAllRelations};{SecondaryLabel};{Level};{Verbose};{ExportEnabledFlag};{ShowSeverity};{GroupTypes};{PrimaryLabel};False;{AppState.Diagrams};{Template};;"
+		Return $"{IdPrefix};{IsInstanceModel};{SrTypes};FALSE;{AutoNumber};{UseParentIds};{ParentSeparator};{NumberDigits};{ColorizeInstances};{InheritAsil};{KeepAllParents};{GroupTypes};{PrefixSeparator};False;{AppState.Diagrams};{DataVersion};;"
 	End Function
 
 	Private Sub ClearSetting()
 		'ユーザー設定を初期値に
-		OptionsTitle = ""
-		Enabled = True
-		Verbose = False
+		IdPrefix = ""
+		IsInstanceModel = True
+		ColorizeInstances = False
 		' SrTypes and GroupTypes always start from user settings; LoadSetting does not assign
 		' them.
 		SrTypes = New ColorScheme(My.Settings.SRTypes)
 		GroupTypes = New TagRegistry(My.Settings.GroupTypes)
-		ShowSubtypes = False
-		ShowAllRelations = False
-		ShowSeverity = False
-		Level = 0
-		SecondaryLabel = "-"
-		PrimaryLabel = "-"
-		ExportEnabledFlag = False
-		Template = My.Resources.DataVersion
+		AutoNumber = False
+		UseParentIds = False
+		KeepAllParents = False
+		NumberDigits = 0
+		ParentSeparator = "-"
+		PrefixSeparator = "-"
+		InheritAsil = False
+		DataVersion = My.Resources.DataVersion
 		AppState.Diagrams = New KeyedEntryList("")
 	End Sub
 End Class

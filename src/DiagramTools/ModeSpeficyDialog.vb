@@ -2,9 +2,9 @@ Namespace DiagramTools
 Friend Class ModeSpeficyDialog
 
   Private Sub Button1_Click(sender As Object, e As EventArgs) Handles OkButton.Click
-    ' Only drawing mode clears Enabled; choosing modelling leaves its current value unchanged.
+    ' Only drawing mode clears IsInstanceModel; choosing modelling leaves its current value unchanged.
     If DrawingRadio.Checked Then
-      AppState.Project.Enabled = False
+      AppState.Project.IsInstanceModel = False
     End If
     Me.Close()
   End Sub

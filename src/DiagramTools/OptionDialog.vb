@@ -35,20 +35,20 @@ Friend Class OptionDialog
 
         With AppState.Project
 
-            .OptionsTitle = Me.TextBoxIDPrefix.Text
-            .Verbose = Me.CheckBoxApplyColorToInstance.Checked
+            .IdPrefix = Me.TextBoxIDPrefix.Text
+            .ColorizeInstances = Me.CheckBoxApplyColorToInstance.Checked
             .CalculateAsil = Me.CheckBoxAutoUpdateASIL.Checked
             .CheckRule = Me.CheckBoxDuplicateInteraction.Checked
             .ShowDisplayName = Me.CheckBoxShowDisplayName.Checked
             .DividedPointType = AppState.MapColorName(Me.ComboBoxDividedPointType.Text)
-            .ShowSubtypes = Me.CheckBoxAutoID.Checked
-            .ShowAllRelations = Me.CheckBoxInheritID.Checked
-            .ShowSeverity = Me.CheckBoxInheritFromRoot.Checked
-            .SecondaryLabel = Me.TextBoxIDSeparatorOfParent.Text
-            .Level = ID_Length
-            .ExportEnabledFlag = Me.CheckBoxInheritASIL.Checked
+            .AutoNumber = Me.CheckBoxAutoID.Checked
+            .UseParentIds = Me.CheckBoxInheritID.Checked
+            .KeepAllParents = Me.CheckBoxInheritFromRoot.Checked
+            .ParentSeparator = Me.TextBoxIDSeparatorOfParent.Text
+            .NumberDigits = ID_Length
+            .InheritAsil = Me.CheckBoxInheritASIL.Checked
             .ShowReviewView = Me.CheckBoxShowReviewView.Checked
-            .PrimaryLabel = Me.TextBoxIDSeparatorOfMe.Text
+            .PrefixSeparator = Me.TextBoxIDSeparatorOfMe.Text
             .LayoutByType = Me.CheckBoxLayoutByType.Checked
 
             .ShowReqId = Me.CheckBoxReqID.Checked
@@ -75,23 +75,23 @@ Friend Class OptionDialog
     Private Sub Option_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
 
         With AppState.Project
-            Me.TextBoxIDPrefix.Text = .OptionsTitle
-            Me.CheckBoxApplyColorToInstance.Checked = .Verbose
+            Me.TextBoxIDPrefix.Text = .IdPrefix
+            Me.CheckBoxApplyColorToInstance.Checked = .ColorizeInstances
             Me.CheckBoxAutoUpdateASIL.Checked = .CalculateAsil
             Me.CheckBoxDuplicateInteraction.Checked = .CheckRule
             Me.CheckBoxShowDisplayName.Checked = .ShowDisplayName
             Me.ComboBoxDividedPointType.Text = AppState.MapColorName(.DividedPointType)
 
-            Me.CheckBoxAutoID.Checked = .ShowSubtypes
-            Me.CheckBoxInheritID.Checked = .ShowAllRelations
+            Me.CheckBoxAutoID.Checked = .AutoNumber
+            Me.CheckBoxInheritID.Checked = .UseParentIds
             ' Loaded after InheritID so that an unchecking cascade from InheritID cannot overwrite
             ' the stored value read here.
-            Me.CheckBoxInheritFromRoot.Checked = .ShowSeverity
-            Me.TextBoxIDSeparatorOfParent.Text = .SecondaryLabel
-            Me.TextBoxIDLength.Text = .Level
-            Me.CheckBoxInheritASIL.Checked = .ExportEnabledFlag
+            Me.CheckBoxInheritFromRoot.Checked = .KeepAllParents
+            Me.TextBoxIDSeparatorOfParent.Text = .ParentSeparator
+            Me.TextBoxIDLength.Text = .NumberDigits
+            Me.CheckBoxInheritASIL.Checked = .InheritAsil
             Me.CheckBoxShowReviewView.Checked = .ShowReviewView
-            Me.TextBoxIDSeparatorOfMe.Text = .PrimaryLabel
+            Me.TextBoxIDSeparatorOfMe.Text = .PrefixSeparator
             Me.CheckBoxLayoutByType.Checked = .LayoutByType
             Me.CheckBoxReqID.Checked = .ShowReqId
             Me.CheckBoxReqType.Checked = .ShowReqType
@@ -100,7 +100,7 @@ Friend Class OptionDialog
             Me.CheckBoxShowOutputWindow.Checked = .ShowOutputWindow
         End With
 
-        If AppState.Project.Enabled Then
+        If AppState.Project.IsInstanceModel Then
             Me.CheckBoxApplyColorToInstance.Enabled = True
             Me.CheckBoxLayoutByType.Enabled = True
             Me.CheckBoxShowOutputWindow.Enabled = True
@@ -115,7 +115,7 @@ Friend Class OptionDialog
             StatusStripMode.Items(0).Text = My.Resources.LabelModeDrawing
         End If
 
-        LabelVersion.Text = $"{My.Resources.LabelProjectVersion}{AppState.Project.Template}"
+        LabelVersion.Text = $"{My.Resources.LabelProjectVersion}{AppState.Project.DataVersion}"
 
     End Sub
 

@@ -36,19 +36,19 @@ Friend Class RequirementDialog
                 ctrl.Enabled = False
             Next
         Else
-            ' The ASIL row is read-only only when ASIL inheritance (ExportEnabledFlag) is on and a
+            ' The ASIL row is read-only only when ASIL inheritance (InheritAsil) is on and a
             ' non-goal element has a nesting connector.
             Dim showOnTop As Boolean = True
-            If (AppState.Project.ExportEnabledFlag) Then
+            If (AppState.Project.InheritAsil) Then
                 If (Not _Adapter.IsSafetyGoal() AndAlso _Adapter.HasNestingConnector()) Then
                     showOnTop = False
                 End If
             End If
             Dim asilLink As AsilRating = _Adapter.Link
             AttributeGrid.AddSystemProperty("ASIL", asilLink.Level, "undefined", AsilRating.DefaultLabel(), showOnTop, -1)
-            ' With Enabled, the row appears only for linked elements; otherwise it appears
+            ' With IsInstanceModel, the row appears only for linked elements; otherwise it appears
             ' for every non-NFSR element.
-            If (AppState.Project.Enabled) Then
+            If (AppState.Project.IsInstanceModel) Then
                 If (_Adapter.IsLinkedToOtherElement() And Not _Adapter.IsNfsrStereotype()) Then
                     AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, asilLink.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
                 End If

@@ -20,7 +20,7 @@ Friend Class RequirementDropHandler
 		' Elements with stereotype SG are never instantiated.
 		If newObj.Stereotype = "SG" Then Return False
 		Dim newElement As Element, NoteS As String, Zl As Integer, colorEntry As ColorEntry, packageHandle As PackageHandle
-		If AppState.Project.Enabled Then 'Instanziierung aus der Modellstruktur heraus 
+		If AppState.Project.IsInstanceModel Then 'Instanziierung aus der Modellstruktur heraus 
 			'newObj ist Quelle
 			
 			NoteS = ""
@@ -45,7 +45,7 @@ Friend Class RequirementDropHandler
 			newElement.Name = newObj.Name
 			newElement.Alias = newObj.Alias
 			' Contains matches both SRInstance and NFSRInstance, but not ElementInstance.
-			If AppState.Project.Verbose And NoteS.Contains("SRInstance") Then
+			If AppState.Project.ColorizeInstances And NoteS.Contains("SRInstance") Then
 				' Colour comes from the source's stereotype; no entry leaves the default look.
 				colorEntry = AppState.Project.SrTypes(newObj.Stereotype)
 				If colorEntry Is Nothing = False Then

@@ -12,7 +12,7 @@ Friend Class RequirementGroupDefinitionDialog
         ' passes validation.
         typesDictionary = New TagRegistry(AppState.Project.GroupTypes.ToString)
         LoadListBoxTypesList()
-        If AppState.Project.Heading = "" Then
+        If AppState.Project.GroupTypesInProject = "" Then
             LoadSettingButton.Enabled = False
         End If
     End Sub
@@ -162,7 +162,7 @@ Friend Class RequirementGroupDefinitionDialog
 
     Private Sub LoadSettingButton_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
         ' Replaces every group with the project's stored groups. Nothing is saved until OK.
-        typesDictionary = New TagRegistry(AppState.Project.Heading)
+        typesDictionary = New TagRegistry(AppState.Project.GroupTypesInProject)
         LoadListBoxTypesList()
         OkButton.Enabled = True
     End Sub

@@ -86,7 +86,7 @@ Friend Class SimpleDialog
             ButtonShowSameItem.Enabled = False
         End If
 
-        If Not AppState.Project.Enabled Then
+        If Not AppState.Project.IsInstanceModel Then
             ButtonShowSameItem.Visible = False
         End If
 
@@ -133,7 +133,7 @@ Friend Class SimpleDialog
     Private Sub ComboBoxSubType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxSubType.SelectedIndexChanged
         ' An ID is only proposed when IDs are enabled, the subtype has a display name, the ID box
         ' is empty and the user agrees.
-        If Not AppState.Project.ShowSubtypes Then Return
+        If Not AppState.Project.AutoNumber Then Return
         If mElement.Stereotype <> "RequirementGroup" Then Return
         Dim stereotype As NamedEntry = AppState.Project.GroupTypes(ComboBoxSubType.Text)
         If stereotype Is Nothing Then Return

@@ -12,7 +12,7 @@ Friend Class TypeDefinitionDialog
         selType = New ColorScheme(AppState.Project.SrTypes.ToString)
         loadTypeDefinitions()
         ' Without previous settings there is nothing to reload.
-        If AppState.Project.Scope = "" Then LoadSettingButton.Enabled = False
+        If AppState.Project.SrTypesInProject = "" Then LoadSettingButton.Enabled = False
     End Sub
 
     Private Sub loadTypeDefinitions()
@@ -201,7 +201,7 @@ Friend Class TypeDefinitionDialog
 
     Private Sub BtnLoadSet_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
         ' Replaces the working set, so edits that were not saved are dropped.
-        selType = New ColorScheme(AppState.Project.Scope)
+        selType = New ColorScheme(AppState.Project.SrTypesInProject)
         loadTypeDefinitions()
         OkButton.Enabled = True
     End Sub

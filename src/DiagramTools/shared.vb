@@ -19,7 +19,7 @@ Friend Class RequirementIdGenerator
 #Region "Public Functions & Methods..."
 
     Public Function TryAssignNumber(ByRef element As Element) As Boolean
-        If Not AppState.Project.ShowSubtypes Then Return False
+        If Not AppState.Project.AutoNumber Then Return False
         _targetElement = element
 
         'We can only check if we have an associated tagged prefix
@@ -27,7 +27,7 @@ Friend Class RequirementIdGenerator
         If entry Is Nothing Then Return False
         ' The separator is appended before the empty check, so this fails only when both parts are
         ' empty.
-        _prefix = entry.DisplayName & AppState.Project.PrimaryLabel
+        _prefix = entry.DisplayName & AppState.Project.PrefixSeparator
         If _prefix = "" Then Return False
 
         Dim wrapper As New ElementWrapper(element)
@@ -101,23 +101,23 @@ Friend Class RequirementIdGenerator
     Private Function FormatId(prefix As String, number As Integer) As String
         ' Zero digits means no padding. Otherwise the number is padded to at least Level digits,
         ' so with 3 digits 8 becomes "008" and 1234 stays whole.
-        If AppState.Project.Level = 0 Then Return prefix & number
-        Return prefix & number.ToString(New String("0"c, AppState.Project.Level))
+        If AppState.Project.NumberDigits = 0 Then Return prefix & number
+        Return prefix & number.ToString(New String("0"c, AppState.Project.NumberDigits))
     End Function
 
     Private Function GetFirstId() As String
-        If Not AppState.Project.ShowAllRelations Or _previousName = "" Then Return FormatId(_prefix, 1)
+        If Not AppState.Project.UseParentIds Or _previousName = "" Then Return FormatId(_prefix, 1)
         If Not _previousName.Contains(_prefix) Then _previousName += _prefix
         Return FormatId(_previousName, 1)
     End Function
 
     ''' <summary>
     ''' Returns the ID of the requirement at the end of a Nesting connector from this element,
-    ''' followed by SecondaryLabel. Returns "" when the option is off or there is no such
+    ''' followed by ParentSeparator. Returns "" when the option is off or there is no such
     ''' requirement.
     ''' </summary>
     Private Function GetParentCode() As String
-        If Not AppState.Project.ShowAllRelations Then Return ""
+        If Not AppState.Project.UseParentIds Then Return ""
 
         ' Check for a parent requirement
         Dim parentQ As New QueryResult($"SELECT op.Value " +
@@ -135,10 +135,10 @@ Friend Class RequirementIdGenerator
         If parentQ.ToString = "" Then Return ""
 
         ' Get parent code
-        Dim fin As String = $"{parentQ.GetValue("Row")}{AppState.Project.SecondaryLabel}"
+        Dim fin As String = $"{parentQ.GetValue("Row")}{AppState.Project.ParentSeparator}"
 
         ' Remove all but last parent if preferred
-        If Not AppState.Project.ShowSeverity Then fin = TrimParents(fin)
+        If Not AppState.Project.KeepAllParents Then fin = TrimParents(fin)
 
         ' Return the string
         Return fin
@@ -157,20 +157,20 @@ Friend Class RequirementIdGenerator
         name = Replace(name.Substring(name.IndexOf(_prefix, StringComparison.OrdinalIgnoreCase)), _prefix, "REQID", Compare:=CompareMethod.Text)
 
         ' Check if we have parents remaining
-        If Not name.Contains(AppState.Project.SecondaryLabel) Then Return name.Replace("REQID", _prefix)
+        If Not name.Contains(AppState.Project.ParentSeparator) Then Return name.Replace("REQID", _prefix)
 
         ' Return the part before the first parent separator
-        Return Split(name, AppState.Project.SecondaryLabel, , CompareMethod.Binary)(0).Replace("REQID", _prefix)
+        Return Split(name, AppState.Project.ParentSeparator, , CompareMethod.Binary)(0).Replace("REQID", _prefix)
     End Function
 
     ''' <summary>
     ''' Keeps the last parent and any earlier parts that are integers or the prefix without hyphens.
     ''' For example, "R-3.R-5." with prefix "R-" gives "R-5.". Only the first character of
-    ''' SecondaryLabel splits.
+    ''' ParentSeparator splits.
     ''' </summary>
     Private Function TrimParents(name As String) As String
         ' Must have at least a parent, start with the name
-        Dim allParents As String() = name.Split(CChar(AppState.Project.SecondaryLabel))
+        Dim allParents As String() = name.Split(CChar(AppState.Project.ParentSeparator))
         Dim theFinalName As String = allParents(allParents.Length - 1)
 
         ' Can exit if we have just one parent
@@ -179,7 +179,7 @@ Friend Class RequirementIdGenerator
         ' Iterate from last parent
         For i As Integer = ep To 0 Step -1
 
-            theFinalName = allParents(i) + AppState.Project.SecondaryLabel + theFinalName
+            theFinalName = allParents(i) + AppState.Project.ParentSeparator + theFinalName
 
             ' Exit if not numeric and not the prefix
             Dim curNum As Integer
@@ -196,7 +196,7 @@ Friend Class RequirementIdGenerator
         _prefix = AppState.Project.GroupTypes(groupName).DisplayName
         ' The prefix is checked before the separator is appended, and no parent code is used.
         If _prefix = "" Then Return ""
-        _prefix += AppState.Project.PrimaryLabel
+        _prefix += AppState.Project.PrefixSeparator
 
         Return GetNextId("")
     End Function
