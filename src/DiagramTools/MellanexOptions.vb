@@ -62,7 +62,7 @@ Class MellanexOptions
 	''' </summary>
 	Public Sub Initialize()
 		_XrefExist = False
-		ReadPropaty()
+		ReadUserSettings()
 		LoadSetting()
 	End Sub
 
@@ -77,9 +77,9 @@ Class MellanexOptions
 		End If
 
 		'追加した場合で、まだ設定に手を加えていない場合に実行する
-		Using SpecfyDialog As New ModeSpeficyDialog()
+		Using modeDialog As New ModeSpeficyDialog()
 
-			If SpecfyDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
+			If modeDialog.ShowDialog(New ProcessWindow()) <> DialogResult.OK Then
 				Return False
 			End If
 		End Using
@@ -88,7 +88,7 @@ Class MellanexOptions
 		Return True
 	End Function
 
-	Private Sub ReadPropaty()
+	Private Sub ReadUserSettings()
 		'ユーザー設定の読み込み
 		With My.Settings
 			' Values saved under a previous application version are brought over once, before
@@ -118,7 +118,7 @@ Class MellanexOptions
 		Else
 			_XrefExist = True
 			' - EAのバージョンによっては動かないことも多い
-			On Error GoTo col
+			On Error GoTo done
 			' Indexes follow BuildSettingString; fields 3 and 13 are written as fixed values and
 			' not read back. A ';' inside a value shifts every later field.
 			Dim Settings() As String = Split(xref.ToString(), ";")
@@ -136,7 +136,7 @@ Class MellanexOptions
 			PrefixSeparator = Settings(12)
 			AppState.Diagrams = New KeyedEntryList(Settings(14))
 			DataVersion = Settings(15)
-col:
+done:
 		End If
 	End Sub
 

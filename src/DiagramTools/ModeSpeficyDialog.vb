@@ -1,7 +1,7 @@
 Namespace DiagramTools
 Friend Class ModeSpeficyDialog
 
-  Private Sub Button1_Click(sender As Object, e As EventArgs) Handles OkButton.Click
+  Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
     ' Only drawing mode clears IsInstanceModel; choosing modelling leaves its current value unchanged.
     If DrawingRadio.Checked Then
       AppState.Project.IsInstanceModel = False
@@ -9,11 +9,11 @@ Friend Class ModeSpeficyDialog
     Me.Close()
   End Sub
 
-  Private Sub Label2_Click(sender As Object, e As EventArgs) Handles ModelingLabel.Click
+  Private Sub ModelingLabel_Click(sender As Object, e As EventArgs) Handles ModelingLabel.Click
     ModelingRadio.Checked = True
   End Sub
 
-  Private Sub Label1_Click(sender As Object, e As EventArgs) Handles DrawingLabel.Click
+  Private Sub DrawingLabel_Click(sender As Object, e As EventArgs) Handles DrawingLabel.Click
     DrawingRadio.Checked = True
   End Sub
 End Class
