@@ -7,15 +7,15 @@ Namespace DiagramTools
 ''' </summary>
 Module AppState
 
-    Public Initialized As Boolean
+    Public IgnoreNextUpdate As Boolean
     Public Repository As EA.Repository
     Public Project As MellanexOptions
-    Public Report As DiagramSelection
-    Public Diagrams As KeyedEntryList
-    Public Matrix As GuidCache
-    Public Exporter As ElementGuidMap
-    Public DebugMode As Boolean = False
-    Public Cache As New WindowLayoutStore
+    Public Selection As DiagramSelection
+    Public Attributes As KeyedEntryList
+    Public Uuids As GuidCache
+    Public IdsByGuid As ElementGuidMap
+    Public CheckerMode As Boolean = False
+    Public WindowLayouts As New WindowLayoutStore
     Public ElementsById As New Dictionary(Of Integer, Element)
 
     ''' <summary>

@@ -14,7 +14,7 @@ Class AttributeEditDialog
 
     Private Sub AttributeEditDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        atrs = New KeyedEntryList(AppState.Diagrams.ToString())
+        atrs = New KeyedEntryList(AppState.Attributes.ToString())
         loadListbox()
         setControlStatus(False)
 
@@ -78,8 +78,8 @@ Class AttributeEditDialog
         If (checkInput() = False) Then
             Exit Sub
         End If
-        ' AppState.Diagrams is replaced only here, so Cancel leaves it untouched.
-        AppState.Diagrams = New KeyedEntryList(atrs.ToString())
+        ' AppState.Attributes is replaced only here, so Cancel leaves it untouched.
+        AppState.Attributes = New KeyedEntryList(atrs.ToString())
 
         AppState.Project.PersistSettings()
         Me.DialogResult = System.Windows.Forms.DialogResult.OK

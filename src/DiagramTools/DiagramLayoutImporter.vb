@@ -59,7 +59,7 @@ Friend Class DiagramLayoutImporter
 
         If Not p_xDiagram.IsMellanexDiagram() Then Return False
 
-        AppState.Initialized = True
+        AppState.IgnoreNextUpdate = True
         p_xDiagram.SaveDiagram2()
         ' Attributes are not read here, so Caption, Tag and Alias stay unset. Only geometry is
         ' needed for the layout.

@@ -21,7 +21,7 @@ Partial Friend Class DiagramSelection
             End If
 
             'Throw away all old data
-            ResetDiagramNote()
+            ResetFilter()
 
         End If
 
@@ -29,7 +29,7 @@ Partial Friend Class DiagramSelection
         _diagram = diagram
     End Sub
 
-    Public Sub ResetDiagramNote()
+    Public Sub ResetFilter()
         If _diagram Is Nothing Then
             Exit Sub
         End If
@@ -64,7 +64,7 @@ Partial Friend Class DiagramSelection
         If id = "" Then
 
             ' We're deselecting all packages
-            ResetDiagramNote()
+            ResetFilter()
             diagram.ReloadDiagram2()
             Dialogs.ShowWarning(My.Resources.MsgSelectRequirement)
 

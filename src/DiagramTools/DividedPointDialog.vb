@@ -13,7 +13,7 @@ Friend Class DividedPointDialog
     End Sub
 
     Private Sub OnFormLoad(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        AppState.Cache.RestorePosition(Me)
+        AppState.WindowLayouts.RestorePosition(Me)
         ' Any value other than "volatile", including a missing one, is shown as fixed.
         Dim Type As String = _point.GetTaggedValue("type")
 
@@ -31,7 +31,7 @@ Friend Class DividedPointDialog
     End Sub
 
     Private Sub OnFormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        AppState.Cache.SavePosition(Me)
+        AppState.WindowLayouts.SavePosition(Me)
     End Sub
 
     Private Sub Changed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click

@@ -15,7 +15,7 @@ Friend Class ElementDialog
     End Sub
 
     Private Sub ElementDialog_Load(sender As Object, e As EventArgs) Handles Me.Load
-        AppState.Cache.RestorePosition(Me)
+        AppState.WindowLayouts.RestorePosition(Me)
         Me.NameBox.Text = selected_element.Name
         Me.AliasBox.Text = selected_element.Alias
         Me.IdBox.Text = selected_element.TaggedId
@@ -72,7 +72,7 @@ Friend Class ElementDialog
     End Sub
 
     Private Sub ElementDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        AppState.Cache.SavePosition(Me)
+        AppState.WindowLayouts.SavePosition(Me)
     End Sub
 End Class
 End Namespace

@@ -269,8 +269,8 @@ Friend Class ExcelDiagramWriter
                             ' 6 base titles plus 2 requirement attributes give 8 titles, so
                             ' attribute values start in column 8 - 2 + 1 = 7, before the ASIL2
                             ' column is deleted.
-                            Dim attributeColumn As Integer = titles.Length - AppState.Diagrams.CountByTarget("Requirement") + 1
-                            For Each attr As AttributeItem In AppState.Diagrams
+                            Dim attributeColumn As Integer = titles.Length - AppState.Attributes.CountByTarget("Requirement") + 1
+                            For Each attr As AttributeItem In AppState.Attributes
                                 If attr.Target = "Requirement" Then
                                     Dim val As String = ElementTagHelper.GetTaggedValue(element, attr.Name, attr.Value)
                                     Write_Cell_Value2(val, attributeColumn)
@@ -337,8 +337,8 @@ Friend Class ExcelDiagramWriter
         ' The array is grown to hold the attributes. This relies on CountByTarget matching the
         ' number of items the loop below accepts. For example, 4 base titles plus 3 attributes
         ' give length 7, and indices 4 to 6 are filled.
-        ReDim Preserve titles(titles.Length + AppState.Diagrams.CountByTarget(target) - 1)
-        For Each attr As AttributeItem In AppState.Diagrams
+        ReDim Preserve titles(titles.Length + AppState.Attributes.CountByTarget(target) - 1)
+        For Each attr As AttributeItem In AppState.Attributes
             If attr.Target = target Then
                 titles(index) = attr.Name
                 index += 1
@@ -676,7 +676,7 @@ Friend Class ExcelDiagramWriter
         Write_Cell_Value2(AppState.Repository.GetFormatFromField("TXT", element.Notes), requirement_column)
         requirement_column += 1
 
-        For Each attr As AttributeItem In AppState.Diagrams
+        For Each attr As AttributeItem In AppState.Attributes
             If attr.Target = "Element" Then
                 Dim val As String = ElementTagHelper.GetTaggedValue(element, attr.Name, attr.Value)
                 Write_Cell_Value2(val, requirement_column)

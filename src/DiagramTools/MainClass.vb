@@ -26,7 +26,7 @@ Public Class MainClass
         ' Settings of a previous version are brought forward once, before the options object is
         ' created, so they are already in place; later starts keep the current ones.
         My.Settings.UpgradeOnce()
-        AppState.Cache.LoadPositions()
+        AppState.WindowLayouts.LoadPositions()
         AppState.Project = New MellanexOptions
         CheckDatabaseConnection(Repository)
         If bLibraryTooOld Then Return 'Disable Add-in if EA Version is to old.
@@ -79,16 +79,16 @@ Public Class MainClass
         If Not bIsFileOpen Then CheckDatabaseConnection(Repository)
         If bLibraryTooOld Then Return
 
-        AppState.Initialized = False
+        AppState.IgnoreNextUpdate = False
         ' Starting the timer at open suppresses layout for modify notifications in the first
         ' second.
         lastModificationTime = Date.Now
         AppState.Repository = Repository
         AppState.Project.Initialize()
         bIsFileOpen = True
-        AppState.Report = New DiagramSelection
+        AppState.Selection = New DiagramSelection
         currentElement = Nothing
-        AppState.DebugMode = False
+        AppState.CheckerMode = False
         If AppState.Project.ShowReviewView Then
             ShowReviewWindow() 'Open the ReviewWindow if Option is selected
         End If
@@ -100,10 +100,10 @@ Public Class MainClass
         If bLibraryTooOld Then Return
 
         If oView IsNot Nothing Then oView.UpdateStatus(False)
-        If AppState.Report IsNot Nothing Then AppState.Report.ResetDiagramNote()
-        AppState.Report = Nothing
+        If AppState.Selection IsNot Nothing Then AppState.Selection.ResetFilter()
+        AppState.Selection = Nothing
         currentElement = Nothing
-        AppState.DebugMode = False
+        AppState.CheckerMode = False
         UpdateReviewWindowStatus(False)
 
         AppState.ElementsById.Clear() 'Delete ElementCache
@@ -231,7 +231,7 @@ Public Class MainClass
                 Return
             End If
 
-            AppState.Report.ResetDiagramNote()
+            AppState.Selection.ResetFilter()
 
             Select Case ItemName
                 Case My.Resources.MenuSelectElements
@@ -452,10 +452,10 @@ ErrorHandler:
         ' Automatic layout runs only when CalculateAsil is enabled.
         If Not AppState.Project.CalculateAsil Then Return
 
-        ' One notification is consumed and ignored while Initialized is set, and the flag is
+        ' One notification is consumed and ignored while IgnoreNextUpdate is set, and the flag is
         ' cleared, so only the next one is skipped.
-        If AppState.Initialized Then
-            AppState.Initialized = False
+        If AppState.IgnoreNextUpdate Then
+            AppState.IgnoreNextUpdate = False
             Return
         End If
 
@@ -493,14 +493,14 @@ ErrorHandler:
 
             If bLibraryTooOld Then Return
 
-            If AppState.DebugMode Then
-                AppState.Report.ResetDiagramNote()
+            If AppState.CheckerMode Then
+                AppState.Selection.ResetFilter()
             End If
 
             If ot <> EA.ObjectType.otElement Then Return
-            If Not AppState.DebugMode Then Return
+            If Not AppState.CheckerMode Then Return
 
-            AppState.Report.SelectElementByGuid(GUID)
+            AppState.Selection.SelectElementByGuid(GUID)
         End If
     End Sub
 
@@ -606,7 +606,7 @@ ErrorHandler:
 
     Sub EA_OnPostCloseDiagram(ByRef Repository As EA.Repository, ByVal DiagramID As Integer)
         If bLibraryTooOld Then Return
-        If AppState.Report IsNot Nothing Then AppState.Report.ResetDiagramNote()
+        If AppState.Selection IsNot Nothing Then AppState.Selection.ResetFilter()
 
         ' With CalculateAsil on, layout already happens on each modify notification, so closing
         ' lays out only when it is off.

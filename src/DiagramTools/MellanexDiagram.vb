@@ -331,7 +331,7 @@ Partial Friend Class MellanexDiagram
     ''' <param name="pVerbose">Affiche le message de fin de mise à jour</param>
     Public Sub CheckDiagram(Optional pVerbose As Boolean = False)
 
-        AppState.Initialized = True
+        AppState.IgnoreNextUpdate = True
         SaveDiagram2()
 
         With New ElementCollection(Me, False)
@@ -368,7 +368,7 @@ Partial Friend Class MellanexDiagram
         Dim valToSet As String = "1"
         If Not pEnable Then valToSet = "0"
 
-        AppState.Initialized = True
+        AppState.IgnoreNextUpdate = True
         SaveDiagram2()
 
         'Récupération des données
@@ -737,7 +737,7 @@ Partial Friend Class MellanexDiagram
 
             Cursor.Current = Cursors.WaitCursor
 
-            AppState.Initialized = True
+            AppState.IgnoreNextUpdate = True
             AppState.Repository.SaveAllDiagrams()
             Dim cache As New LayoutCache()
             Dim posY As Integer = 0
@@ -837,7 +837,7 @@ Partial Friend Class MellanexDiagram
         If Dialogs.ConfirmYesNo(My.Resources.MsgAddElements) Then
 
             AddElementsFromDiagram(elements, "ELSD", True, True, pStep)
-            AppState.Initialized = True
+            AppState.IgnoreNextUpdate = True
 
         End If
         ' Nesting styles and UpdateAll run even when the user declines the import, so existing

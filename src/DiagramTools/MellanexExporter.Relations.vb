@@ -39,11 +39,11 @@ Partial Friend Class MellanexExporter
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
-                conNode.AddAttribute("source_uuid", AppState.Matrix.GetGuid(startRequirementID))
-                conNode.AddAttribute("target_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
-                ' AppState.Exporter is indexed by uuid, not by element ID.
-                conNode.AddAttribute("source_id", AppState.Exporter(AppState.Matrix.GetGuid(startRequirementID)))
-                conNode.AddAttribute("target_id", AppState.Exporter(AppState.Matrix.GetGuid(conn.SupplierId)))
+                conNode.AddAttribute("source_uuid", AppState.Uuids.GetGuid(startRequirementID))
+                conNode.AddAttribute("target_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
+                ' AppState.IdsByGuid is indexed by uuid, not by element ID.
+                conNode.AddAttribute("source_id", AppState.IdsByGuid(AppState.Uuids.GetGuid(startRequirementID)))
+                conNode.AddAttribute("target_id", AppState.IdsByGuid(AppState.Uuids.GetGuid(conn.SupplierId)))
 
             Case "GroupPair"
                 conNode = relationtype.AddElement("requirementGroupPairing")
@@ -70,11 +70,11 @@ Partial Friend Class MellanexExporter
                 ' The requirement group is always written as parent, whichever end it was drawn
                 ' from.
                 If clientElem.Stereotype.Contains("RequirementGroup") Then
-                    conNode.AddAttribute("parent_uuid", AppState.Matrix.GetGuid(conn.ClientId))
-                    conNode.AddAttribute("child_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                    conNode.AddAttribute("parent_uuid", AppState.Uuids.GetGuid(conn.ClientId))
+                    conNode.AddAttribute("child_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
                 Else
-                    conNode.AddAttribute("parent_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
-                    conNode.AddAttribute("child_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                    conNode.AddAttribute("parent_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
+                    conNode.AddAttribute("child_uuid", AppState.Uuids.GetGuid(conn.ClientId))
                 End If
 
             Case "Leading"
@@ -87,10 +87,10 @@ Partial Friend Class MellanexExporter
                 ' The NFSR or SRInstance end is the constraint. The other end is a proxy element,
                 ' and its classifier GUID is used as the constraint target.
                 If clientElem.Stereotype.Contains("NFSR") Or clientElem.Stereotype.Contains("SRInstance") Then
-                    conNode.AddAttribute("constraint_uuid", AppState.Matrix.GetGuid(conn.ClientId))
+                    conNode.AddAttribute("constraint_uuid", AppState.Uuids.GetGuid(conn.ClientId))
                     conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.SupplierId))
                 Else
-                    conNode.AddAttribute("constraint_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                    conNode.AddAttribute("constraint_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
                     conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.ClientId))
                 End If
 
@@ -99,8 +99,8 @@ Partial Friend Class MellanexExporter
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
-                conNode.AddAttribute("source_uuid", AppState.Matrix.GetGuid(conn.ClientId))
-                conNode.AddAttribute("target_uuid", AppState.Matrix.GetGuid(conn.SupplierId))
+                conNode.AddAttribute("source_uuid", AppState.Uuids.GetGuid(conn.ClientId))
+                conNode.AddAttribute("target_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
 
             Case Else
                 ' Improve when add new connector

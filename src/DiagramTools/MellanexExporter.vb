@@ -35,7 +35,7 @@ Partial Friend Class MellanexExporter
             Return False
         End If
 
-        AppState.Exporter = New ElementGuidMap()
+        AppState.IdsByGuid = New ElementGuidMap()
 
         '------------------------------------------------------------
         ' 出力すべき情報を収集する
@@ -88,7 +88,7 @@ Partial Friend Class MellanexExporter
 
     Public Sub ExportDiagram(reldia As MellanexDiagram)
         ' Lookup tables and the duplicate list are reset for each diagram.
-        AppState.Matrix = New GuidCache()
+        AppState.Uuids = New GuidCache()
         instanceNames = New List(Of String)
         neoJudge = New IdSet()
         Me.selecteddiagram = reldia
@@ -194,7 +194,7 @@ Partial Friend Class MellanexExporter
             ' Nothing for unsupported types or stereotypes and for elements already written.
             If targeBi Is Nothing Then Continue For
 
-            AppState.Matrix.Register(tempele.ElementID, targeBi.GetAttribute("uuid"))
+            AppState.Uuids.Register(tempele.ElementID, targeBi.GetAttribute("uuid"))
             targeBi.AddGraphicsInfo(drow)
 
             ' In instance mode, tagged values and parent requirements are read from the
@@ -378,7 +378,7 @@ Partial Friend Class MellanexExporter
     End Sub
 
     Private Function TruingNamespace(n As Integer) As String
-        Return AppState.Matrix.GetGuid(n)
+        Return AppState.Uuids.GetGuid(n)
     End Function
 
     ''' <summary>
@@ -434,7 +434,7 @@ Partial Friend Class MellanexExporter
     Private Sub GetGuid(ByRef tempele As EA.Element)
         Dim gid As String = ElementTagHelper.GetTaggedValue(tempele, "SyncUUID", "")
         If gid = "" Then Return
-        AppState.Matrix.Register(tempele.ElementID, gid)
+        AppState.Uuids.Register(tempele.ElementID, gid)
     End Sub
 
 #End Region

@@ -134,7 +134,7 @@ Class MellanexOptions
 			KeepAllParents = CBool(Settings(10))
 			GroupTypesInProject = Settings(11)
 			PrefixSeparator = Settings(12)
-			AppState.Diagrams = New KeyedEntryList(Settings(14))
+			AppState.Attributes = New KeyedEntryList(Settings(14))
 			DataVersion = Settings(15)
 done:
 		End If
@@ -176,7 +176,7 @@ done:
 
 	Private Function BuildSettingString() As String
 		' Field order must match the indexes read in LoadSetting.
-		Return $"{IdPrefix};{IsInstanceModel};{SrTypes};FALSE;{AutoNumber};{UseParentIds};{ParentSeparator};{NumberDigits};{ColorizeInstances};{InheritAsil};{KeepAllParents};{GroupTypes};{PrefixSeparator};False;{AppState.Diagrams};{DataVersion};;"
+		Return $"{IdPrefix};{IsInstanceModel};{SrTypes};FALSE;{AutoNumber};{UseParentIds};{ParentSeparator};{NumberDigits};{ColorizeInstances};{InheritAsil};{KeepAllParents};{GroupTypes};{PrefixSeparator};False;{AppState.Attributes};{DataVersion};;"
 	End Function
 
 	Private Sub ClearSetting()
@@ -196,7 +196,7 @@ done:
 		PrefixSeparator = "-"
 		InheritAsil = False
 		DataVersion = My.Resources.DataVersion
-		AppState.Diagrams = New KeyedEntryList("")
+		AppState.Attributes = New KeyedEntryList("")
 	End Sub
 End Class
 End Namespace

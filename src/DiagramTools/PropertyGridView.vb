@@ -124,11 +124,11 @@ Friend Class PropertyGridView
         Return -1
     End Function
     Public Sub LoadElementProperties(ByRef elem As ElementEditor)
-        If AppState.Diagrams Is Nothing Then
+        If AppState.Attributes Is Nothing Then
             Return
         End If
 
-        For Each attr As AttributeItem In AppState.Diagrams
+        For Each attr As AttributeItem In AppState.Attributes
             If attr.Target <> "Element" Then
                 Continue For
             End If
@@ -144,11 +144,11 @@ Friend Class PropertyGridView
 
     End Sub
     Public Sub LoadRequirementProperties(Optional ByRef requirement As ElementWrapper = Nothing)
-        If AppState.Diagrams Is Nothing Then
+        If AppState.Attributes Is Nothing Then
             Return
         End If
 
-        For Each attr As AttributeItem In AppState.Diagrams
+        For Each attr As AttributeItem In AppState.Attributes
             If attr.Target <> "Requirement" Then
                 Continue For
             End If
@@ -173,7 +173,7 @@ Friend Class PropertyGridView
                 Continue For
             End If
             ' A grid loaded for several kinds of element also holds rows of other targets.
-            If AppState.Diagrams.FindItem(row.Cells(0).Value).Target <> "Requirement" Then
+            If AppState.Attributes.FindItem(row.Cells(0).Value).Target <> "Requirement" Then
                 Continue For
             End If
             requirement.SetTaggedValue(row.Cells(0).Value, row.Cells(1).Value, True)
@@ -188,7 +188,7 @@ Friend Class PropertyGridView
                row.Cells(1).Value.ToString = My.Resources.StringUnchange Then
                 Continue For
             End If
-            If AppState.Diagrams.FindItem(row.Cells(0).Value).Target <> "Element" Then
+            If AppState.Attributes.FindItem(row.Cells(0).Value).Target <> "Element" Then
                 Continue For
             End If
             element.SetTaggedValue(row.Cells(0).Value, row.Cells(1).Value, True)

@@ -24,7 +24,7 @@ Friend Class RequirementDialog
     End Sub
 
     Private Sub RequirementDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        AppState.Cache.RestorePosition(Me)
+        AppState.WindowLayouts.RestorePosition(Me)
 
         NameTextBox.Text = _Adapter.Name
         AliasTextBox.Text = _Adapter.Alias
@@ -159,7 +159,7 @@ Friend Class RequirementDialog
     ''' The position is saved on every close, including Cancel.
     ''' </summary>
     Private Sub RequirementDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        AppState.Cache.SavePosition(Me)
+        AppState.WindowLayouts.SavePosition(Me)
     End Sub
 
     Private Sub ReferenceButton_Click(sender As Object, e As EventArgs) Handles ReferenceButton.Click

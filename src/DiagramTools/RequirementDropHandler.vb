@@ -35,7 +35,7 @@ Friend Class RequirementDropHandler
 			' Instances are only created on SRSD, SRAD and SCD diagrams.
 			If Diag.DiagramKind <> "SRSD" And Diag.DiagramKind <> "SRAD" And Diag.DiagramKind <> "SCD" Then Return False
 			
-			AppState.Initialized = True
+			AppState.IgnoreNextUpdate = True
 			Diag.SaveDiagram2()
 			packageHandle = New PackageHandle(Diag.PackageId)
 			' The instance object goes into the package that owns the diagram.
@@ -66,7 +66,7 @@ Friend Class RequirementDropHandler
 			If newObj.Type <> "Requirement" Or newObj.HasStereotype("MELLANEX::SR") = False And newObj.HasStereotype("MELLANEX::NFSR") = False Then Return False
 			' DroppedID later becomes ParentID, so a drop with ID 0 is ignored.
 			If Info.Get("DroppedID").Value = "0" Then Return False
-			AppState.Initialized = True
+			AppState.IgnoreNextUpdate = True
 			Diag.SaveDiagram2()
 			'Verhindern einer Doppelinstanziierung
 			If Diag.GetObjectWrapper(newObj.ElementID) Is Nothing = False Then

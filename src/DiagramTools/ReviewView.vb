@@ -5,8 +5,8 @@ Public Class ReviewView
 
     Public Sub UpdateStatus(enable As Boolean)
         ' Assigning Checked raises CheckedChanged only when the value differs, which also resets
-        ' the filter and writes the same value back to AppState.DebugMode.
-        CheckBoxChecker.Checked = AppState.DebugMode
+        ' the filter and writes the same value back to AppState.CheckerMode.
+        CheckBoxChecker.Checked = AppState.CheckerMode
 
         If Not enable Then
             ChangeEnableStatus(False)
@@ -21,7 +21,7 @@ Public Class ReviewView
     End Sub
 
     Private Sub ApplyFilter()
-        AppState.Report.SelectDiagramObjects(CheckBoxSR.Checked, CheckBoxElement.Checked, CheckBoxReqGroup.Checked, CheckBoxNote.Checked, CheckBoxOther.Checked, TextBoxSearchTerm.Text)
+        AppState.Selection.SelectDiagramObjects(CheckBoxSR.Checked, CheckBoxElement.Checked, CheckBoxReqGroup.Checked, CheckBoxNote.Checked, CheckBoxOther.Checked, TextBoxSearchTerm.Text)
     End Sub
 
     Private Sub ButtonCheckAll_Click(sender As Object, e As EventArgs) Handles ButtonCheckAll.Click
@@ -52,9 +52,9 @@ Public Class ReviewView
     End Sub
 
     Private Sub ButtonReset_Click(sender As Object, e As EventArgs) Handles ButtonReset.Click
-        If AppState.Report Is Nothing Then Return
+        If AppState.Selection Is Nothing Then Return
 
-        AppState.Report.ResetDiagramNote()
+        AppState.Selection.ResetFilter()
 
         For Each item As Control In GroupBoxTarget.Controls
             If TypeOf item Is CheckBox Then
@@ -70,7 +70,7 @@ Public Class ReviewView
 #Region "Checker"
     Private Sub CheckBoxChecker_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBoxChecker.CheckedChanged
         ' The filter is reset before its controls are disabled, so checker mode starts with all
-        ' kinds ticked and an empty search term. If AppState.Report is Nothing, the reset returns
+        ' kinds ticked and an empty search term. If AppState.Selection is Nothing, the reset returns
         ' early and the controls keep their values.
         ButtonReset_Click(sender, e)
 
@@ -85,7 +85,7 @@ Public Class ReviewView
         ButtonApply.Enabled = Not status
         ButtonReset.Enabled = Not status
 
-        AppState.DebugMode = status
+        AppState.CheckerMode = status
     End Sub
 
     ''' <summary>

@@ -79,7 +79,7 @@ Friend Class SimpleDialog
     End Sub
 
     Private Sub SimpleDialog_Load(sender As Object, e As EventArgs) Handles Me.Load
-        AppState.Cache.RestorePosition(Me)
+        AppState.WindowLayouts.RestorePosition(Me)
         tracker = MellanexDiagram.FromCurrentDiagram()
 
         If Not tracker.IsMellanexDiagram() Then
@@ -127,7 +127,7 @@ Friend Class SimpleDialog
     End Sub
 
     Private Sub SimpleDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        AppState.Cache.SavePosition(Me)
+        AppState.WindowLayouts.SavePosition(Me)
     End Sub
 
     Private Sub ComboBoxSubType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxSubType.SelectedIndexChanged

@@ -12,7 +12,7 @@ Friend Class UpdateMultiPropertiesDialog
     End Sub
 
     Private Sub UpdateMultiPropertiesDialog_Load(sender As Object, e As EventArgs) Handles Me.Load
-        AppState.Cache.RestorePosition(Me)
+        AppState.WindowLayouts.RestorePosition(Me)
         _diagram = MellanexDiagram.FromCurrentDiagram()
         If _diagram.SelectedElements.Any(Function(selected) AppState.IsRequirementElement(selected)) Then
             Me.AttributeGrid.LoadRequirementProperties(Nothing)
@@ -46,7 +46,7 @@ Friend Class UpdateMultiPropertiesDialog
     End Sub
 
     Private Sub UpdateMultiPropertiesDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        AppState.Cache.SavePosition(Me)
+        AppState.WindowLayouts.SavePosition(Me)
     End Sub
 End Class
 End Namespace

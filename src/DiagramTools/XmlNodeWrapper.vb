@@ -131,12 +131,12 @@ Partial Friend Class XmlNodeWrapper
         Next
     End Sub
     ''' <summary>
-    ''' The parent's uuid must already be in AppState.Matrix, and this node must already carry a uuid
+    ''' The parent's uuid must already be in AppState.Uuids, and this node must already carry a uuid
     ''' attribute. CreateUUID must therefore run first for both. parent_uuid is
     ''' written even when empty.
     ''' </summary>
     Public Sub AddParentReference(ByVal parentID As Integer, ByVal suffix As String)
-        Dim parentUUID As String = AppState.Matrix.GetGuid(parentID)
+        Dim parentUUID As String = AppState.Uuids.GetGuid(parentID)
         Me.AddAttribute("parent_uuid", parentUUID)
         If parentUUID = "" Then Return
         Dim relationNode As XmlNodeWrapper = Me.ParentNode
@@ -145,8 +145,8 @@ Partial Friend Class XmlNodeWrapper
         Dim childUUID As String = Me._Node.Attributes("uuid").Value
         containerNode.AddAttribute("parent_uuid", parentUUID)
         containerNode.AddAttribute("child_uuid", childUUID)
-        containerNode.SetAttribute("parent_id", AppState.Exporter.Item(parentUUID))
-        containerNode.SetAttribute("child_id", AppState.Exporter.Item(childUUID))
+        containerNode.SetAttribute("parent_id", AppState.IdsByGuid.Item(parentUUID))
+        containerNode.SetAttribute("child_id", AppState.IdsByGuid.Item(childUUID))
     End Sub
 
     Private Function ParentNode() As XmlNodeWrapper
@@ -188,8 +188,8 @@ Partial Friend Class XmlNodeWrapper
         ' registered so children can find it as their parent.
         If syncuuid = "" Then syncuuid = elem.ElementGUID
         Me.SetAttribute("uuid", syncuuid)
-        AppState.Matrix.Register(elem.ElementID, syncuuid)
-        Me.SetAttribute("id", AppState.Exporter.Item(elem.ElementGUID))
+        AppState.Uuids.Register(elem.ElementID, syncuuid)
+        Me.SetAttribute("id", AppState.IdsByGuid.Item(elem.ElementGUID))
         Me.SetAttribute("name", elem.Name)
         Me.SetAttribute("text", elem.Notes)
     End Sub
@@ -205,7 +205,7 @@ Partial Friend Class XmlNodeWrapper
         ' As for elements, SyncUUID wins for uuid while the GUID keys the id lookup.
         If syncuuid = "" Then syncuuid = conn.ConnectorGuid
         Me.SetAttribute("uuid", syncuuid)
-        Me.SetAttribute("id", AppState.Exporter.Item(conn.ConnectorGuid))
+        Me.SetAttribute("id", AppState.IdsByGuid.Item(conn.ConnectorGuid))
     End Sub
 
 End Class
