@@ -5,22 +5,22 @@ Class ColorEntry
 #Region "Variables"
 
 
-    Private _displayName As String
+    Private _idPrefix As String
 
 #End Region
 
 #Region "Properties"
  
 
-    Public Property ColorName() As String
+    Public Property DisplayName() As String
         Get
-            Return _colorName
+            Return _displayName
         End Get
         Set(ByVal value As String)
-            _colorName = value
+            _displayName = value
         End Set
     End Property
-    Private _colorName As String
+    Private _displayName As String
 
     ''' <summary>
     ''' The stored object itself is returned, and calling Parse on it changes this entry's colour.
@@ -35,18 +35,18 @@ Class ColorEntry
     End Property
     Private _color As ColorValue
 
-    Public Property DisplayName() As String
+    Public Property IdPrefix() As String
         Get
             ' Nothing compares equal to "" in Visual Basic, so an unset display name also falls
             ' back to the type name.
-            If _displayName = "" Then ' Set the default regex value, it's the name
+            If _idPrefix = "" Then
                 Return _name
             Else
-                Return _displayName
+                Return _idPrefix
             End If
         End Get
         Set(ByVal value As String)
-            _displayName = value
+            _idPrefix = value
         End Set
     End Property
 
@@ -54,14 +54,14 @@ Class ColorEntry
 
 
     ''' <summary>
-    ''' Constructor, create a ZType with default color
+    ''' Constructor, create a requirement type with the default color
     ''' </summary>
-    ''' <param name="as_this">Name of ZType</param>
+    ''' <param name="as_this">Name of the requirement type</param>
 
     Public Sub New(ByVal as_this As String)
         'intialize variables
         _name = as_this
-        ' Each entry gets its own ColorValue holding Color.Empty, so ParseColors can call
+        ' Each entry gets its own ColorValue holding Color.Empty, so ParseDefinition can call
         ' Color.Parse right after construction.
         Color = New ColorValue()
     End Sub

@@ -34,7 +34,7 @@ Class ColorScheme
             as_this = My.Resources.StringDefaultReqType
         End If
 
-        ParseColors(as_this)
+        ParseDefinition(as_this)
     End Sub
 
 #End Region
@@ -65,9 +65,9 @@ Class ColorScheme
         Dim strlist As String = ""
         For Each Type As String In _entries.Keys
             Dim stDef As ColorEntry = _entries(Type)
-            ' Writes the format ParseColors reads. The colour goes through ColorValue.ToString, so
+            ' Writes the format ParseDefinition reads. The colour goes through ColorValue.ToString, so
             ' its components are comma separated.
-            strlist += String.Format("{0}:{1}={2}={3}#", Type, stDef.ColorName, stDef.Color, stDef.DisplayName)
+            strlist += String.Format("{0}:{1}={2}={3}#", Type, stDef.DisplayName, stDef.Color, stDef.IdPrefix)
         Next
 
         Return strlist
@@ -77,8 +77,8 @@ Class ColorScheme
     ''' Modify the list with the new string
     ''' </summary>
 
-    Public Sub ParseColors(ByVal as_this As String)
-        ' Entries are separated by "#" and each reads "Key:ColorName=Color=DisplayName", e.g.
+    Public Sub ParseDefinition(ByVal as_this As String)
+        ' Entries are separated by "#" and each reads "Key:DisplayName=Color=IdPrefix", e.g.
         ' "SR:Safety=255,0,0=Label#". Pieces lacking "=" or ":" are skipped.
         _entries.Clear()
 
@@ -95,7 +95,7 @@ Class ColorScheme
             'the key
             Dim key As String = tab(0).Split(":"c)(0)
             Dim zdef As New ColorEntry(key)
-            zdef.ColorName = tab(0).Split(":"c)(1)
+            zdef.DisplayName = tab(0).Split(":"c)(1)
 
             'the color, if empty, took the existing color
             If tab(1).Trim.Length = 0 Then
@@ -105,7 +105,7 @@ Class ColorScheme
             End If
 
             If tab.Length > 2 Then
-                zdef.DisplayName = tab(2)
+                zdef.IdPrefix = tab(2)
             End If
 
             ' A key repeated in the string makes Add throw, and the entries parsed so far stay in
@@ -139,13 +139,13 @@ Class ColorScheme
     ''' Return the different types sort by it representation in string
     ''' </summary>
 
-    Public Function GetColorNames() As String
+    Public Function GetDisplayNames() As String
         Dim strBuf As String = ""
         For Each key As String In _entries.Keys
             Dim buf As ColorEntry = _entries(key)
             ' Names are listed in dictionary enumeration order, each followed by ";", including
             ' the last.
-            strBuf += String.Format("{0};", buf.ColorName)
+            strBuf += String.Format("{0};", buf.DisplayName)
         Next
 
         Return strBuf
@@ -189,7 +189,7 @@ Class ColorScheme
             If Not _entries.ContainsKey(as_this) Then
                 Return as_this
             Else
-                Return _entries(as_this).ColorName
+                Return _entries(as_this).DisplayName
             End If
         End If
     End Function
@@ -199,13 +199,13 @@ Class ColorScheme
     ''' </summary>
 
     Public Function ToKey(ByVal as_this As String) As String
-        ' This is the inverse of ToDisplayValue. The first entry with a matching ColorName wins,
+        ' This is the inverse of ToDisplayValue. The first entry with a matching DisplayName wins,
         ' and unmatched names are returned unchanged.
         If as_this = My.Resources.TypeConstraint Then
             Return "NFSR"
         Else
             For Each key As String In _entries.Keys
-                If _entries(key).ColorName = as_this Then
+                If _entries(key).DisplayName = as_this Then
                     Return key
                 End If
             Next
@@ -257,7 +257,7 @@ Class ColorScheme
     ''' </summary>
 
     Public Sub UpdateEntry(ByVal as_this As String, ByVal as_name As String, _
-                         ByVal as_color As Color, ByVal as_regex As String)
+                         ByVal as_color As Color, ByVal as_idPrefix As String)
         If Not _entries.ContainsKey(as_this) Then
             Return
         End If
@@ -265,9 +265,9 @@ Class ColorScheme
         ' ColorEntry is a class, so changing it in place also updates references already handed
         ' out by Item.
         Dim koc As ColorEntry = _entries(as_this)
-        koc.ColorName = as_name
+        koc.DisplayName = as_name
         koc.Color = as_color
-        koc.DisplayName = as_regex
+        koc.IdPrefix = as_idPrefix
 
     End Sub
 

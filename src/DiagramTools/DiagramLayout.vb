@@ -223,7 +223,7 @@ Friend Class DiagramLayout
         If AppState.Project.GroupTypes Is Nothing Then Return False
         If Not AppState.Project.GroupTypes.Contains(subtype) Then Return False
 
-        Dim highlightColor As Integer = AppState.Project.GroupTypes.Item(subtype).Settings.ToBgr()
+        Dim highlightColor As Integer = AppState.Project.GroupTypes.Item(subtype).Color.ToBgr()
         Dim objectIds As New IdSet
         Dim connectorIds As New IdSet
 

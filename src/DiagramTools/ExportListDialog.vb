@@ -59,7 +59,7 @@ Friend Class ExportListDialog
 
         Dim reqTypText As String
         If AppState.Project.ShowDisplayName Then
-            reqTypText = AppState.Project.SrTypes.GetColorNames()
+            reqTypText = AppState.Project.SrTypes.GetDisplayNames()
         Else
             reqTypText = AppState.Project.SrTypes.GetKeys()
         End If

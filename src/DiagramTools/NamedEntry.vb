@@ -4,30 +4,30 @@ Namespace DiagramTools
 ''' </summary>
 Friend Class NamedEntry
 
-    Private _displayName As String
+    Private _idPrefix As String
 
     Public Property Name As String
-    Public Property Settings As ColorValue
+    Public Property Color As ColorValue
 
     Public Sub New(ByVal entryName As String)
         Name = entryName
-        ' Settings is never Nothing after construction.
-        Settings = New ColorValue
+        ' Color is never Nothing after construction.
+        Color = New ColorValue
     End Sub
 
     ''' <summary>
     ''' Anzeigename, wenn leer der Name
     ''' </summary>
-    Public Property DisplayName As String
+    Public Property IdPrefix As String
         Get
             ' Falls back to Name when the display name is unset, Nothing or empty.
-            If _displayName = "" Then
+            If _idPrefix = "" Then
                 Return Name
             End If
-            Return _displayName
+            Return _idPrefix
         End Get
         Set(value As String)
-            _displayName = value
+            _idPrefix = value
         End Set
     End Property
 End Class

@@ -72,7 +72,7 @@ Friend Class RequirementDialog
                     typeList = "NFSR"
                 End If
             ElseIf AppState.Project.ShowDisplayName Then
-                typeList = AppState.Project.SrTypes.GetColorNames()
+                typeList = AppState.Project.SrTypes.GetDisplayNames()
             Else
                 typeList = AppState.Project.SrTypes.GetKeys()
             End If

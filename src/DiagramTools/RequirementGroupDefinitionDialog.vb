@@ -86,8 +86,8 @@ Friend Class RequirementGroupDefinitionDialog
             enableFields(True)
             Dim type As NamedEntry = typesDictionary(CStr(GroupListBox.Items(lastSelectedValue)))
             NameTextBox.Text = type.Name
-            reqColor = CType(type.Settings, Color)
-            IdTextBox.Text = type.DisplayName
+            reqColor = CType(type.Color, Color)
+            IdTextBox.Text = type.IdPrefix
             OkButton.Enabled = True
         End If
     End Sub

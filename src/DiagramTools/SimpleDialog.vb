@@ -137,7 +137,7 @@ Friend Class SimpleDialog
         If mElement.Stereotype <> "RequirementGroup" Then Return
         Dim stereotype As NamedEntry = AppState.Project.GroupTypes(ComboBoxSubType.Text)
         If stereotype Is Nothing Then Return
-        If AppState.Project.GroupTypes(ComboBoxSubType.Text).DisplayName = "" Then Return
+        If AppState.Project.GroupTypes(ComboBoxSubType.Text).IdPrefix = "" Then Return
         If TextBoxId.Text <> "" Then Return
         If Not Dialogs.ConfirmYesNo(My.Resources.MsgAutoId) Then Return
         Dim autoNumber As New RequirementIdGenerator

@@ -2,7 +2,7 @@ Imports System.Drawing
 
 Namespace DiagramTools
 ''' <summary>
-''' Named entries kept as one string of "name=settings=displayname#" items. Load reads this form and
+''' Named entries kept as one string of "name=color=idprefix#" items. Load reads this form and
 ''' ToString writes it back.
 ''' </summary>
 Friend Class TagRegistry
@@ -41,7 +41,7 @@ Friend Class TagRegistry
     Public Overrides Function ToString() As String
         Dim result As String = ""
         For Each v As NamedEntry In _entries.Values
-            result &= $"{v.Name}={v.Settings}={v.DisplayName}#"
+            result &= $"{v.Name}={v.Color}={v.IdPrefix}#"
         Next
         Return result
     End Function
@@ -55,8 +55,8 @@ Friend Class TagRegistry
             Dim itemParts() = item.Trim.Split("="c)
             Dim entryName = itemParts(0)
             Dim entry As New NamedEntry(entryName)
-            entry.Settings.Parse(itemParts(1))
-            entry.DisplayName = itemParts(2)
+            entry.Color.Parse(itemParts(1))
+            entry.IdPrefix = itemParts(2)
             _entries.Add(entryName, entry)
         Next
     End Sub
@@ -90,11 +90,11 @@ Friend Class TagRegistry
         _entries.Remove(key)
     End Sub
 
-    Public Sub UpdateTag(key As String, color As Color, displayName As String)
+    Public Sub UpdateTag(key As String, color As Color, idPrefix As String)
         If Not _entries.ContainsKey(key) Then Exit Sub
         With _entries.Item(key)
-            .Settings = color
-            .DisplayName = displayName
+            .Color = color
+            .IdPrefix = idPrefix
         End With
     End Sub
 

@@ -49,7 +49,7 @@ Friend Class TypeDefinitionDialog
             Dim typStr As ColorEntry = selType(type)
 
             'Found Type and is not empty?
-            If (typStr IsNot Nothing AndAlso type <> "") AndAlso typStr.ColorName <> "" Then
+            If (typStr IsNot Nothing AndAlso type <> "") AndAlso typStr.DisplayName <> "" Then
                 'Valid characters
                 If Not System.Text.RegularExpressions.Regex.IsMatch(type, "^[A-Za-z]+$") Then
                     Dialogs.ShowWarning(String.Format(My.Resources.ErrorAlphabetOnly, type))
@@ -58,19 +58,19 @@ Friend Class TypeDefinitionDialog
                 End If
 
                 'Valid display name
-                If System.Text.RegularExpressions.Regex.IsMatch(typStr.ColorName, "[:;#,=]") Then
-                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorInvalidCharDisplayName, typStr.ColorName))
+                If System.Text.RegularExpressions.Regex.IsMatch(typStr.DisplayName, "[:;#,=]") Then
+                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorInvalidCharDisplayName, typStr.DisplayName))
                     TypeListBox.SelectedIndex = iterator
                     Exit Sub
                 End If
 
                 'Overwriting SR or NFSR
                 If type = "SR" Or type = "NFSR" Then
-                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorReservedName, typStr.ColorName))
+                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorReservedName, typStr.DisplayName))
                     TypeListBox.SelectedIndex = iterator
                     Exit Sub
                 End If
-            ElseIf typStr Is Nothing OrElse type = "" OrElse typStr.ColorName = "" Then
+            ElseIf typStr Is Nothing OrElse type = "" OrElse typStr.DisplayName = "" Then
                 Dialogs.ShowWarning(My.Resources.ErrorNotSpecifiedName)
                 TypeListBox.SelectedIndex = iterator
                 Exit Sub
@@ -84,7 +84,7 @@ Friend Class TypeDefinitionDialog
             'Done
             Dialogs.ShowInfo(My.Resources.MsgRestartEa)
             ' Settings are only written back after every item has passed the checks.
-            AppState.Project.SrTypes.ParseColors(selType.ToString)
+            AppState.Project.SrTypes.ParseDefinition(selType.ToString)
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
         End If
@@ -119,9 +119,9 @@ Friend Class TypeDefinitionDialog
             'Get from Type Definitions
             Dim infoA As ColorEntry = selType(NameTextBox.Text)
             If infoA Is Nothing Then Exit Sub
-            DisplayNameTextBox.Text = infoA.ColorName
+            DisplayNameTextBox.Text = infoA.DisplayName
             Color1 = CType(infoA.Color, Color)
-            IdTextBox.Text = infoA.DisplayName
+            IdTextBox.Text = infoA.IdPrefix
 
             OkButton.Enabled = True
         End If

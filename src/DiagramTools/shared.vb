@@ -27,7 +27,7 @@ Friend Class RequirementIdGenerator
         If entry Is Nothing Then Return False
         ' The separator is appended before the empty check, so this fails only when both parts are
         ' empty.
-        _prefix = entry.DisplayName & AppState.Project.PrefixSeparator
+        _prefix = entry.IdPrefix & AppState.Project.PrefixSeparator
         If _prefix = "" Then Return False
 
         Dim wrapper As New ElementWrapper(element)
@@ -193,7 +193,7 @@ Friend Class RequirementIdGenerator
     Public Function GenerateId(ByRef element As Element, groupName As String) As String
         ' Get the prefix for this stereotype
         _targetElement = element
-        _prefix = AppState.Project.GroupTypes(groupName).DisplayName
+        _prefix = AppState.Project.GroupTypes(groupName).IdPrefix
         ' The prefix is checked before the separator is appended, and no parent code is used.
         If _prefix = "" Then Return ""
         _prefix += AppState.Project.PrefixSeparator
