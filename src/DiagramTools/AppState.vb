@@ -172,7 +172,7 @@ Module AppState
     ''' so if a localized text equals a stored name, the first matching case wins. Anything
     ''' unmatched returns the localized "none".
     ''' </summary>
-    Public Function MapColorName(ac_value As String) As String
+    Public Function MapDisplayText(ac_value As String) As String
         Select Case ac_value
             Case My.Resources.Resources.StringNone : Return "none"
             Case "none" : Return My.Resources.Resources.StringNone
@@ -207,15 +207,15 @@ Module AppState
 
         ' For example, "a=1;SOID=5;;b=2" gives "a=1;b=2;". The result always ends with ";".
         ' StartsWith is not trimmed, so " SOID=" is kept.
-        For Each ls_stereo As String In as_TVString.Split(";"c)
-            If ls_stereo.Trim = "" Then
+        For Each ls_part As String In as_TVString.Split(";"c)
+            If ls_part.Trim = "" Then
                 Continue For
 
-            ElseIf ls_stereo.StartsWith("SOID=") Or ls_stereo.StartsWith("EOID=") Or ls_stereo.StartsWith("DUID=") Then
+            ElseIf ls_part.StartsWith("SOID=") Or ls_part.StartsWith("EOID=") Or ls_part.StartsWith("DUID=") Then
                 Continue For
 
             Else
-                ls_result &= String.Format("{0};", ls_stereo)
+                ls_result &= String.Format("{0};", ls_part)
             End If
         Next
 

@@ -109,7 +109,7 @@ Class AttributeEditDialog
         setControlStatus(True)
         TextBoxName.Text = ListBoxAttributes.Items(index)
         atr = atrs.FindItem(TextBoxName.Text)
-        ComboBoxTarget.Text = AppState.MapColorName(atr.Target)
+        ComboBoxTarget.Text = AppState.MapDisplayText(atr.Target)
         Select Case atr.Type
             Case ""
                 ComboBoxType.Text = My.Resources.Resources.StringValue
@@ -152,7 +152,7 @@ Class AttributeEditDialog
             ' Each setter throws on an empty name or on ':', ';' or '#'. Fields assigned before
             ' the throwing one keep their new values.
             atr.Name = n
-            atr.Target = AppState.MapColorName(ComboBoxTarget.Text)
+            atr.Target = AppState.MapDisplayText(ComboBoxTarget.Text)
             Select Case ComboBoxType.Text
                 Case My.Resources.Resources.StringValue
                     atr.Type = ""

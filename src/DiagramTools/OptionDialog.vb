@@ -40,7 +40,7 @@ Friend Class OptionDialog
             .CalculateAsil = Me.CheckBoxAutoUpdateASIL.Checked
             .CheckRule = Me.CheckBoxDuplicateInteraction.Checked
             .ShowDisplayName = Me.CheckBoxShowDisplayName.Checked
-            .DividedPointType = AppState.MapColorName(Me.ComboBoxDividedPointType.Text)
+            .DividedPointType = AppState.MapDisplayText(Me.ComboBoxDividedPointType.Text)
             .AutoNumber = Me.CheckBoxAutoID.Checked
             .UseParentIds = Me.CheckBoxInheritID.Checked
             .KeepAllParents = Me.CheckBoxInheritFromRoot.Checked
@@ -80,7 +80,7 @@ Friend Class OptionDialog
             Me.CheckBoxAutoUpdateASIL.Checked = .CalculateAsil
             Me.CheckBoxDuplicateInteraction.Checked = .CheckRule
             Me.CheckBoxShowDisplayName.Checked = .ShowDisplayName
-            Me.ComboBoxDividedPointType.Text = AppState.MapColorName(.DividedPointType)
+            Me.ComboBoxDividedPointType.Text = AppState.MapDisplayText(.DividedPointType)
 
             Me.CheckBoxAutoID.Checked = .AutoNumber
             Me.CheckBoxInheritID.Checked = .UseParentIds

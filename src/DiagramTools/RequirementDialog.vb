@@ -88,7 +88,7 @@ Friend Class RequirementDialog
             TypeComboBox.Text = _Adapter.Glyph
 
             AttributeGrid.AddSystemProperty(My.Resources.StringNotAllocated, _Adapter.Isolated, "false", "boolean", True, -1)
-            AttributeGrid.AddSystemProperty(My.Resources.StringMark, AppState.MapColorName(_Adapter.Mark), My.Resources.StringNone, $"{My.Resources.StringNone},{My.Resources.StringCheck},{My.Resources.StringCross}", True, -1)
+            AttributeGrid.AddSystemProperty(My.Resources.StringMark, AppState.MapDisplayText(_Adapter.Mark), My.Resources.StringNone, $"{My.Resources.StringNone},{My.Resources.StringCheck},{My.Resources.StringCross}", True, -1)
             AttributeGrid.LoadRequirementProperties(_Adapter)
         End If
     End Sub
@@ -110,7 +110,7 @@ Friend Class RequirementDialog
         _Adapter.Alias = AliasTextBox.Text
         _Adapter.Stereotype = TypeComboBox.Text
         _Adapter.Isolated = AttributeGrid.GetValue(My.Resources.StringNotAllocated).ToLower
-        _Adapter.Mark = AppState.MapColorName(AttributeGrid.GetValue(My.Resources.StringMark))
+        _Adapter.Mark = AppState.MapDisplayText(AttributeGrid.GetValue(My.Resources.StringMark))
 
         AttributeGrid.SaveUserValuesToElement(_Adapter)
         Dim value As AsilRating
