@@ -7,10 +7,10 @@ Namespace DiagramTools
 Public Class MainClass
     Private oView As ReviewView
     Private lastModificationTime As Date
-    Private oMultiNewInteraction As RequirementDropHandler
+    Private oDropHandler As RequirementDropHandler
     Private currentElement As EA.Element
     Private bIsFileOpen As Boolean
-    Private bLibraryTooOld As Boolean = False
+    Private bAddinDisabled As Boolean = False
 #Region "EA Addin Interface"
     '***Initialisation***
     Public Function EA_OnInitializeTechnologies(ByRef Repository As EA.Repository) As Object
@@ -18,7 +18,7 @@ Public Class MainClass
         'life of the add-in.
         CheckDatabaseConnection(Repository)
         ' Returning an empty string offers no technology to EA, which leaves the add-in inactive.
-        If bLibraryTooOld Then Return "" 'Disable Add-in if EA Version is to old
+        If bAddinDisabled Then Return "" 'Disable Add-in if EA Version is to old
 
         Return TemplateBuilder.BuildTemplate()
     End Function
@@ -29,30 +29,30 @@ Public Class MainClass
         AppState.WindowLayouts.LoadPositions()
         AppState.Project = New MellanexOptions
         CheckDatabaseConnection(Repository)
-        If bLibraryTooOld Then Return 'Disable Add-in if EA Version is to old.
+        If bAddinDisabled Then Return 'Disable Add-in if EA Version is to old.
         Dim searchString As String = AppState.BuildReportQuery("MELLANEX-Requirement")
         ' The filter is placed inside a double-quoted XML attribute, so the query text must not
         ' contain a double quote or the search definition breaks.
         Repository.AddDefinedSearches("<?xml version='1.0' encoding='UTF-8'?><RootSearch><Search Name='MELLANEX-Requirement' GUID='{D3ED2013-0FFD-435a-87DC-0F90EF224461}' PkgGUID='-1' Type='0' LnksToObj='0' CustomSearch='1' AddinAndMethodName=''><SrchOn><RootTable Filter=""" & searchString & """ Type='-1'><TableName Display='Custom SQL Search' Name=''/><TableHierarchy Display='' Hierarchy=''/></RootTable></SrchOn><LnksTo/></Search></RootSearch>")
 
-        oMultiNewInteraction = New RequirementDropHandler
+        oDropHandler = New RequirementDropHandler
 
     End Sub
     Private Sub CheckDatabaseConnection(ByRef xrep As EA.Repository)
         ' Both flags are reset on every call, so an earlier failure does not keep the add-in
         ' disabled after a later check passes.
         bIsFileOpen = False
-        bLibraryTooOld = False
+        bAddinDisabled = False
 
-        ' bLibraryTooOld is the single disable switch. It is also set below for an unknown
+        ' bAddinDisabled is the single disable switch. It is set for a library older than 1600, an unknown
         ' edition, an undefined MELLANEX technology and a repository type other than SL3.
         If xrep.LibraryVersion < 1600 Then
-            bLibraryTooOld = True
+            bAddinDisabled = True
             Return
         End If
 
         If xrep.EAEdition = -1 Then 'Disable Add-in if the EA edition is unknown
-            bLibraryTooOld = True
+            bAddinDisabled = True
             Return
         End If
 
@@ -63,12 +63,12 @@ Public Class MainClass
         End If
 
         If Not xrep.IsTechnologyEnabled("MELLANEX") Then 'Disable Add-in if the Technology MELLANEX is not defined
-            bLibraryTooOld = True
+            bAddinDisabled = True
             Return
         End If
 
         If xrep.RepositoryType() <> "SL3" Then
-            bLibraryTooOld = True
+            bAddinDisabled = True
             Return
         End If
 
@@ -77,7 +77,7 @@ Public Class MainClass
         ' After EA_OnContextItemChanged has checked the repository and asked for the project
         ' mode, its result stands: a cancelled question keeps the add-in disabled for this file.
         If Not bIsFileOpen Then CheckDatabaseConnection(Repository)
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
 
         AppState.IgnoreNextUpdate = False
         ' Starting the timer at open suppresses layout for modify notifications in the first
@@ -97,7 +97,7 @@ Public Class MainClass
     End Sub
     Sub EA_FileClose(ByRef Repository As EA.Repository)
         bIsFileOpen = False
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
 
         If oView IsNot Nothing Then oView.UpdateStatus(False)
         If AppState.Selection IsNot Nothing Then AppState.Selection.ResetFilter()
@@ -127,14 +127,14 @@ Public Class MainClass
                         Return New String() {My.Resources.MenuEditReqType, My.Resources.MenuEditGroupType, "-", My.Resources.MenuEditAttribute} 'Menü MELLANEX
                     Case "-MELLANEX"
                         ' A disabled add-in offers only About.
-                        If bLibraryTooOld Then
+                        If bAddinDisabled Then
                             Return My.Resources.MenuAbout
                         Else
                             Return New String() {My.Resources.MenuExportList, "-", My.Resources.MenuShowReviewView, "-", My.Resources.MenuOptions, My.Resources.MenuEdit, "-", My.Resources.MenuExportXml, My.Resources.MenuImportXml, "-", My.Resources.MenuAbout}
                         End If
                 End Select
             Case "Diagram" ' define the context sensitive menu options for the diagram
-                If bLibraryTooOld Then
+                If bAddinDisabled Then
                     Return Nothing
                 End If
                 Select Case MenuName
@@ -160,7 +160,7 @@ Public Class MainClass
         If ItemName = My.Resources.MenuAbout Then
             IsEnabled = True
         Else
-            If bLibraryTooOld Then Return
+            If bAddinDisabled Then Return
             If Repository.ConnectionString = "" Then Return
             Select Case ItemName
                 ' These items need an open diagram. ShowType and UpdateProperties are not listed,
@@ -177,10 +177,10 @@ Public Class MainClass
         Dim eaDiagram As MellanexDiagram
 
         If ItemName = My.Resources.MenuAbout Then
-            Dim oAboutDialog As New AboutDialog(bLibraryTooOld)
+            Dim oAboutDialog As New AboutDialog(bAddinDisabled)
             oAboutDialog.ShowDialog(New ProcessWindow)
         Else
-            If bLibraryTooOld Then Return
+            If bAddinDisabled Then Return
 
             AppState.Repository = Repository
             ' The element cache is emptied on every command so it never serves objects from an
@@ -258,8 +258,8 @@ Public Class MainClass
                         Dialogs.ShowWarning(My.Resources.ErrorNotSelectInDiagram)
                         Return
                     End If
-                    Dim neu As New UpdateMultiPropertiesDialog
-                    neu.ShowDialog(New ProcessWindow)
+                    Dim oDialog As New UpdateMultiPropertiesDialog
+                    oDialog.ShowDialog(New ProcessWindow)
             End Select
             Return
 
@@ -276,7 +276,7 @@ ErrorHandler:
     End Sub
     Private Sub UpdateReviewWindowStatus(Optional ByVal AddinStatus As Boolean = True)
         If oView IsNot Nothing Then
-            If bLibraryTooOld Then
+            If bAddinDisabled Then
                 oView.ChangeEnableStatus(False)
             Else
                 oView.UpdateStatus(AddinStatus)
@@ -284,7 +284,7 @@ ErrorHandler:
         End If
     End Sub
     Function EA_OnContextItemDoubleClicked(ByRef Repository As EA.Repository, ByVal GUID As String, ByVal ot As EA.ObjectType) As Boolean
-        If bLibraryTooOld Then Return False
+        If bAddinDisabled Then Return False
 
         AppState.Repository = Repository
         AppState.ElementsById.Clear()
@@ -381,7 +381,7 @@ ErrorHandler:
 
     Function EA_OnPostNewElement(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
         currentElement = Nothing
-        If bLibraryTooOld Then Return False
+        If bAddinDisabled Then Return False
 
         Dim oDiagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()
         If Not oDiagram.IsMellanexDiagram() Then
@@ -446,7 +446,7 @@ ErrorHandler:
 #Region "EA-Tree Interface"
     Public Sub EA_OnNotifyContextItemModified(ByRef Repository As EA.Repository, ByVal GUID As String, ByVal ot As EA.ObjectType)
 
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
         If ot <> EA.ObjectType.otDiagram Then Return 'Not a Diagram
 
         ' Automatic layout runs only when CalculateAsil is enabled.
@@ -483,15 +483,15 @@ ErrorHandler:
         ' the file closes, so later repository changes take the Else path.
         If Not bIsFileOpen And ot = EA.ObjectType.otRepository Then
             CheckDatabaseConnection(Repository)
-            If bLibraryTooOld Then Return
+            If bAddinDisabled Then Return
             ' A failed project configuration disables the add-in the same way an unsupported
             ' library does.
-            bLibraryTooOld = Not AppState.Project.EnsureConfigured()
+            bAddinDisabled = Not AppState.Project.EnsureConfigured()
             UpdateReviewWindowStatus()
             bIsFileOpen = True
         Else
 
-            If bLibraryTooOld Then Return
+            If bAddinDisabled Then Return
 
             If AppState.CheckerMode Then
                 AppState.Selection.ResetFilter()
@@ -508,7 +508,7 @@ ErrorHandler:
 
 #Region "EA-Diagramm Interface"
     Function EA_OnPreDropFromTree(ByRef Repository As EA.Repository, ByVal info As EA.EventProperties) As Boolean
-        If bLibraryTooOld Then Return True
+        If bAddinDisabled Then Return True
         ' Drops whose Type is not "4" pass through unchanged.
         If info.Get("Type").Value <> "4" Then Return True
 
@@ -521,12 +521,12 @@ ErrorHandler:
 
         ' When the drop handler takes the drop itself, returning False cancels EA's default
         ' placement.
-        If oMultiNewInteraction.OnElementDropped(info, oCurrentElement, oCurrentDiagram) Then Return False
+        If oDropHandler.OnElementDropped(info, oCurrentElement, oCurrentDiagram) Then Return False
 
         Return True 'Nicht abgebrochen; Grafische Darstellung darf hinzugefügt werden
     End Function
     Sub EA_OnPostOpenDiagram(ByRef Repository As EA.Repository, ByVal DiagramID As Integer)
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
         Dim oCurrentDiagram As MellanexDiagram = New MellanexDiagram(DiagramID)
         If Not oCurrentDiagram.IsMellanexDiagram() Then Return
         AppState.ElementsById.Clear()
@@ -535,7 +535,7 @@ ErrorHandler:
     End Sub
 
     Public Function EA_OnPreNewConnector(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
-        If bLibraryTooOld Then Return True
+        If bAddinDisabled Then Return True
         If Not AppState.Project.CheckRule Then Return True
         If Info.Get("Type").Value <> "Association" Then Return True
         If Not (Info.Get("Stereotype").Value.Contains("Interaction")) Then Return True
@@ -548,7 +548,7 @@ ErrorHandler:
         End If
 
         ' A second outgoing Interaction from the same client is refused.
-        If oMultiNewInteraction.HasInteractionConnector(Info) Then
+        If oDropHandler.HasInteractionConnector(Info) Then
             Dialogs.ShowWarning(My.Resources.ErrorDuplicateInteraction)
             Return False
         End If
@@ -557,11 +557,11 @@ ErrorHandler:
     End Function
 
     Public Function EA_OnPostNewConnector(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
-        If bLibraryTooOld Then Return False
-        Dim lmid As MellanexDiagram
+        If bAddinDisabled Then Return False
+        Dim oDiagram As MellanexDiagram
 
-        lmid = MellanexDiagram.FromCurrentDiagram()
-        If Not lmid.IsMellanexDiagram() Then Return False
+        oDiagram = MellanexDiagram.FromCurrentDiagram()
+        If Not oDiagram.IsMellanexDiagram() Then Return False
 
         Dim link As New ConnectorWrapper(Info.Get("ConnectorID").Value.ToString)
         ' Only new Nesting connectors without a stereotype are handled. Every other connector
@@ -594,8 +594,8 @@ ErrorHandler:
         ' The supplier's nested elements are synchronised only when the export flag is set.
         If AppState.Project.InheritAsil Then
             Dim oDiagramLayout As New DiagramLayout
-            Dim currentElement1 As EA.Element = Repository.GetElementByID(link.SupplierId)
-            oDiagramLayout.SyncNestedElements(currentElement1, New AsilRating(currentElement1, Nothing), False)
+            Dim supplierElement As EA.Element = Repository.GetElementByID(link.SupplierId)
+            oDiagramLayout.SyncNestedElements(supplierElement, New AsilRating(supplierElement, Nothing), False)
         End If
 
         currentElement = Nothing
@@ -605,7 +605,7 @@ ErrorHandler:
     End Function
 
     Sub EA_OnPostCloseDiagram(ByRef Repository As EA.Repository, ByVal DiagramID As Integer)
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
         If AppState.Selection IsNot Nothing Then AppState.Selection.ResetFilter()
 
         ' With CalculateAsil on, layout already happens on each modify notification, so closing
@@ -617,7 +617,7 @@ ErrorHandler:
     End Sub
 
     Function EA_OnPreNewElement(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
-        If bLibraryTooOld Then Return True
+        If bAddinDisabled Then Return True
 
         ' The timestamp is taken before the IsInstanceModel check, so any new element suppresses layout
         ' for the next second.
@@ -648,7 +648,7 @@ ErrorHandler:
 #Region "Output tab"
     'Menu command from Output/MELLANEX context tree
     Sub EA_OnOutputItemDoubleClicked(ByRef Repository As EA.Repository, ByVal TabName As String, ByVal LineText As String, ByVal ID As Integer)
-        If bLibraryTooOld Then Return
+        If bAddinDisabled Then Return
         If TabName <> "MELLANEX" Then Return
 
         ' Lines without text or with ID 0 carry nothing to locate.
