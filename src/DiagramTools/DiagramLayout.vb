@@ -288,7 +288,7 @@ Friend Class DiagramLayout
         Next
 
         ' A single reload covers both the reset and all group highlights.
-        If changed Then diagram.ReloadDiagram2()
+        If changed Then diagram.ReloadDiagram()
     End Sub
 
     Public Sub ProcessConnectorPoints(diagram As MellanexDiagram)
@@ -327,12 +327,12 @@ Friend Class DiagramLayout
 
         Dim diagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram
         ' The diagram is saved before editing and reloaded afterwards, and only for MELLANEX diagrams.
-        If diagram.IsMellanexDiagram Then diagram.SaveDiagram2()
+        If diagram.IsMellanexDiagram Then diagram.SaveDiagram()
 
         Call editor.BuildInteraction()
 
         If Not diagram.IsMellanexDiagram() Then Return
-        Call diagram.ReloadDiagram2()
+        Call diagram.ReloadDiagram()
     End Sub
 
     ''' <summary>
@@ -406,7 +406,7 @@ Friend Class DiagramLayout
     Private Sub InsertConnectorPoint(diagram As MellanexDiagram, elementId As Integer, firstConnector As ConnectorWrapper, secondConnector As ConnectorWrapper)
         ' The diagram is saved first so the positions and paths read below are the ones currently
         ' shown.
-        diagram.SaveDiagram2()
+        diagram.SaveDiagram()
 
         Dim pointX As Integer = 0
         Dim pointY As Integer = 0
@@ -512,7 +512,7 @@ Friend Class DiagramLayout
         link.Style = String.Format("EOID={0};SOID={1};{2}", pointDuid, startDuid, AppState.StripIdentifiers(link.Style))
         link.Save()
 
-        diagram.ReloadDiagram2()
+        diagram.ReloadDiagram()
     End Sub
 
     Private Function GetDuid(style As String) As String

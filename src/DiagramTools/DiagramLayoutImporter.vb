@@ -60,7 +60,7 @@ Friend Class DiagramLayoutImporter
         If Not p_xDiagram.IsMellanexDiagram() Then Return False
 
         AppState.IgnoreNextUpdate = True
-        p_xDiagram.SaveDiagram2()
+        p_xDiagram.SaveDiagram()
         ' Attributes are not read here, so Caption, Tag and Alias stay unset. Only geometry is
         ' needed for the layout.
         xDiagram = New ElementCollection(p_xDiagram, False)

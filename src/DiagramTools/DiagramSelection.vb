@@ -65,7 +65,7 @@ Partial Friend Class DiagramSelection
 
             ' We're deselecting all packages
             ResetFilter()
-            diagram.ReloadDiagram2()
+            diagram.ReloadDiagram()
             Dialogs.ShowWarning(My.Resources.MsgSelectRequirement)
 
         Else

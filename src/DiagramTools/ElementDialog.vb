@@ -44,7 +44,7 @@ Friend Class ElementDialog
             End If
             Dim ea_e As MellanexDiagram = MellanexDiagram.FromCurrentDiagram
             If ea_e.IsMellanexDiagram Then
-                ea_e.SaveDiagram2()
+                ea_e.SaveDiagram()
             End If
             selected_element.Name = Me.NameBox.Text
             selected_element.Alias = Me.AliasBox.Text

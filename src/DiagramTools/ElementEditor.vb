@@ -166,7 +166,7 @@ Namespace DiagramTools
                 For Each row As Xml.XmlNode In diagrams
                     Dim diagram As MellanexDiagram = New MellanexDiagram(row.InnerText)
 
-                    diagram.SaveDiagram2()
+                    diagram.SaveDiagram()
                 Next
 
             End If
@@ -206,7 +206,7 @@ Namespace DiagramTools
                     Dim diagram As MellanexDiagram = New MellanexDiagram(row.InnerText)
 
                     RerouteLink(diagram, interaction.ConnectorId, incomingId, outgoingId)
-                    diagram.ReloadDiagram2()
+                    diagram.ReloadDiagram()
                 Next
             End If
 

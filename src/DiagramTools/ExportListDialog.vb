@@ -3,7 +3,7 @@ Friend Class ExportListDialog
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
         ' Diagrams are saved before the target is checked, so they are saved even when the dialog
         ' then stays open with a warning.
-        MellanexDiagram.SaveAllDiagrams2()
+        MellanexDiagram.SaveAllDiagrams()
         Dim targetName As String = ""
         Dim targetValue As String = ""
         ' Matches the displayed item text against resource strings, so the combo box items must

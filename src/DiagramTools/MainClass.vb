@@ -243,9 +243,9 @@ Public Class MainClass
                 Case My.Resources.MenuShowDescription
                     eaDiagram.SetDiagramOption("ShowNotes", AppState.Project.ShowReqDescription)
                 Case My.Resources.MenuAutoLayout
-                    eaDiagram.ToggleOpen(True)
+                    eaDiagram.AutoLayout(True)
                 Case My.Resources.MenuMergeDiagram
-                    eaDiagram.ImportBySubtype()
+                    eaDiagram.MergeDiagram()
                 Case My.Resources.MenuExportXml
                     Dim oExporter As New MellanexExporter
                     ' If BeginExport fails, nothing is exported or saved.

@@ -239,7 +239,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Save current Diagram
     ''' </summary>
-    Public Sub SaveDiagram2()
+    Public Sub SaveDiagram()
 
         If (Not IsMellanexDiagram()) Then Return
         AppState.Repository.SaveDiagram(DiagramId)
@@ -250,7 +250,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Save All opened diagrams
     ''' </summary>
-    Public Shared Sub SaveAllDiagrams2()
+    Public Shared Sub SaveAllDiagrams()
 
         ' Acts on every open diagram regardless of type, so it has no MELLANEX check.
         AppState.Repository.SaveAllDiagrams()
@@ -261,7 +261,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Reload current Diagram
     ''' </summary>
-    Public Sub ReloadDiagram2()
+    Public Sub ReloadDiagram()
 
         If (Not IsMellanexDiagram()) Then Return
         AppState.Repository.ReloadDiagram(DiagramId)
@@ -272,7 +272,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Open current Diagram
     ''' </summary>
-    Public Sub OpenDiagram2()
+    Public Sub OpenDiagram()
 
         If (Not IsMellanexDiagram()) Then Return
         AppState.Repository.OpenDiagram(DiagramId)
@@ -283,7 +283,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Close current Diagram
     ''' </summary>
-    Public Sub CloseDiagram2()
+    Public Sub CloseDiagram()
 
         If (Not IsMellanexDiagram()) Then Return
         AppState.Repository.CloseDiagram(DiagramId)
@@ -332,7 +332,7 @@ Partial Friend Class MellanexDiagram
     Public Sub CheckDiagram(Optional pVerbose As Boolean = False)
 
         AppState.IgnoreNextUpdate = True
-        SaveDiagram2()
+        SaveDiagram()
 
         With New ElementCollection(Me, False)
 
@@ -347,7 +347,7 @@ Partial Friend Class MellanexDiagram
 
                 ' The reload follows only a successful UpdateAll, whatever pVerbose is. pVerbose
                 ' controls only the messages.
-                ReloadDiagram2()
+                ReloadDiagram()
 
             End If
 
@@ -369,7 +369,7 @@ Partial Friend Class MellanexDiagram
         If Not pEnable Then valToSet = "0"
 
         AppState.IgnoreNextUpdate = True
-        SaveDiagram2()
+        SaveDiagram()
 
         'Récupération des données
         Dim cmd As String = String.Format("SELECT t_diagramobjects.ObjectStyle, t_diagramobjects.Object_ID FROM t_object, t_diagramobjects WHERE t_object.Object_ID = t_diagramobjects.Object_ID AND NOT t_object.Stereotype = '' AND t_diagramobjects.Diagram_ID = {0}", dgr.DiagramID)
@@ -537,7 +537,7 @@ Partial Friend Class MellanexDiagram
         Dialogs.ShowInfo(My.Resources.MsgCompleteUpdate)
 
         'Refresh du diagramme
-        ReloadDiagram2()
+        ReloadDiagram()
 
     End Sub
 
@@ -546,7 +546,7 @@ Partial Friend Class MellanexDiagram
     ''' Import de la disposition du diagramme puis réouverture éventuelle
     ''' </summary>
     ''' <param name="pReopen">Spécifie si le diagramme est fermé puis rouvert</param>
-    Public Sub ToggleOpen(pReopen As Boolean)
+    Public Sub AutoLayout(pReopen As Boolean)
 
         Dim importer As New DiagramLayoutImporter()
         If Not importer.ImportDiagram(Me) Then Return
@@ -554,9 +554,9 @@ Partial Friend Class MellanexDiagram
 
         ' Nothing is closed when the import fails or pReopen is False. When it does close, the
         ' diagram stays closed until the message is dismissed.
-        CloseDiagram2()
+        CloseDiagram()
         Dialogs.ShowInfo(My.Resources.MsgReloadDiagram)
-        OpenDiagram2()
+        OpenDiagram()
 
     End Sub
 
@@ -592,7 +592,7 @@ Partial Friend Class MellanexDiagram
     ''' <summary>
     ''' Import des éléments selon le type de diagramme
     ''' </summary>
-    Public Sub ImportBySubtype()
+    Public Sub MergeDiagram()
 
         ClearElementCache()
         Log.PrepareOutput()
@@ -617,7 +617,7 @@ Partial Friend Class MellanexDiagram
                     If Not ImportFromSrsdDiagram() Then Return
 
                     'Rafraichissement du diagramme
-                    ReloadDiagram2()
+                    ReloadDiagram()
 
                     Dialogs.ShowInfo(My.Resources.MsgCompleteLayout)
 
@@ -625,7 +625,7 @@ Partial Friend Class MellanexDiagram
                     ImportSubDiagramElements(2)
 
                     'Rafraichissement du diagramme
-                    ReloadDiagram2()
+                    ReloadDiagram()
 
                     Dialogs.ShowInfo(My.Resources.MsgCompleteLayout)
 
@@ -687,7 +687,7 @@ Partial Friend Class MellanexDiagram
                         If Not ImportFromSrsdDiagram() Then Return
 
                         'Rafraichissement du diagramme
-                        ReloadDiagram2()
+                        ReloadDiagram()
 
                         Dialogs.ShowInfo(My.Resources.MsgCompleteLayout)
 
@@ -706,7 +706,7 @@ Partial Friend Class MellanexDiagram
                 If dgr.DiagramLinks.Count = 0 Then Return
 
                 Dim importer As New DiagramLayoutImporter()
-                If importer.SyncDiagramLinks(Me, "Association", "Interaction") Then ReloadDiagram2()
+                If importer.SyncDiagramLinks(Me, "Association", "Interaction") Then ReloadDiagram()
 
             Case "MELLANEX"
 
@@ -770,7 +770,7 @@ Partial Friend Class MellanexDiagram
             Next
 
             'Réouverture du diagramme pour affichage des éléments
-            ReloadDiagram2()
+            ReloadDiagram()
             ' Arranging follows the reload, and the nesting update below uses a fresh collection
             ' built after both.
             If AppState.Project.IsInstanceModel Then ArrangeDiagram()
@@ -780,7 +780,7 @@ Partial Friend Class MellanexDiagram
             elements.UpdateAll()
 
             Dialogs.ShowInfo(My.Resources.MsgCompleteCreate)
-            ReloadDiagram2()
+            ReloadDiagram()
 
         End If
 

@@ -116,7 +116,7 @@ Friend Class MellanexImporter
                 link.Save()
             End If
         Next
-        diagram.OpenDiagram2()
+        diagram.OpenDiagram()
     End Sub
 
     Private Function OpenTargetDiagram(ByVal diagramNode As XmlNode) As Boolean
@@ -127,8 +127,8 @@ Friend Class MellanexImporter
         Dim diagramGuid = ResolveDiagramGuid(uuid)
         Try
             diagram = New MellanexDiagram(diagramGuid)
-            diagram.SaveDiagram2()
-            diagram.CloseDiagram2()
+            diagram.SaveDiagram()
+            diagram.CloseDiagram()
         Catch ex As Exception
             ' A diagram that was built before a later step threw is kept, otherwise the current
             ' diagram is used only if it is an MELLANEX diagram, and a new one is created last.

@@ -171,7 +171,7 @@ Friend Class RequirementDialog
         Dim result As New QueryResult(script)
         If result.IsEmpty() Then Return
         Dim report As New MellanexDiagram(result.GetValue("Row,Diagram_ID"))
-        report.OpenDiagram2()
+        report.OpenDiagram()
         Dim elem As Element = AppState.Repository.GetElementByGuid(reference)
         report.RemoveSelectionAndFind(elem.ElementID)
         ' Jumping away closes with Cancel, so unsaved edits are dropped.

@@ -36,7 +36,7 @@ Friend Class RequirementDropHandler
 			If Diag.DiagramKind <> "SRSD" And Diag.DiagramKind <> "SRAD" And Diag.DiagramKind <> "SCD" Then Return False
 			
 			AppState.IgnoreNextUpdate = True
-			Diag.SaveDiagram2()
+			Diag.SaveDiagram()
 			packageHandle = New PackageHandle(Diag.PackageId)
 			' The instance object goes into the package that owns the diagram.
 			newElement = packageHandle.AddElement("", "Object")
@@ -67,7 +67,7 @@ Friend Class RequirementDropHandler
 			' DroppedID later becomes ParentID, so a drop with ID 0 is ignored.
 			If Info.Get("DroppedID").Value = "0" Then Return False
 			AppState.IgnoreNextUpdate = True
-			Diag.SaveDiagram2()
+			Diag.SaveDiagram()
 			'Verhindern einer Doppelinstanziierung
 			If Diag.GetObjectWrapper(newObj.ElementID) Is Nothing = False Then
 				Dialogs.ShowWarning(My.Resources.Resources.ErrorDuplicateElement)
@@ -101,7 +101,7 @@ Friend Class RequirementDropHandler
 		
 		newElement.ParentID = Info.Get("DroppedID").Value
 		newElement.Update()
-		Diag.ReloadDiagram2()
+		Diag.ReloadDiagram()
 		Return True
 P999: 'ID nicht gefunden
 	End Function

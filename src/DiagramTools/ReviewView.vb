@@ -119,11 +119,11 @@ Public Class ReviewView
     End Sub
 
     Private Sub ButtonAutoLayout_Click(sender As Object, e As EventArgs) Handles ButtonAutoLayout.Click
-        If InitializeFunction() Then TargetDiagram.ToggleOpen(True)
+        If InitializeFunction() Then TargetDiagram.AutoLayout(True)
     End Sub
 
     Private Sub ButtonAddDiagram_Click(sender As Object, e As EventArgs) Handles ButtonAddDiagram.Click
-        If InitializeFunction() Then TargetDiagram.ImportBySubtype()
+        If InitializeFunction() Then TargetDiagram.MergeDiagram()
     End Sub
 #End Region
 

@@ -58,9 +58,9 @@ Friend Class SimpleDialog
 
             ' On MELLANEX diagrams the diagram is saved before the colors are applied and reloaded
             ' after; keep this order.
-            If tracker.IsMellanexDiagram() Then tracker.SaveDiagram2()
+            If tracker.IsMellanexDiagram() Then tracker.SaveDiagram()
             duplicateCheck.ApplyParticipationColors(mElement, ComboBoxSubType.Text)
-            If tracker.IsMellanexDiagram() Then tracker.ReloadDiagram2()
+            If tracker.IsMellanexDiagram() Then tracker.ReloadDiagram()
 
             Return True
         End If
@@ -174,7 +174,7 @@ Friend Class SimpleDialog
 
         Dim track As New MellanexDiagram(records.GetValue("Row,Diagram_ID"))
         If track.IsMellanexDiagram() Then
-            track.OpenDiagram2()
+            track.OpenDiagram()
             track.RemoveSelectionAndFind(CInt(records.GetValue("Row,Object_ID")))
         End If
 

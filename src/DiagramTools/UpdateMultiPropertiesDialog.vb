@@ -24,7 +24,7 @@ Friend Class UpdateMultiPropertiesDialog
     End Sub
 
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OkButton.Click
-        _diagram.SaveDiagram2()
+        _diagram.SaveDiagram()
         For Each selected As EA.Element In _diagram.SelectedElements
             If AppState.IsRequirementElement(selected) Then
                 Dim requirement As New ElementWrapper(selected)
@@ -40,7 +40,7 @@ Friend Class UpdateMultiPropertiesDialog
             End If
         Next
         Dialogs.ShowInfo(My.Resources.MsgCompleteUpdate)
-        _diagram.ReloadDiagram2()
+        _diagram.ReloadDiagram()
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
