@@ -306,17 +306,17 @@ Partial Friend Class MellanexDiagram
         End If
         Dim registerElementID = idConverter(fromID)
 
-        Dim elementOfPersonaMode As EA.Element
-        elementOfPersonaMode = AppState.GetCachedElement(fromID)
-        If elementOfPersonaMode.ParentID = 0 Then
+        Dim sourceElement As EA.Element
+        sourceElement = AppState.GetCachedElement(fromID)
+        If sourceElement.ParentID = 0 Then
             Return
         End If
-        If Not idConverter.HasMapping(elementOfPersonaMode.ParentID) Then
+        If Not idConverter.HasMapping(sourceElement.ParentID) Then
             Return
         End If
 
         Dim element As EA.Element = AppState.GetCachedElement(registerElementID)
-        element.ParentID = idConverter.Item(elementOfPersonaMode.ParentID)
+        element.ParentID = idConverter.Item(sourceElement.ParentID)
         element.Update()
     End Sub
 
@@ -375,9 +375,9 @@ Partial Friend Class MellanexDiagram
         ' classifiers keep the default appearance.
         If newElement.ClassifierID <> 0 AndAlso AppState.Project.ColorizeInstances = True Then
             Dim classifier As EA.Element = AppState.GetCachedElement(newElement.ClassifierID)
-            Dim typeDef As ColorEntry = CType(AppState.Project.SrTypes(classifier.Stereotype), ColorEntry)
+            Dim typeDef As ColorEntry = AppState.Project.SrTypes(classifier.Stereotype)
             If Not typeDef Is Nothing Then
-                Dim color As Integer = CInt(typeDef.Color.ToBgr)
+                Dim color As Integer = typeDef.Color.ToBgr()
                 newElement.SetAppearance(1, 0, color)
             End If
         End If

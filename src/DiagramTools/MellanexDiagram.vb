@@ -936,12 +936,12 @@ Partial Friend Class MellanexDiagram
     ''' <returns>Returns the 'Diagram_ID' of the selected diagram</returns>
     Private Function SelectDiagram(pRequest As String, pIDElement As Integer) As Integer
 
-        Dim bf As New DiagramPickerForm()
-        bf.Populate(pRequest, pIDElement, False)
+        Dim picker As New DiagramPickerForm()
+        picker.Populate(pRequest, pIDElement, False)
         ' Cancel, or OK with no diagram chosen, maps to 0, which AddElementsFromDiagram treats as
         ' no selection.
-        If bf.ShowDialog(New ProcessWindow()) = DialogResult.Cancel OrElse bf.SelectedValue = "" Then Return 0
-        Return CInt(bf.SelectedValue)
+        If picker.ShowDialog(New ProcessWindow()) = DialogResult.Cancel OrElse picker.SelectedValue = "" Then Return 0
+        Return CInt(picker.SelectedValue)
 
     End Function
 
@@ -1080,8 +1080,8 @@ Partial Friend Class MellanexDiagram
     ''' </summary>
     Public Function AddObject() As DiagramObjectData
 
-        Dim ElementObjectTemp As EA.DiagramObject = dgr.DiagramObjects.AddNew("", "")
-        Return New DiagramObjectData(ElementObjectTemp)
+        Dim newObject As EA.DiagramObject = dgr.DiagramObjects.AddNew("", "")
+        Return New DiagramObjectData(newObject)
 
     End Function
 
@@ -1167,9 +1167,9 @@ Partial Friend Class MellanexDiagram
         Next
         ' A link is added only after a full scan finds none. Only ConnectorId is set on the new
         ' link.
-        Dim dgrLink_ As DiagramLinkWrapper = AddLink() 'Ajoute un connecteur
-        dgrLink_.ConnectorId = pConnectorID
-        Return dgrLink_
+        Dim newLink As DiagramLinkWrapper = AddLink() 'Ajoute un connecteur
+        newLink.ConnectorId = pConnectorID
+        Return newLink
 
     End Function
 
