@@ -1,7 +1,7 @@
 Namespace DiagramTools
 Partial Friend Class MellanexExporter
 
-    Private Sub RelationNode(conn As ConnectorWrapper)
+    Private Sub WriteRelation(conn As ConnectorWrapper)
 
         ' Connectors without a stereotype are not exported.
         If conn.Stereotype = "" Then
@@ -9,11 +9,11 @@ Partial Friend Class MellanexExporter
         End If
 
         ' Both ends must be on the diagram, or be the classifier of an instance that is on it.
-        If neoJudge.Contains(conn.ClientId) = False Then
+        If drawnElementIds.Contains(conn.ClientId) = False Then
             Exit Sub
         End If
 
-        If neoJudge.Contains(conn.SupplierId) = False Then
+        If drawnElementIds.Contains(conn.SupplierId) = False Then
             Exit Sub
         End If
 
@@ -35,7 +35,7 @@ Partial Friend Class MellanexExporter
                     Exit Sub
                 End If
 
-                conNode = relationtype.AddElement("interaction")
+                conNode = relationNode.AddElement("interaction")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
@@ -46,23 +46,23 @@ Partial Friend Class MellanexExporter
                 conNode.AddAttribute("target_id", AppState.IdsByGuid(AppState.Uuids.GetGuid(conn.SupplierId)))
 
             Case "GroupPair"
-                conNode = relationtype.AddElement("requirementGroupPairing")
+                conNode = relationNode.AddElement("requirementGroupPairing")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
-                conNode.AddAttribute("set1_uuid", TruingNamespace(conn.ClientId))
-                conNode.AddAttribute("set2_uuid", TruingNamespace(conn.SupplierId))
+                conNode.AddAttribute("set1_uuid", GetUuid(conn.ClientId))
+                conNode.AddAttribute("set2_uuid", GetUuid(conn.SupplierId))
 
             Case "RequirementPair"
-                conNode = relationtype.AddElement("requirementPairing")
+                conNode = relationNode.AddElement("requirementPairing")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
-                conNode.AddAttribute("set1_uuid", TruingNamespace(conn.ClientId))
-                conNode.AddAttribute("set2_uuid", TruingNamespace(conn.SupplierId))
+                conNode.AddAttribute("set1_uuid", GetUuid(conn.ClientId))
+                conNode.AddAttribute("set2_uuid", GetUuid(conn.SupplierId))
 
             Case "Participation"
-                conNode = relationtype.AddElement("containerRequirementGroupOwnRequirement")
+                conNode = relationNode.AddElement("containerRequirementGroupOwnRequirement")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
@@ -79,7 +79,7 @@ Partial Friend Class MellanexExporter
 
             Case "Leading"
 
-                conNode = relationtype.AddElement("constraintPairing")
+                conNode = relationNode.AddElement("constraintPairing")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)
@@ -88,14 +88,14 @@ Partial Friend Class MellanexExporter
                 ' and its classifier GUID is used as the constraint target.
                 If clientElem.Stereotype.Contains("NFSR") Or clientElem.Stereotype.Contains("SRInstance") Then
                     conNode.AddAttribute("constraint_uuid", AppState.Uuids.GetGuid(conn.ClientId))
-                    conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.SupplierId))
+                    conNode.AddAttribute("constraintTarget_uuid", GetClassifierGuid(conn.SupplierId))
                 Else
                     conNode.AddAttribute("constraint_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
-                    conNode.AddAttribute("constraintTarget_uuid", GetTartgetid(conn.ClientId))
+                    conNode.AddAttribute("constraintTarget_uuid", GetClassifierGuid(conn.ClientId))
                 End If
 
             Case "FFI"
-                conNode = relationtype.AddElement("coexistenceTarget")
+                conNode = relationNode.AddElement("coexistenceTarget")
 
                 ' Add attributes
                 conNode.AddNamedText(conn)

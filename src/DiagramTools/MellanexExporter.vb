@@ -10,12 +10,12 @@ Partial Friend Class MellanexExporter
 
     Private doc As Xml.XmlDocument
 
-    Private dias As XmlNodeWrapper
+    Private diagramsNode As XmlNodeWrapper
     Private selecteddiagram As MellanexDiagram
-    Private objcttype As XmlNodeWrapper
-    Private relationtype As XmlNodeWrapper
+    Private typeNode As XmlNodeWrapper
+    Private relationNode As XmlNodeWrapper
     Private instanceNames As List(Of String)
-    Private neoJudge As IdSet
+    Private drawnElementIds As IdSet
 
 #End Region
 
@@ -29,8 +29,8 @@ Partial Friend Class MellanexExporter
     Public Function BeginExport() As Boolean
 
         'ファイル保存処理
-        ExportSave()
-        ' ExportSave leaves the name empty when the dialog is cancelled, so nothing is built.
+        ChooseTargetFile()
+        ' ChooseTargetFile leaves the name empty when the dialog is cancelled, so nothing is built.
         If targetFileName = "" Then
             Return False
         End If
@@ -48,7 +48,7 @@ Partial Friend Class MellanexExporter
 
         ' Creates the mellanex root and the diagrams container. ExportDiagram and SaveDocument both
         ' need it, so BeginExport must run first.
-        SDocument()
+        CreateDocumentRoot()
 
         Return True
     End Function
@@ -56,9 +56,9 @@ Partial Friend Class MellanexExporter
     Public Sub SaveDocument()
 
         'Add Xml Space
-        Dim docns = doc.Item("mellanex")
-        Dim scdsxns As XmlNodeWrapper = XmlNodeWrapper.Wrap(docns)
-        scdsxns.SetAttribute("xmlns", My.Resources.XmlNs)
+        Dim rootElement = doc.Item("mellanex")
+        Dim rootNode As XmlNodeWrapper = XmlNodeWrapper.Wrap(rootElement)
+        rootNode.SetAttribute("xmlns", My.Resources.XmlNs)
 
         'XMLを上書き保存する
         doc.Save(targetFileName)
@@ -68,7 +68,7 @@ Partial Friend Class MellanexExporter
 
     End Sub
 
-    Private Sub ExportSave()
+    Private Sub ChooseTargetFile()
 
         Using saveDialog As SaveFileDialog = New SaveFileDialog
 
@@ -90,12 +90,12 @@ Partial Friend Class MellanexExporter
         ' Lookup tables and the duplicate list are reset for each diagram.
         AppState.Uuids = New GuidCache()
         instanceNames = New List(Of String)
-        neoJudge = New IdSet()
+        drawnElementIds = New IdSet()
         Me.selecteddiagram = reldia
-        DiagramStructure()
+        WriteDiagram()
     End Sub
 
-    Private Sub SDocument()
+    Private Sub CreateDocumentRoot()
         Dim docroot As XmlNodeWrapper = New XmlNodeWrapper(doc, "mellanex")
         docroot.SetAttribute("version", "1.0")
         Dim model As XmlNodeWrapper = docroot.AddElement("model")
@@ -112,7 +112,7 @@ Partial Friend Class MellanexExporter
         '</documentation>
 
         ' < diagrams >
-        Me.dias = model.AddElement("diagrams")
+        Me.diagramsNode = model.AddElement("diagrams")
 
         ' < extensions >
         Dim expr As XmlNodeWrapper = model.AddElement("extensions")
@@ -123,9 +123,9 @@ Partial Friend Class MellanexExporter
         ' </ extensions >
     End Sub
 
-    Private Sub DiagramStructure()
+    Private Sub WriteDiagram()
         ' <diagram>
-        Dim diaroot As XmlNodeWrapper = dias.AddElement("diagram")
+        Dim diaroot As XmlNodeWrapper = diagramsNode.AddElement("diagram")
         diaroot.SetAttribute("uuid", GetDiagramGuid(selecteddiagram.DiagramGuid))
         diaroot.SetAttribute("name", selecteddiagram.Name)
         diaroot.SetAttribute("text", selecteddiagram.Notes)
@@ -134,15 +134,15 @@ Partial Friend Class MellanexExporter
 
         End If
         ' <type>
-        Me.objcttype = diaroot.AddElement("type")
+        Me.typeNode = diaroot.AddElement("type")
         ' <relation>
-        Me.relationtype = diaroot.AddElement("relation")
+        Me.relationNode = diaroot.AddElement("relation")
 
-        ' Must run before SingleRow: it registers SyncUUID values and fills neoJudge, which the
-        ' parent checks in the Create* functions read.
-        CheckCrossReference()
+        ' Must run before WriteDiagramObjects: it registers SyncUUID values and fills
+        ' drawnElementIds, which the parent checks in the Create* functions read.
+        RegisterDrawnElements()
 
-        SingleRow()
+        WriteDiagramObjects()
 
     End Sub
 
@@ -157,16 +157,16 @@ Partial Friend Class MellanexExporter
         End If
     End Function
 
-    Private Sub CheckCrossReference()
+    Private Sub RegisterDrawnElements()
         'Priorityの高い図に記載されているオブジェクトのUUIDを事前検索.図に描かれている<<Other>>が検索で先にヒットするのを防ぐため
-        neoJudge.Clear()
-        ' neoJudge holds the drawn elements plus their classifiers. A parent link is written only
-        ' to a member of this set.
+        drawnElementIds.Clear()
+        ' drawnElementIds holds the drawn elements plus their classifiers. A parent link is
+        ' written only to a member of this set.
         For Each drow As DiagramObjectData In selecteddiagram.DiagramObjects
-            neoJudge.Add(drow.ElementId)
+            drawnElementIds.Add(drow.ElementId)
 
             Dim tempele As EA.Element = AppState.GetCachedElement(drow.ElementId)
-            GetGuid(tempele)
+            RegisterSyncUuid(tempele)
 
             ' ClassifierID 0 means the element has no classifier.
             If tempele.ClassifierID = 0 Then
@@ -175,8 +175,8 @@ Partial Friend Class MellanexExporter
 
             Dim tempele2 As EA.Element = AppState.GetCachedElement(tempele.ClassifierID)
             If tempele2 Is Nothing Then Continue For
-            GetGuid(tempele2)
-            neoJudge.Add(tempele2.ElementID)
+            RegisterSyncUuid(tempele2)
+            drawnElementIds.Add(tempele2.ElementID)
         Next
 
     End Sub
@@ -184,27 +184,27 @@ Partial Friend Class MellanexExporter
     ''' <summary>
     ''' 図に描かれているオブジェクトそれぞれに適した要素を<<Extention Box>>内に表現
     ''' </summary>
-    Private Sub SingleRow()
+    Private Sub WriteDiagramObjects()
 
         ' First pass writes every object and registers its uuid. Relations are written in the
         ' second pass, so both connector ends can be looked up.
         For Each drow As DiagramObjectData In selecteddiagram.DiagramObjects
             Dim tempele As EA.Element = AppState.GetCachedElement(drow.ElementId)
-            Dim targeBi As XmlNodeWrapper = CreateItemElement(tempele)
+            Dim targetNode As XmlNodeWrapper = CreateItemElement(tempele)
             ' Nothing for unsupported types or stereotypes and for elements already written.
-            If targeBi Is Nothing Then Continue For
+            If targetNode Is Nothing Then Continue For
 
-            AppState.Uuids.Register(tempele.ElementID, targeBi.GetAttribute("uuid"))
-            targeBi.AddGraphicsInfo(drow)
+            AppState.Uuids.Register(tempele.ElementID, targetNode.GetAttribute("uuid"))
+            targetNode.AddGraphicsInfo(drow)
 
             ' In instance mode, tagged values and parent requirements are read from the
             ' classifier, not the drawn instance.
-            Dim Instans As EA.Element = tempele
+            Dim source As EA.Element = tempele
             If AppState.Project.IsInstanceModel And tempele.Stereotype.Contains("Instance") Then
-                Instans = AppState.GetCachedElement(tempele.ClassifierID)
+                source = AppState.GetCachedElement(tempele.ClassifierID)
             End If
-            targeBi.AddTaggedValues(Instans)
-            targeBi.AddParentRequirements(Instans)
+            targetNode.AddTaggedValues(source)
+            targetNode.AddParentRequirements(source)
 
         Next
 
@@ -217,7 +217,7 @@ Partial Friend Class MellanexExporter
                     Continue For
                 End If
 
-                RelationNode(New ConnectorWrapper(conn))
+                WriteRelation(New ConnectorWrapper(conn))
             Next
 
         Next
@@ -268,7 +268,7 @@ Partial Friend Class MellanexExporter
                 _bi.AddWeight(tempele)
 
                 If tempele.Stereotype.Contains("SRInstance") = False Then Return _bi
-                _bi.AddParent(tempele, neoJudge.Contains(tempele.ParentID))
+                _bi.AddParent(tempele, drawnElementIds.Contains(tempele.ParentID))
                 Return _bi
             Case "Decision"
                 If tempele.Stereotype <> "ExternalRequirement" Then
@@ -283,7 +283,7 @@ Partial Friend Class MellanexExporter
     End Function
 
     Private Function CreateRequirement(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddElement("requirement")
+        Dim _bi As XmlNodeWrapper = typeNode.AddElement("requirement")
         _bi.CreateUUID(pEle)
         _bi.SetAttribute("type", pEle.Stereotype)
 
@@ -291,7 +291,7 @@ Partial Friend Class MellanexExporter
         ' ExternalRequirement (Decision) elements always write their own.
         If AppState.Project.IsInstanceModel = False Or pEle.Type = "Decision" Then
             _bi.AddWeight(pEle)
-            _bi.AddParent(pEle, neoJudge.Contains(pEle.ParentID))
+            _bi.AddParent(pEle, drawnElementIds.Contains(pEle.ParentID))
         End If
 
 
@@ -309,7 +309,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateNfsr(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddElement("constraint")
+        Dim _bi As XmlNodeWrapper = typeNode.AddElement("constraint")
         _bi.CreateUUID(pEle)
         _bi.SetAttribute("type", "NFSR")
         _bi.AddWeight(pEle)
@@ -317,7 +317,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateElement(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddElement("element")
+        Dim _bi As XmlNodeWrapper = typeNode.AddElement("element")
         _bi.CreateUUID(pEle)
         _bi.AddWeight(pEle)
 
@@ -331,7 +331,7 @@ Partial Friend Class MellanexExporter
         Dim orgParent As EA.Element = AppState.GetCachedElement(pEle.ParentID)
         ' A parent that is not drawn, and is not a drawn element's classifier, is written as an
         ' empty parent_uuid.
-        If neoJudge.Contains(orgParent.ElementID) Then
+        If drawnElementIds.Contains(orgParent.ElementID) Then
             _bi.AddParentReference(orgParent.ElementID, "ElementOwnElement")
         Else
             _bi.AddAttribute("parent_uuid", "")
@@ -340,7 +340,7 @@ Partial Friend Class MellanexExporter
         Return _bi
     End Function
     Private Function CreateRequirementGroup(pEle As EA.Element) As XmlNodeWrapper
-        Dim _bi As XmlNodeWrapper = objcttype.AddElement("requirementGroup")
+        Dim _bi As XmlNodeWrapper = typeNode.AddElement("requirementGroup")
         _bi.CreateUUID(pEle)
         _bi.AddExtensions(pEle)
         Return _bi
@@ -351,33 +351,33 @@ Partial Friend Class MellanexExporter
     ''' written first, so one "points" list runs from the root source through every divided point.
     ''' Only the first segment writes a start point.
     ''' </summary>
-    Public Sub WritePoints(targeBi As XmlNodeWrapper, CO As ConnectorWrapper)
+    Public Sub WritePoints(targetNode As XmlNodeWrapper, CO As ConnectorWrapper)
 
-        Dim _bi As XmlNodeWrapper = targeBi.SelectOrCreateChild("points")
+        Dim _bi As XmlNodeWrapper = targetNode.SelectOrCreateChild("points")
         Dim condraw As DiagramLinkWrapper = selecteddiagram.FindOrAddLink(CO.ConnectorId)
-        Dim prevPoint As ConnectorWrapper = PrevPointRelationNode(CO)
+        Dim prevPoint As ConnectorWrapper = GetIncomingInteraction(CO)
 
         If prevPoint Is Nothing Then
             _bi.AddPoint(condraw.GetStartPoint())
         Else
-            WritePoints(targeBi, prevPoint)
+            WritePoints(targetNode, prevPoint)
         End If
 
         ' Bend points are separated by ';'. Empty entries, such as after a trailing ';', are
         ' skipped.
-        Dim gemo() As String = condraw.Path.Split(";"c)
-        For Each p As String In gemo
+        Dim bendPoints() As String = condraw.Path.Split(";"c)
+        For Each p As String In bendPoints
             If p.Trim() = "" Then Continue For
 
-            Dim adder As Point = condraw.ParsePoint(p)
-            _bi.AddPoint(adder)
+            Dim bendPoint As Point = condraw.ParsePoint(p)
+            _bi.AddPoint(bendPoint)
         Next
 
         _bi.AddPoint(condraw.GetEndPoint())
 
     End Sub
 
-    Private Function TruingNamespace(n As Integer) As String
+    Private Function GetUuid(n As Integer) As String
         Return AppState.Uuids.GetGuid(n)
     End Function
 
@@ -385,7 +385,7 @@ Partial Friend Class MellanexExporter
     ''' Follows the same chain as WritePoints back to the first client that is not a DividedPoint.
     ''' </summary>
     Private Function GetRootClientId(CO As ConnectorWrapper) As Integer
-        Dim prevPoint As ConnectorWrapper = PrevPointRelationNode(CO)
+        Dim prevPoint As ConnectorWrapper = GetIncomingInteraction(CO)
         If prevPoint Is Nothing Then
             Return CO.ClientId
         Else
@@ -393,17 +393,17 @@ Partial Friend Class MellanexExporter
         End If
     End Function
 
-    Private Function PrevPointRelationNode(CO As ConnectorWrapper) As ConnectorWrapper
+    Private Function GetIncomingInteraction(CO As ConnectorWrapper) As ConnectorWrapper
 
-        Dim PropreEle As EA.Element = AppState.GetCachedElement(CO.ClientId)
+        Dim clientElement As EA.Element = AppState.GetCachedElement(CO.ClientId)
 
-        If AppState.IsRequirementElement(PropreEle, False) Or PropreEle.Stereotype = "ExternalRequirment" Then Return Nothing
-        If PropreEle.Stereotype <> "DividedPoint" Then Return Nothing
+        If AppState.IsRequirementElement(clientElement, False) Or clientElement.Stereotype = "ExternalRequirment" Then Return Nothing
+        If clientElement.Stereotype <> "DividedPoint" Then Return Nothing
 
         ' Only the first incoming Interaction connector is followed. Any others into the same
         ' DividedPoint are ignored.
-        For Each conn As EA.Connector In PropreEle.Connectors
-            If conn.SupplierID <> PropreEle.ElementID Then Continue For
+        For Each conn As EA.Connector In clientElement.Connectors
+            If conn.SupplierID <> clientElement.ElementID Then Continue For
             If conn.Stereotype <> "Interaction" Then Continue For
 
             Return New ConnectorWrapper(conn)
@@ -413,7 +413,7 @@ Partial Friend Class MellanexExporter
         Return Nothing
     End Function
 
-    Private Function GetTartgetid(ByVal gid As Integer) As String
+    Private Function GetClassifierGuid(ByVal gid As Integer) As String
 
         Dim sqlstrings As String = String.Format("SELECT Classifier_guid FROM t_object WHERE Object_ID = {0}", gid)
         Dim sc As QueryResult = New QueryResult(sqlstrings)
@@ -422,16 +422,16 @@ Partial Friend Class MellanexExporter
     End Function
 
     Private Function ProjectName() As String
-        Dim structExt As String = AppState.Repository.ConnectionString
+        Dim connectionString As String = AppState.Repository.ConnectionString
         ' Text after the last '\', e.g. "...\models\plant.eap" gives "plant.eap". With no '\',
         ' LastIndexOf returns -1 and the whole string is used.
-        Return structExt.Substring(structExt.LastIndexOf("\") + 1)
+        Return connectionString.Substring(connectionString.LastIndexOf("\") + 1)
     End Function
 
     ''' <summary>
     ''' Elements tagged SyncUUID keep that external UUID. A blank tag leaves the mapping unchanged.
     ''' </summary>
-    Private Sub GetGuid(ByRef tempele As EA.Element)
+    Private Sub RegisterSyncUuid(ByRef tempele As EA.Element)
         Dim gid As String = ElementTagHelper.GetTaggedValue(tempele, "SyncUUID", "")
         If gid = "" Then Return
         AppState.Uuids.Register(tempele.ElementID, gid)
