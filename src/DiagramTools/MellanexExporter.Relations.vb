@@ -38,7 +38,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("interaction")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 conNode.AddAttribute("source_uuid", AppState.Uuids.GetGuid(startRequirementID))
                 conNode.AddAttribute("target_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
                 ' AppState.IdsByGuid is indexed by uuid, not by element ID.
@@ -49,7 +49,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("requirementGroupPairing")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 conNode.AddAttribute("set1_uuid", GetUuid(conn.ClientId))
                 conNode.AddAttribute("set2_uuid", GetUuid(conn.SupplierId))
 
@@ -57,7 +57,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("requirementPairing")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 conNode.AddAttribute("set1_uuid", GetUuid(conn.ClientId))
                 conNode.AddAttribute("set2_uuid", GetUuid(conn.SupplierId))
 
@@ -65,7 +65,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("containerRequirementGroupOwnRequirement")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 Dim clientElem As EA.Element = AppState.GetCachedElement(conn.ClientId)
                 ' The requirement group is always written as parent, whichever end it was drawn
                 ' from.
@@ -82,7 +82,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("constraintPairing")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 Dim clientElem As EA.Element = AppState.GetCachedElement(conn.ClientId)
                 ' The NFSR or SRInstance end is the constraint. The other end is a proxy element,
                 ' and its classifier GUID is used as the constraint target.
@@ -98,7 +98,7 @@ Partial Friend Class MellanexExporter
                 conNode = relationNode.AddElement("coexistenceTarget")
 
                 ' Add attributes
-                conNode.AddNamedText(conn)
+                conNode.AddConnectorAttributes(conn)
                 conNode.AddAttribute("source_uuid", AppState.Uuids.GetGuid(conn.ClientId))
                 conNode.AddAttribute("target_uuid", AppState.Uuids.GetGuid(conn.SupplierId))
 

@@ -284,7 +284,7 @@ Partial Friend Class MellanexExporter
 
     Private Function CreateRequirement(pEle As EA.Element) As XmlNodeWrapper
         Dim _bi As XmlNodeWrapper = typeNode.AddElement("requirement")
-        _bi.CreateUUID(pEle)
+        _bi.AddElementAttributes(pEle)
         _bi.SetAttribute("type", pEle.Stereotype)
 
         ' In instance mode, weight and parent come from the instance branch in CreateItemElement.
@@ -310,7 +310,7 @@ Partial Friend Class MellanexExporter
     End Function
     Private Function CreateNfsr(pEle As EA.Element) As XmlNodeWrapper
         Dim _bi As XmlNodeWrapper = typeNode.AddElement("constraint")
-        _bi.CreateUUID(pEle)
+        _bi.AddElementAttributes(pEle)
         _bi.SetAttribute("type", "NFSR")
         _bi.AddWeight(pEle)
         _bi.AddExtensions(pEle)
@@ -318,7 +318,7 @@ Partial Friend Class MellanexExporter
     End Function
     Private Function CreateElement(pEle As EA.Element) As XmlNodeWrapper
         Dim _bi As XmlNodeWrapper = typeNode.AddElement("element")
-        _bi.CreateUUID(pEle)
+        _bi.AddElementAttributes(pEle)
         _bi.AddWeight(pEle)
 
         ' Top-level element: parent_uuid stays empty.
@@ -341,7 +341,7 @@ Partial Friend Class MellanexExporter
     End Function
     Private Function CreateRequirementGroup(pEle As EA.Element) As XmlNodeWrapper
         Dim _bi As XmlNodeWrapper = typeNode.AddElement("requirementGroup")
-        _bi.CreateUUID(pEle)
+        _bi.AddElementAttributes(pEle)
         _bi.AddExtensions(pEle)
         Return _bi
     End Function

@@ -92,10 +92,10 @@ Partial Friend Class XmlNodeWrapper
         Next
     End Sub
     Public Sub AddPoint(p As System.Drawing.Point)
-        Dim tmp As XmlNodeWrapper
-        tmp = Me.AddElement("point")
-        tmp.SetAttribute("x", CStr(p.X))
-        tmp.SetAttribute("y", CStr(p.Y))
+        Dim pointNode As XmlNodeWrapper
+        pointNode = Me.AddElement("point")
+        pointNode.SetAttribute("x", CStr(p.X))
+        pointNode.SetAttribute("y", CStr(p.Y))
     End Sub
     Public Sub AddWeight(element As EA.Element)
         Dim w As AsilRating = New AsilRating(element, Nothing)
@@ -132,14 +132,14 @@ Partial Friend Class XmlNodeWrapper
     End Sub
     ''' <summary>
     ''' The parent's uuid must already be in AppState.Uuids, and this node must already carry a uuid
-    ''' attribute. CreateUUID must therefore run first for both. parent_uuid is
+    ''' attribute. AddElementAttributes must therefore run first for both. parent_uuid is
     ''' written even when empty.
     ''' </summary>
     Public Sub AddParentReference(ByVal parentID As Integer, ByVal suffix As String)
         Dim parentUUID As String = AppState.Uuids.GetGuid(parentID)
         Me.AddAttribute("parent_uuid", parentUUID)
         If parentUUID = "" Then Return
-        Dim relationNode As XmlNodeWrapper = Me.ParentNode
+        Dim relationNode As XmlNodeWrapper = Me.FindRelationNode()
         If relationNode Is Nothing Then Return
         Dim containerNode As XmlNodeWrapper = relationNode.AddElement("container" & suffix)
         Dim childUUID As String = Me._Node.Attributes("uuid").Value
@@ -149,7 +149,7 @@ Partial Friend Class XmlNodeWrapper
         containerNode.SetAttribute("child_id", AppState.IdsByGuid.Item(childUUID))
     End Sub
 
-    Private Function ParentNode() As XmlNodeWrapper
+    Private Function FindRelationNode() As XmlNodeWrapper
         ' <relation> is a sibling of the <type> node that holds this element.
         Dim sp As Xml.XmlNode = (_Node.ParentNode.ParentNode.Item("relation"))
         If sp Is Nothing Then
@@ -157,9 +157,9 @@ Partial Friend Class XmlNodeWrapper
         End If
         Return New XmlNodeWrapper(sp)
     End Function
-    Public Sub AddParent(element As EA.Element, bPack As Boolean)
-        ' No parent or bPack False writes an empty parent_uuid.
-        If ((element.ParentID = 0) Or bPack = False) Then
+    Public Sub AddParent(element As EA.Element, parentIsDrawn As Boolean)
+        ' No parent or parentIsDrawn False writes an empty parent_uuid.
+        If ((element.ParentID = 0) Or parentIsDrawn = False) Then
             AddAttribute("parent_uuid", "")
         Else
             AddParentReference(element.ParentID, "ElementOwnRequirement")
@@ -182,7 +182,7 @@ Partial Friend Class XmlNodeWrapper
         NodeExtension.SetInnerXml(ext.Replace(My.Resources.XmlNs, ""))
     End Sub
 
-    Public Sub CreateUUID(ByVal elem As EA.Element)
+    Public Sub AddElementAttributes(ByVal elem As EA.Element)
         Dim syncuuid As String = ElementTagHelper.GetTaggedValue(elem, "SyncUUID", "")
         ' SyncUUID wins over the GUID for uuid, but id is still looked up by GUID. The uuid is
         ' registered so children can find it as their parent.
@@ -194,13 +194,13 @@ Partial Friend Class XmlNodeWrapper
         Me.SetAttribute("text", elem.Notes)
     End Sub
 
-    Public Sub AddNamedText(connector As ConnectorWrapper)
-        AddPointerSource(connector)
+    Public Sub AddConnectorAttributes(connector As ConnectorWrapper)
+        AddConnectorIds(connector)
         SetAttribute("name", connector.Name)
         SetAttribute("text", connector.Notes)
     End Sub
 
-    Private Sub AddPointerSource(ByVal conn As ConnectorWrapper)
+    Private Sub AddConnectorIds(ByVal conn As ConnectorWrapper)
         Dim syncuuid As String = conn.GetTaggedValue("SyncUUID")
         ' As for elements, SyncUUID wins for uuid while the GUID keys the id lookup.
         If syncuuid = "" Then syncuuid = conn.ConnectorGuid
