@@ -116,13 +116,13 @@ Friend Class DiagramLayout
                 AppState.InvalidateElement(child.ElementID)
             End If
 
-            If AppState.Project.IsInstanceModel Then Call SetIsolatedFlag(child, "-1")
+            If AppState.Project.IsInstanceModel Then Call UpdateInstances(child, "-1")
             ' Grandchildren receive the original rating, not the child's.
             Call SyncNestedElements(child, rating, force)
         Next link
     End Sub
 
-    Public Sub SetIsolatedFlag(ByRef target As Element, value As String)
+    Public Sub UpdateInstances(ByRef target As Element, value As String)
         If value <> "-1" Then
             ' Unless the value is "-1", every Object classified by the target gets the target's
             ' name, alias and notes.
@@ -147,7 +147,7 @@ Friend Class DiagramLayout
     ''' <summary>Recursively clears the ID of nested child elements</summary>
     ''' <param name="target">Element whose nested children are updated</param>
     ''' <param name="visited">List of updated Elements</param>
-    Public Sub CollectNestedIds(ByRef target As Element, visited As IdSet)
+    Public Sub ClearNestedIds(ByRef target As Element, visited As IdSet)
         If visited.Contains(target.ElementID) Then Return
         visited.Add(target.ElementID)
 
@@ -161,14 +161,14 @@ Friend Class DiagramLayout
             ' Recursion continues only below children whose ID was actually cleared.
             If Not ElementTagHelper.SetTaggedValue(child, "ID", "", False) Then Continue For
 
-            Call CollectNestedIds(child, visited)
+            Call ClearNestedIds(child, visited)
         Next link
     End Sub
 
     ''' <summary>Recursively assigns new IDs to nested child elements</summary>
     ''' <param name="target">Element whose nested children are updated</param>
     ''' <param name="visited">List of updated Elements</param>
-    Public Sub MarkNestedElements(ByRef target As Element, visited As IdSet)
+    Public Sub RenumberNestedElements(ByRef target As Element, visited As IdSet)
         If visited.Contains(target.ElementID) Then Return
         visited.Add(target.ElementID)
 
@@ -186,7 +186,7 @@ Friend Class DiagramLayout
 
             ' The cache is invalidated so later lookups see the newly assigned number.
             Call AppState.InvalidateElement(child.ElementID)
-            Call MarkNestedElements(child, visited)
+            Call RenumberNestedElements(child, visited)
         Next link
     End Sub
 
@@ -291,7 +291,7 @@ Friend Class DiagramLayout
         If changed Then diagram.ReloadDiagram()
     End Sub
 
-    Public Sub ProcessConnectorPoints(diagram As MellanexDiagram)
+    Public Sub RemoveConnectorPoints(diagram As MellanexDiagram)
         Dim query As String
         ' The query selects points on this diagram that have exactly two connectors whose
         ' stereotype ends in Interaction.
@@ -313,11 +313,11 @@ Friend Class DiagramLayout
             If Not Integer.TryParse(row("Object_ID").InnerText, objectId) Then Continue For
 
             Dim editor As New ElementEditor(AppState.GetCachedElement(objectId))
-            Call editor.BuildInteraction()
+            Call editor.JoinInteractions()
         Next row
     End Sub
 
-    Public Sub RunNestingPass(editor As ElementEditor)
+    Public Sub RemoveDividedPoint(editor As ElementEditor)
         If Not editor.HasOneInteractionEachWay() Then
             Dialogs.ShowWarning(My.Resources.ErrorInvalidElement)
             Return
@@ -329,7 +329,7 @@ Friend Class DiagramLayout
         ' The diagram is saved before editing and reloaded afterwards, and only for MELLANEX diagrams.
         If diagram.IsMellanexDiagram Then diagram.SaveDiagram()
 
-        Call editor.BuildInteraction()
+        Call editor.JoinInteractions()
 
         If Not diagram.IsMellanexDiagram() Then Return
         Call diagram.ReloadDiagram()
@@ -549,7 +549,7 @@ Friend Class DiagramLayout
         Next
 
         ' Place the satisfying requirement element on the diagrams of the requirementgroup
-        Dim targetPackageId As Integer = EnsureDiagramId(classifierId, nfsr.ElementID)
+        Dim targetPackageId As Integer = AddToClassifierDiagrams(classifierId, nfsr.ElementID)
         ' The package moves only when a diagram of the classifier supplied a package.
         If Not targetPackageId = 0 Then
             nfsr.PackageID = targetPackageId
@@ -567,7 +567,7 @@ Friend Class DiagramLayout
         Return True
     End Function
 
-    Public Function EnsureDiagramId(classifierId As Integer, elementId As Integer) As Integer
+    Public Function AddToClassifierDiagrams(classifierId As Integer, elementId As Integer) As Integer
         ' Find a diagram with the old element
         Dim query As String = "SELECT Diagram_ID FROM t_diagramobjects WHERE Object_ID = " & classifierId
         Dim result As New QueryResult(query)

@@ -47,7 +47,7 @@ Friend Class DividedPointDialog
 
     Private Sub Deleted(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
         Dim layout As New DiagramLayout
-        layout.RunNestingPass(_point)
+        layout.RemoveDividedPoint(_point)
         ' Returns Cancel so the caller does not treat the re-layout as an OK save.
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()

@@ -39,7 +39,7 @@ Friend Class ElementDialog
         Else
             ' The ID is stored trimmed, while name, alias and notes are kept as typed.
             selected_element.TaggedId = Me.IdBox.Text.Trim
-            If selected_element.HasIdChanged = False Then
+            If selected_element.IsIdAvailable = False Then
                 Return
             End If
             Dim ea_e As MellanexDiagram = MellanexDiagram.FromCurrentDiagram

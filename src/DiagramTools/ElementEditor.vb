@@ -125,7 +125,7 @@ Namespace DiagramTools
             taggedValues(tagName).Value = value
             Return True
         End Function
-        Public Function HasIdChanged() As Boolean
+        Public Function IsIdAvailable() As Boolean
             If originalId = TaggedId Then Return True
 
             Dim layout As DiagramLayout = New DiagramLayout()
@@ -154,7 +154,7 @@ Namespace DiagramTools
             Return False
         End Function
 
-        Public Sub BuildInteraction()
+        Public Sub JoinInteractions()
 
             ' The diagrams are listed before the element is deleted, and the same list is used
             ' again for rerouting.
@@ -255,8 +255,8 @@ Namespace DiagramTools
         End Sub
 
         Public Sub DeleteFromParent()
-            ' Any error while deleting jumps to L0 and ends the sub without reporting it.
-            On Error GoTo L0
+            ' Any error while deleting jumps to done and ends the sub without reporting it.
+            On Error GoTo done
 
             ' A ParentID of 0 means the element sits directly in a package, not under another
             ' element.
@@ -272,7 +272,7 @@ Namespace DiagramTools
                 siblings.DeleteAt(index, True)
                 Return
             Next
-L0:
+done:
         End Sub
     End Class
 

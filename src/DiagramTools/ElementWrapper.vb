@@ -198,7 +198,7 @@ Friend Class ElementWrapper
             Dim colorEntry As ColorEntry = AppState.Project.SrTypes(Stereotype)
             If colorEntry Is Nothing = False Then colorValue = colorEntry.Color.ToBgr()
             ' Color変換
-            layout.SetIsolatedFlag(_linkedElement, Id)
+            layout.UpdateInstances(_linkedElement, Id)
 
         End If
 
@@ -210,8 +210,8 @@ Friend Class ElementWrapper
             If AppState.Project.UseParentIds = True Then
                 If _linkedElement.Connectors.Count > 0 Then
                     If forceUpdate = True OrElse Dialogs.ConfirmYesNo(My.Resources.MsgUpdateRelatedId) = True Then
-                        layout.CollectNestedIds(_linkedElement, New IdSet)
-                        layout.MarkNestedElements(_linkedElement, New IdSet)
+                        layout.ClearNestedIds(_linkedElement, New IdSet)
+                        layout.RenumberNestedElements(_linkedElement, New IdSet)
                     End If
                 End If
             End If

@@ -575,7 +575,7 @@ Partial Friend Class MellanexDiagram
 
             Dim element As EA.Element = SelectedElements.First()
             If element.Stereotype <> "DividedPoint" Then Return
-            layout.RunNestingPass(New ElementEditor(element))
+            layout.RemoveDividedPoint(New ElementEditor(element))
 
         Else
 
@@ -793,7 +793,7 @@ Partial Friend Class MellanexDiagram
     Private Sub ArrangeDiagram()
 
         Dim layout As New DiagramLayout()
-        layout.ProcessConnectorPoints(Me)
+        layout.RemoveConnectorPoints(Me)
         layout.LayoutDiagram(Me)
         layout.ColorDiagramElements(Me, False)
 
