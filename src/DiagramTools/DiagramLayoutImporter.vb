@@ -9,7 +9,7 @@ Friend Class DiagramLayoutImporter
 #Region "Class members"
 
     'Connector position on the diagram to avoid overlapping
-    Private iLinkPosition As Integer
+    Private iRowTop As Integer
     ''' <summary>
     ''' In-memory copies of the diagram objects. Layout changes stay here until UpdateAll writes
     ''' them back at the end of ImportDiagram.
@@ -18,7 +18,7 @@ Friend Class DiagramLayoutImporter
     'Connector_ID --> position style of the parent element
     Private ReadOnly dctContainers As Hashtable
     ''' <summary>
-    ''' IDs already placed in the current RTD run. It is recreated in _AOSD, so each element is
+    ''' IDs already placed in the current RTD run. It is recreated in ImportRtdDiagram, so each element is
     ''' placed once per run even if several Nesting connectors lead to it.
     ''' </summary>
     Private xBuffer As IdSet
@@ -65,12 +65,12 @@ Friend Class DiagramLayoutImporter
         ' needed for the layout.
         xDiagram = New ElementCollection(p_xDiagram, False)
 
-        Dim l_bDiagramType As Boolean
+        Dim l_bResult As Boolean
         Select Case p_xDiagram.DiagramKind
             Case "ELSD"
-                l_bDiagramType = ImportElsdDiagram(p_xDiagram.DiagramId)
+                l_bResult = ImportElsdDiagram(p_xDiagram.DiagramId)
             Case "RTD"
-                l_bDiagramType = _AOSD(p_xDiagram)
+                l_bResult = ImportRtdDiagram(p_xDiagram)
             Case Else
                 'Message can't create diagram from selected diagram
                 Dialogs.ShowWarning(My.Resources.ErrorUnsupportedDiagram)
@@ -78,7 +78,7 @@ Friend Class DiagramLayoutImporter
         End Select
 
         ' A failed layout returns before UpdateAll, so none of the moved positions are saved.
-        If Not l_bDiagramType Then Return False
+        If Not l_bResult Then Return False
 
         'Save all elements placed on the diagram
         xDiagram.UpdateAll()
@@ -207,19 +207,19 @@ Friend Class DiagramLayoutImporter
 
     End Sub
 
-    Private Function _AOSD(ByRef pDiagramID As MellanexDiagram) As Boolean
+    Private Function ImportRtdDiagram(ByRef pDiagram As MellanexDiagram) As Boolean
 
         ' Top of the first row. Each leaf moves this cursor further down.
-        iLinkPosition = -35
+        iRowTop = -35
         xBuffer = New IdSet
         ' This must run before placement because placement reads dctStereotypes.
-        ComputeStereotypeDepths(pDiagramID)
-        If _PlaceElementRecursAOSD(pDiagramID, Nothing, 0) = 0 Then
+        ComputeStereotypeDepths(pDiagram)
+        If PlaceRequirementRecurs(pDiagram, Nothing, 0) = 0 Then
             Dialogs.ShowWarning(My.Resources.ErrorLayoutFailed)
             Return False
         End If
         ' This runs after placement because dctContainers is filled while placing.
-        SyncDiagramLinks(pDiagramID, "Nesting", "")
+        SyncDiagramLinks(pDiagram, "Nesting", "")
         Return True
 
     End Function
@@ -233,11 +233,11 @@ Friend Class DiagramLayoutImporter
     ''' <param name="p_iOffset">Horizontal offset of the current level</param>
     ''' <returns>Placed elements' count</returns>
     ''' <remarks></remarks>
-    Private Function _PlaceElementRecursAOSD(ByRef p_xEADiagram As MellanexDiagram, _
+    Private Function PlaceRequirementRecurs(ByRef p_xEADiagram As MellanexDiagram, _
                                              ByRef p_xDBMParentElement As DiagramObjectData, _
                                              ByVal p_iOffset As Integer) As Integer
         Dim l_sSQLString As String
-        Dim C As Integer
+        Dim l_iPlacedCount As Integer
 
         ' An offset of 0 marks only the root call, since child calls pass at least 120. Roots are
         ' elements with no outgoing Nesting connector.
@@ -254,7 +254,7 @@ Friend Class DiagramLayoutImporter
 
         If l_xContainers.IsEmpty() Then Return 0
 
-        _PlaceElementRecursAOSD = 0
+        PlaceRequirementRecurs = 0
 
         For Each li_tmp As XmlNode In l_xContainers.GetSortedRows("ID", "Name")
             ' Skipping IDs already seen stops recursion on cyclic nesting. An element with several
@@ -289,7 +289,7 @@ Friend Class DiagramLayoutImporter
 
                 ' A parent shares its row with its first child. Only leaves advance the row
                 ' cursor.
-                .Top = iLinkPosition
+                .Top = iRowTop
                 'Give more "compact" width to "leave" elements (component)
                 If lChildElH <= 40 And lChildElW <= 50 Then
                     .Top -= 15
@@ -309,15 +309,15 @@ Friend Class DiagramLayoutImporter
             End If
 
             'Repeat the procedure for all selected diagram objects recursively
-            C = _PlaceElementRecursAOSD(p_xEADiagram, l_xDBMChildElement, lChildLevel + lElementWidth)
+            l_iPlacedCount = PlaceRequirementRecurs(p_xEADiagram, l_xDBMChildElement, lChildLevel + lElementWidth)
 
             'if we have maintainer without attached lower level elements
             'we move to the next position
-            If C = 0 Then iLinkPosition = iLinkPosition - lChildElH - 10
+            If l_iPlacedCount = 0 Then iRowTop = iRowTop - lChildElH - 10
 
             ' The count includes this element and all of its descendants, so 0 means nothing was
             ' placed.
-            _PlaceElementRecursAOSD = _PlaceElementRecursAOSD + (C + 1)
+            PlaceRequirementRecurs = PlaceRequirementRecurs + (l_iPlacedCount + 1)
 
         Next
 
@@ -397,7 +397,7 @@ Friend Class DiagramLayoutImporter
     ''' </summary>
     ''' <returns>Dictionary of stereotype levels</returns>
     ''' <remarks></remarks>
-    Public Function ComputeStereotypeDepths(ByRef pDiagramID As MellanexDiagram) As Dictionary(Of String, Integer)
+    Public Function ComputeStereotypeDepths(ByRef pDiagram As MellanexDiagram) As Dictionary(Of String, Integer)
 
         dctStereotypes = New Dictionary(Of String, Integer)
         dctStereotypesLevels = New Dictionary(Of String, Integer)
@@ -409,7 +409,7 @@ Friend Class DiagramLayoutImporter
         Dim buffer As IdSet = New IdSet
 
         'Collect the levels of all stereotypes on the diagram
-        CollectStereotypeLevels(pDiagramID, 0, 0, "", 0, buffer)
+        CollectStereotypeLevels(pDiagram, 0, 0, "", 0, buffer)
 
         'Assign the final level of every stereotype
         AssignStereotypeLevels()
@@ -421,14 +421,14 @@ Friend Class DiagramLayoutImporter
     ''' <summary>
     ''' Recursive function that collects the nesting levels of the stereotypes of the elements on the diagram
     ''' </summary>
-    ''' <param name="p_xDiagramID">Diagram object</param>
+    ''' <param name="p_xDiagram">Diagram object</param>
     ''' <param name="p_iLevel">Current nesting level</param>
     ''' <param name="p_iParentID">Object_ID of the parent element</param>
     ''' <param name="p_StereotypeParent">Stereotype of the parent element</param>
     ''' <param name="p_iStereotypeLevel">Repetition level of the parent stereotype</param>
     ''' <param name="p_xBuffer">Elements already visited</param>
     ''' <remarks></remarks>
-    Private Sub CollectStereotypeLevels(ByRef p_xDiagramID As MellanexDiagram, _
+    Private Sub CollectStereotypeLevels(ByRef p_xDiagram As MellanexDiagram, _
                    ByVal p_iLevel As Integer, _
                    ByRef p_iParentID As Integer, _
                    ByVal p_StereotypeParent As String, _
@@ -438,9 +438,9 @@ Friend Class DiagramLayoutImporter
         Dim l_sSQLString As String
 
         If p_iLevel = 0 Then
-            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND NOT EXISTS (SELECT Connector_ID FROM t_connector c WHERE c.Start_Object_ID = o.Object_ID AND c.Connector_Type = 'Nesting')", p_xDiagramID.DiagramId)
+            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND NOT EXISTS (SELECT Connector_ID FROM t_connector c WHERE c.Start_Object_ID = o.Object_ID AND c.Connector_Type = 'Nesting')", p_xDiagram.DiagramId)
         Else
-            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do, t_connector c WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND c.Start_Object_ID = o.Object_ID AND c.End_Object_ID = {1} AND c.Connector_Type = 'Nesting'", p_xDiagramID.DiagramId, p_iParentID)
+            l_sSQLString = String.Format("SELECT o.Object_ID, o.Stereotype FROM t_object o, t_diagramobjects do, t_connector c WHERE o.Object_ID = do.Object_ID AND (o.Object_Type = 'Requirement' OR o.Stereotype LIKE '%SRInstance') AND do.Diagram_ID = {0} AND c.Start_Object_ID = o.Object_ID AND c.End_Object_ID = {1} AND c.Connector_Type = 'Nesting'", p_xDiagram.DiagramId, p_iParentID)
 
         End If
 
@@ -481,7 +481,7 @@ Friend Class DiagramLayoutImporter
                 End If
             End If
 
-            CollectStereotypeLevels(p_xDiagramID, p_iLevel + 1, l_iElementID, l_sElementStereotype, l_iStereotypeLevel, p_xBuffer)
+            CollectStereotypeLevels(p_xDiagram, p_iLevel + 1, l_iElementID, l_sElementStereotype, l_iStereotypeLevel, p_xBuffer)
         Next
 
     End Sub
@@ -494,15 +494,15 @@ Friend Class DiagramLayoutImporter
     Private Sub AssignStereotypeLevels()
 
         ' Slots 0..20, one column each.
-        Dim pLevelArray(20) As String
+        Dim l_arrLevels(20) As String
         Dim l_StereotypeKey As String
 
-        Dim p_List As New UniqueStringList
-        Dim p_List2 As New UniqueStringList
+        Dim l_lstPlaced As New UniqueStringList
+        Dim l_lstStereotypes As New UniqueStringList
 
         'Create list of stereotypes
         For Each l_StereotypeKey In dctStereotypes.Keys
-            p_List2.Add(l_StereotypeKey)
+            l_lstStereotypes.Add(l_StereotypeKey)
         Next
 
         Dim l_iLevel As Integer = 0
@@ -511,19 +511,19 @@ Friend Class DiagramLayoutImporter
         Do
             For Each l_StereotypeKey In dctStereotypes.Keys
                 'skip stereotype key in cases when it is already in the array
-                If p_List.Contains(l_StereotypeKey) Then Continue For
+                If l_lstPlaced.Contains(l_StereotypeKey) Then Continue For
                 If dctStereotypes.Item(l_StereotypeKey) > l_iLevel Then Continue For
                 If Not dctStereotypesLevels.ContainsKey(l_StereotypeKey) Then
-                    pLevelArray(l_iLevel) = l_StereotypeKey
+                    l_arrLevels(l_iLevel) = l_StereotypeKey
                 Else
-                    Dim l_iVerticalBegin As Integer = l_iLevel
+                    Dim l_iFirstLevel As Integer = l_iLevel
                     ' A repeated stereotype reserves its own level plus one level per repetition,
                     ' and the next stereotype starts after them.
-                    Dim l_iHorizontalEnd As Integer = l_iLevel + dctStereotypesLevels.Item(l_StereotypeKey)
+                    Dim l_iLastLevel As Integer = l_iLevel + dctStereotypesLevels.Item(l_StereotypeKey)
 
                     'Reserve all levels of the repeated stereotype
-                    For l_iScanLevel As Integer = l_iVerticalBegin To l_iHorizontalEnd
-                        pLevelArray(l_iScanLevel) = l_StereotypeKey
+                    For l_iScanLevel As Integer = l_iFirstLevel To l_iLastLevel
+                        l_arrLevels(l_iScanLevel) = l_StereotypeKey
                     Next l_iScanLevel
 
                     ' Worked example: depths A=0, B=1, C=1, with B repeated once. A takes 0, B
@@ -531,21 +531,21 @@ Friend Class DiagramLayoutImporter
                     l_iLevel = l_iLevel + dctStereotypesLevels.Item(l_StereotypeKey)
                 End If
 
-                p_List.Add(l_StereotypeKey)
+                l_lstPlaced.Add(l_StereotypeKey)
 
                 Exit For
             Next
             'Stop when all stereotypes have been placed
-            If p_List.Count() = p_List2.Count() Then Exit Do
+            If l_lstPlaced.Count() = l_lstStereotypes.Count() Then Exit Do
             l_iLevel = l_iLevel + 1
         Loop While l_iLevel <= 20
 
         ' Each stereotype gets the first slot holding its name, searching from its depth. A
         ' stereotype never placed keeps its depth.
-        For Each l_StereotypeKey In p_List2
+        For Each l_StereotypeKey In l_lstStereotypes
             l_iLevel = dctStereotypes.Item(l_StereotypeKey)
             For i As Integer = l_iLevel To 20
-                If pLevelArray(i) = l_StereotypeKey Then
+                If l_arrLevels(i) = l_StereotypeKey Then
                     dctStereotypes.Item(l_StereotypeKey) = i
                     Exit For
                 End If
