@@ -8,7 +8,7 @@ Friend Class DiagramLayoutImporter
 
 #Region "Class members"
 
-    'Connector position on the diagram to avoid overlapping
+    'Top of the next row on the diagram, to avoid overlapping
     Private iRowTop As Integer
     ''' <summary>
     ''' In-memory copies of the diagram objects. Layout changes stay here until UpdateAll writes
@@ -18,8 +18,8 @@ Friend Class DiagramLayoutImporter
     'Connector_ID --> position style of the parent element
     Private ReadOnly dctContainers As Hashtable
     ''' <summary>
-    ''' IDs already placed in the current RTD run. It is recreated in ImportRtdDiagram, so each element is
-    ''' placed once per run even if several Nesting connectors lead to it.
+    ''' IDs already placed in the current RTD run. It is recreated in ImportRtdDiagram, so each
+    ''' element is placed once per run even if several Nesting connectors lead to it.
     ''' </summary>
     Private xBuffer As IdSet
     Private Const Diagram_Bottom As Integer = 20
