@@ -103,23 +103,19 @@ Friend Class DiagramLinkWrapper
     'Gets a Startpoint for the Label of the link
     Public Function GetStartPoint() As Point
 
-        Dim startPoint As New Point(_startPoint.X, _startPoint.Y)
-
-        Return startPoint
+        Return New Point(_startPoint.X, _startPoint.Y)
     End Function
 
     'Gets the Endpoint for the Label of the link
 
     Public Function GetEndPoint() As Point
 
-        Dim EndPoint As New Point(_endPoint.X, _endPoint.Y)
-
-        Return EndPoint
+        Return New Point(_endPoint.X, _endPoint.Y)
 
     End Function
 
     ' Get the first point in the realpath, always relative to the startpoint
-    Public Function GetPathEndPoint() As Point
+    Public Function GetFirstPathPoint() As Point
         ' An empty path falls back to the link's own end point. For "10:-20;30:-40;" the first
         ' token gives (10,20).
         Dim point As Point
@@ -206,8 +202,8 @@ Friend Class DiagramLinkWrapper
         Dim newGeometry As String = ""
         'Loop through the current paths and calculate the new ones
 
-        Dim instanceFound As Boolean = False
-        Dim Edge As String = BuildEdgeStyle(GetStartPoint().X, GetStartPoint().Y, GetPathEndPoint().X, GetPathEndPoint().Y)
+        Dim edgeFound As Boolean = False
+        Dim Edge As String = BuildEdgeStyle(GetStartPoint().X, GetStartPoint().Y, GetFirstPathPoint().X, GetFirstPathPoint().Y)
 
         For Each part As String In Geometry.Split(";"c)
 
@@ -218,11 +214,11 @@ Friend Class DiagramLinkWrapper
                 newGeometry += String.Format("{0};", part)
             Else
                 newGeometry += Edge
-                instanceFound = True
+                edgeFound = True
             End If
 
         Next
-        If Not instanceFound Then
+        If Not edgeFound Then
             newGeometry += Edge
         End If
 
@@ -298,9 +294,9 @@ Friend Class DiagramLinkWrapper
         _endPoint = endShape.Center(_dataEnd)
 
         'fix the real start and endpoints at the outside of the boxes
-        _startPoint = startShape.ClipToBorder(_startPoint, GetPathEndPoint())
+        _startPoint = startShape.ClipToBorder(_startPoint, GetFirstPathPoint())
         ' If the clip returns an empty point, the start falls back to the first path point.
-        If _startPoint.IsEmpty Then _startPoint = GetPathEndPoint()
+        If _startPoint.IsEmpty Then _startPoint = GetFirstPathPoint()
 
         _endPoint = endShape.ClipToBorder(GetLastPathPoint(), _endPoint)
         If _endPoint.IsEmpty Then _endPoint = GetLastPathPoint()

@@ -679,9 +679,9 @@ Friend Class MellanexImporter
 
         'Move dividing point to current link location
         If Not existingLink Is Nothing Then
-            If existingLink.GetPathEndPoint() <> existingLink.GetStartPoint() Then
-                x = existingLink.GetPathEndPoint().X - offsetX
-                y = -(existingLink.GetPathEndPoint().Y - offsetY)
+            If existingLink.GetFirstPathPoint() <> existingLink.GetStartPoint() Then
+                x = existingLink.GetFirstPathPoint().X - offsetX
+                y = -(existingLink.GetFirstPathPoint().Y - offsetY)
             End If
         End If
 

@@ -54,23 +54,23 @@ Friend Class SegmentIntersector
     ''' crossing, so a true crossing at (0, 0) also reads as none.
     ''' </summary>
     Public Function ClipToBorder(startPoint As Point, endPoint As Point) As Point
-        Dim crossPoint As Point = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Left, _rec.Bottom))
+        Dim crossPoint As Point = GetCrossPoint(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Left, _rec.Bottom))
         If (Not crossPoint.IsEmpty) Then
             Return crossPoint
         End If
 
-        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Right, _rec.Top))
+        crossPoint = GetCrossPoint(startPoint, endPoint, New Point(_rec.Left, _rec.Top), New Point(_rec.Right, _rec.Top))
         If (Not crossPoint.IsEmpty) Then
             Return crossPoint
         End If
 
 
-        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Right, _rec.Top), New Point(_rec.Right, _rec.Bottom))
+        crossPoint = GetCrossPoint(startPoint, endPoint, New Point(_rec.Right, _rec.Top), New Point(_rec.Right, _rec.Bottom))
         If (Not crossPoint.IsEmpty) Then
             Return crossPoint
         End If
 
-        crossPoint = Schnittpunkt(startPoint, endPoint, New Point(_rec.Left, _rec.Bottom), New Point(_rec.Right, _rec.Bottom))
+        crossPoint = GetCrossPoint(startPoint, endPoint, New Point(_rec.Left, _rec.Bottom), New Point(_rec.Right, _rec.Bottom))
         Return crossPoint
 
     End Function
@@ -79,10 +79,10 @@ Friend Class SegmentIntersector
     ''' Returns 0,0 when the segments do not cross or are parallel, which cannot be told apart from
     ''' a real crossing at 0,0.
     ''' </summary>
-    Private Function Schnittpunkt(p1 As Point, p2 As Point, p3 As Point, p4 As Point) As Point
+    Private Function GetCrossPoint(p1 As Point, p2 As Point, p3 As Point, p4 As Point) As Point
         Dim result As New Point
-        'Wenn Segmente (1-2 und 3-4) Schnittpunkt haben
-        If Not TestSchnitt(p1, p2, p3, p4) Then
+        'Wenn Segmente (1-2 und 3-4) GetCrossPoint haben
+        If Not IsCrossing(p1, p2, p3, p4) Then
             Return result
         End If
 
@@ -90,8 +90,8 @@ Friend Class SegmentIntersector
         Dim b1 As Double = p3.Y - p1.Y
         Dim c1 As Double = (p2.X - p1.X) * (p4.Y - p3.Y) - (p2.Y - p1.Y) * (p4.X - p3.X)
 
-        ' Collinear overlapping segments pass TestSchnitt but have c1 0, so they also return 0,0.
-        If CInt(c1) = 0 Then 'Parallele Linien haben keinen Schnittpunkt
+        ' Collinear overlapping segments pass IsCrossing but have c1 0, so they also return 0,0.
+        If CInt(c1) = 0 Then 'Parallele Linien haben keinen GetCrossPoint
             Return result
         End If
         ' u is the position along p1-p2. For p1 0,0, p2 10,0, p3 5,-5 and p4 5,5, a1 is 5, b1 is
@@ -104,7 +104,7 @@ Friend Class SegmentIntersector
 
     End Function
     '   Returns true if the segments (p1,p2) and (p3,p4) intersect, false if they don't. 
-    Private Function TestSchnitt(p1 As Point, p2 As Point, p3 As Point, p4 As Point) As Boolean
+    Private Function IsCrossing(p1 As Point, p2 As Point, p3 As Point, p4 As Point) As Boolean
 
 
         Dim t1 As Integer = Orientation(p1, p2, p3)
