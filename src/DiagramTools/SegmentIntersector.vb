@@ -81,7 +81,7 @@ Friend Class SegmentIntersector
     ''' </summary>
     Private Function GetCrossPoint(p1 As Point, p2 As Point, p3 As Point, p4 As Point) As Point
         Dim result As New Point
-        'Wenn Segmente (1-2 und 3-4) GetCrossPoint haben
+        'Wenn Segmente (1-2 und 3-4) Schnittpunkt haben
         If Not IsCrossing(p1, p2, p3, p4) Then
             Return result
         End If
@@ -91,7 +91,7 @@ Friend Class SegmentIntersector
         Dim c1 As Double = (p2.X - p1.X) * (p4.Y - p3.Y) - (p2.Y - p1.Y) * (p4.X - p3.X)
 
         ' Collinear overlapping segments pass IsCrossing but have c1 0, so they also return 0,0.
-        If CInt(c1) = 0 Then 'Parallele Linien haben keinen GetCrossPoint
+        If CInt(c1) = 0 Then 'Parallele Linien haben keinen Schnittpunkt
             Return result
         End If
         ' u is the position along p1-p2. For p1 0,0, p2 10,0, p3 5,-5 and p4 5,5, a1 is 5, b1 is
