@@ -305,7 +305,7 @@ Friend Class DiagramLayoutImporter
             If li_tmp("Connector_ID") IsNot Nothing Then
                 ' The key is the Connector_ID as text. SyncDiagramLinks looks it up with
                 ' CStr(ConnectorId) and writes it to the link Path.
-                dctContainers.Add(li_tmp("Connector_ID").InnerText, l_xDBMChildElement.BuildPositionStyle(p_xDBMParentElement))
+                dctContainers.Add(li_tmp("Connector_ID").InnerText, l_xDBMChildElement.BuildParentPath(p_xDBMParentElement))
             End If
 
             'Repeat the procedure for all selected diagram objects recursively

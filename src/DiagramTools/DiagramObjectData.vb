@@ -2,7 +2,7 @@ Namespace DiagramTools
 ''' <summary>
 ''' Local copy of one t_diagramobjects row. Only the tracked setters (position, ids, style,
 ''' sequence) and ApplyTransform mark it changed, and only when the value actually differs.
-''' Priority, Alias, Caption and Tag are never saved.
+''' ClassifierId, Alias, Caption and Tag are never saved.
 ''' </summary>
 Friend Class DiagramObjectData
 
@@ -16,7 +16,7 @@ Friend Class DiagramObjectData
 
     Private _instanceId As Integer
 
-    Private _priority As Integer
+    Private _classifierId As Integer
 
     Private _style As String
 
@@ -144,12 +144,12 @@ Friend Class DiagramObjectData
         End Get
     End Property
 
-    Public Property Priority As Integer
+    Public Property ClassifierId As Integer
         Get
-            Return _priority
+            Return _classifierId
         End Get
         Set(value As Integer)
-            _priority = value
+            _classifierId = value
         End Set
     End Property
 
@@ -298,20 +298,20 @@ Friend Class DiagramObjectData
     ''' Builds a two-point "x:y;x:y;" path 50 units right of the parent. For example, parent
     ''' Right=200, Top=100, Bottom=40 gives x=250 and y=70.
     ''' </summary>
-    Public Function BuildPositionStyle(ByRef parent As DiagramObjectData) As String
+    Public Function BuildParentPath(ByRef parent As DiagramObjectData) As String
 
         ' Point 1
-        Dim point1 As Integer = parent.Right + 50
+        Dim pathX As Integer = parent.Right + 50
         ' CInt rounds a .5 result to even, so (101+40)/2 = 70.5 becomes 70.
-        Dim point2 As Integer = CInt((parent.Top + parent.Bottom) / 2)
+        Dim parentY As Integer = CInt((parent.Top + parent.Bottom) / 2)
 
         ' Point 2
-        Dim point3 As Integer = CInt((_top + _bottom) / 2)
+        Dim childY As Integer = CInt((_top + _bottom) / 2)
 
         If parent.Top = _top Then
-            Return String.Format("{0}:{1};{2}:{3};", point1, point2, point1, point2)
+            Return String.Format("{0}:{1};{2}:{3};", pathX, parentY, pathX, parentY)
         End If
-        Return String.Format("{0}:{1};{2}:{3};", point1, point3, point1, point2)
+        Return String.Format("{0}:{1};{2}:{3};", pathX, childY, pathX, parentY)
     End Function
 
 End Class

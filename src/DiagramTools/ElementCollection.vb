@@ -136,15 +136,15 @@ Friend Class ElementCollection
 
     End Function
 
-    Public Function ContainsParent(ByVal p_iValue As Integer) As Boolean
+    Public Function ContainsClassifier(ByVal p_iValue As Integer) As Boolean
 
         Dim l_xElement As DiagramObjectData
         Dim l_Result As Boolean = False
-        ' 0 is never matched here. FindIdByParent, by contrast, can match a Priority of 0.
+        ' 0 is never matched here. FindIdByClassifier, by contrast, can match a ClassifierId of 0.
         If p_iValue = 0 Then Return l_Result
 
         For Each l_xElement In bDiagramElements.Values
-            If l_xElement.Priority = p_iValue Then Return True
+            If l_xElement.ClassifierId = p_iValue Then Return True
         Next
 
         Return l_Result
@@ -156,14 +156,14 @@ Friend Class ElementCollection
     ''' </summary>
     ''' <returns>ID of element</returns>
     ''' <remarks></remarks>
-    Public Function FindIdByParent(ByVal p_iValue As Integer) As Integer
+    Public Function FindIdByClassifier(ByVal p_iValue As Integer) As Integer
 
 
         For Each l_xElement As DiagramObjectData In bDiagramElements.Values
-            If l_xElement.Priority = p_iValue Then Return l_xElement.ElementId
+            If l_xElement.ClassifierId = p_iValue Then Return l_xElement.ElementId
         Next
 
-        ' 0 means no element has this Priority.
+        ' 0 means no element has this ClassifierId.
         Return 0
 
     End Function

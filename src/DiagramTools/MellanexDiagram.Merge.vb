@@ -177,7 +177,7 @@ Partial Friend Class MellanexDiagram
                 dgmObj = New DiagramObjectData()
                 With dgmObj
                     .ElementId = registerElementID
-                    Integer.TryParse(row("Classifier").InnerText, .Priority)
+                    Integer.TryParse(row("Classifier").InnerText, .ClassifierId)
                     SetParentRelation(CInt(row("Object_ID").InnerText), idConverter)
                     .DiagramId = DiagramId
                     .Left = CInt(row("RectLeft").InnerText)

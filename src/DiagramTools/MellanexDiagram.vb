@@ -993,10 +993,10 @@ Partial Friend Class MellanexDiagram
         Dim ID As Integer
 
         'Vérifie si l'élément a le même ClassifierID
-        If pElements.ContainsParent(pElement.ClassifierID) Then
+        If pElements.ContainsClassifier(pElement.ClassifierID) Then
 
             'L'élément existe et il est valable
-            ID = pElements.FindIdByParent(pElement.ClassifierID)
+            ID = pElements.FindIdByClassifier(pElement.ClassifierID)
             If ID <> 0 Then Return ID
 
         End If
