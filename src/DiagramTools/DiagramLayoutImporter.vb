@@ -61,8 +61,8 @@ Friend Class DiagramLayoutImporter
 
         AppState.IgnoreNextUpdate = True
         p_xDiagram.SaveDiagram()
-        ' Attributes are not read here, so Caption, Tag and Alias stay unset. Only geometry is
-        ' needed for the layout.
+        ' Attributes are not read here, so Name, Stereotype and TaggedId stay unset. Only
+        ' geometry is needed for the layout.
         xDiagram = New ElementCollection(p_xDiagram, False)
 
         Dim l_bResult As Boolean

@@ -2,7 +2,7 @@ Namespace DiagramTools
 ''' <summary>
 ''' Local copy of one t_diagramobjects row. Only the tracked setters (position, ids, style,
 ''' sequence) and ApplyTransform mark it changed, and only when the value actually differs.
-''' ClassifierId, Alias, Caption and Tag are never saved.
+''' ClassifierId, Name, Stereotype and TaggedId are never saved.
 ''' </summary>
 Friend Class DiagramObjectData
 
@@ -22,9 +22,9 @@ Friend Class DiagramObjectData
 
     Private _changed As Boolean
 
-    Private _alias As String
-    Private _caption As String
-    Private _tag As String
+    Private _name As String
+    Private _stereotype As String
+    Private _taggedId As String
 
     Public Property Top As Integer
         Get
@@ -153,30 +153,30 @@ Friend Class DiagramObjectData
         End Set
     End Property
 
-    Public Property [Alias] As String
+    Public Property Name As String
         Get
-            Return _alias
+            Return _name
         End Get
         Set(value As String)
-            _alias = value
+            _name = value
         End Set
     End Property
 
-    Public Property Caption As String
+    Public Property Stereotype As String
         Get
-            Return _caption
+            Return _stereotype
         End Get
         Set(value As String)
-            _caption = value
+            _stereotype = value
         End Set
     End Property
 
-    Public Property Tag As String
+    Public Property TaggedId As String
         Get
-            Return _tag
+            Return _taggedId
         End Get
         Set(value As String)
-            _tag = value
+            _taggedId = value
         End Set
     End Property
 

@@ -45,11 +45,10 @@ Friend Class ElementCollection
         For Each l_xXmlNode As XmlNode In l_xNodeList
             Dim l_xElement As DiagramObjectData = FindElement(CInt(l_xXmlNode.Item("Object_ID").InnerText))
             If l_xElement Is Nothing Then Continue For
-            ' Caption, Tag and Alias hold the stereotype, the ID value and the name. FindElementId
-            ' matches on these three fields.
-            l_xElement.Caption = l_xXmlNode.Item("Stereotype").InnerText 'stereotype
-            l_xElement.Tag = l_xXmlNode.Item("Value").InnerText          'MELLANEX ID
-            l_xElement.[Alias] = l_xXmlNode.Item("Name").InnerText       'name
+            ' FindElementId matches on these three fields.
+            l_xElement.Stereotype = l_xXmlNode.Item("Stereotype").InnerText 'stereotype
+            l_xElement.TaggedId = l_xXmlNode.Item("Value").InnerText          'MELLANEX ID
+            l_xElement.Name = l_xXmlNode.Item("Name").InnerText       'name
         Next
 
     End Sub
@@ -94,13 +93,13 @@ Friend Class ElementCollection
     ''' Shifts the sequence of all elements by the given amount.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub ShiftPositions(ByVal Surcharge As Integer)
+    Public Sub ShiftSequences(ByVal amount As Integer)
 
         ' Only positive shifts are applied. Zero or negative values leave Sequence unchanged.
-        If Surcharge < 1 Then Exit Sub
+        If amount < 1 Then Exit Sub
 
         For Each l_xElement As DiagramObjectData In bDiagramElements.Values
-            l_xElement.Sequence = l_xElement.Sequence + Surcharge
+            l_xElement.Sequence = l_xElement.Sequence + amount
         Next
 
     End Sub
@@ -178,9 +177,9 @@ Friend Class ElementCollection
 
         For Each l_xElement As DiagramObjectData In bDiagramElements.Values
             If _
-            l_xElement.[Alias] = p_sName And
-            l_xElement.Caption = p_sStereotype And
-            l_xElement.Tag = p_sID Then
+            l_xElement.Name = p_sName And
+            l_xElement.Stereotype = p_sStereotype And
+            l_xElement.TaggedId = p_sID Then
 
                 l_Result = l_xElement.ElementId
                 Exit For

@@ -21,7 +21,7 @@ Partial Friend Class MellanexDiagram
         End If
 
         ' Existing objects are slid by the number of rows about to be added, before any are added.
-        list.ShiftPositions(queryResult.RowCount)
+        list.ShiftSequences(queryResult.RowCount)
         If offsetList Is Nothing Then
             offsetList = New LayoutCache
         End If

@@ -95,7 +95,7 @@ Friend Class RequirementDropHandler
 		lastDropTime = Now
 		
 		Dim myL As New ElementCollection(Diag, False)
-		myL.ShiftPositions(1)
+		myL.ShiftSequences(1)
 		myL.AddElement(myO)
 		myL.UpdateAll()
 		
