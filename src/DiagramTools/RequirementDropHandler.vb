@@ -14,24 +14,24 @@ Friend Class RequirementDropHandler
 	''' <param name="Diag"></param>
 	''' <returns></returns>
 	Public Function OnElementDropped(ByVal Info As EventProperties, ByRef newObj As Element, ByRef Diag As MellanexDiagram) As Boolean
-		' Any runtime error jumps to P999, so the function then returns False.
-		On Error GoTo P999
+		' Any runtime error jumps to done, so the function then returns False.
+		On Error GoTo done
 		
 		' Elements with stereotype SG are never instantiated.
 		If newObj.Stereotype = "SG" Then Return False
-		Dim newElement As Element, NoteS As String, Zl As Integer, colorEntry As ColorEntry, packageHandle As PackageHandle
+		Dim newElement As Element, instanceStereotype As String, colorValue As Integer, colorEntry As ColorEntry, packageHandle As PackageHandle
 		If AppState.Project.IsInstanceModel Then 'Instanziierung aus der Modellstruktur heraus 
 			'newObj ist Quelle
 			
-			NoteS = ""
+			instanceStereotype = ""
 			If newObj.Type = "Requirement" And newObj.HasStereotype("MELLANEX::SR") Then
-				NoteS = "SRInstance"
+				instanceStereotype = "SRInstance"
 			ElseIf newObj.Type = "Requirement" And newObj.HasStereotype("MELLANEX::NFSR") Then
-				NoteS = "NFSRInstance"
+				instanceStereotype = "NFSRInstance"
 			ElseIf newObj.Type = "Class" And newObj.HasStereotype("MELLANEX::Element") Then
-				NoteS = "ElementInstance"
+				instanceStereotype = "ElementInstance"
 			End If
-			If NoteS = "" Then Return False
+			If instanceStereotype = "" Then Return False
 			' Instances are only created on SRSD, SRAD and SCD diagrams.
 			If Diag.DiagramKind <> "SRSD" And Diag.DiagramKind <> "SRAD" And Diag.DiagramKind <> "SCD" Then Return False
 			
@@ -41,16 +41,16 @@ Friend Class RequirementDropHandler
 			' The instance object goes into the package that owns the diagram.
 			newElement = packageHandle.AddElement("", "Object")
 			newElement.ClassifierID = newObj.ElementID
-			newElement.Stereotype = NoteS
+			newElement.Stereotype = instanceStereotype
 			newElement.Name = newObj.Name
 			newElement.Alias = newObj.Alias
 			' Contains matches both SRInstance and NFSRInstance, but not ElementInstance.
-			If AppState.Project.ColorizeInstances And NoteS.Contains("SRInstance") Then
+			If AppState.Project.ColorizeInstances And instanceStereotype.Contains("SRInstance") Then
 				' Colour comes from the source's stereotype; no entry leaves the default look.
 				colorEntry = AppState.Project.SrTypes(newObj.Stereotype)
 				If colorEntry Is Nothing = False Then
-					Zl = colorEntry.Color.ToBgr()
-					newElement.SetAppearance(1, 0, Zl)
+					colorValue = colorEntry.Color.ToBgr()
+					newElement.SetAppearance(1, 0, colorValue)
 				End If
 			End If
 			' The element is saved before its tagged values are refreshed and synced from the
@@ -79,8 +79,8 @@ Friend Class RequirementDropHandler
 		
 		'An die Originalklasse anheften
 		If Math.Abs(DateDiff(DateInterval.Second, Now, lastDropTime)) > 2 Then dropOffset = 0
-		Dim myO As New DiagramObjectData
-		With myO
+		Dim newObject As New DiagramObjectData
+		With newObject
 			.ElementId = newElement.ElementID
 			.DiagramId = Diag.DiagramId
 			.Left = Info.Get("PositionX").Value + dropOffset * 10
@@ -94,16 +94,16 @@ Friend Class RequirementDropHandler
 		
 		lastDropTime = Now
 		
-		Dim myL As New ElementCollection(Diag, False)
-		myL.ShiftSequences(1)
-		myL.AddElement(myO)
-		myL.UpdateAll()
+		Dim collection As New ElementCollection(Diag, False)
+		collection.ShiftSequences(1)
+		collection.AddElement(newObject)
+		collection.UpdateAll()
 		
 		newElement.ParentID = Info.Get("DroppedID").Value
 		newElement.Update()
 		Diag.ReloadDiagram()
 		Return True
-P999: 'ID nicht gefunden
+done: 'ID nicht gefunden
 	End Function
 	''' <summary>
 	''' Reagieren auf das Anhängen einer Connection: Abgehende Assoz. bei einer Instanz = Interaktion erlaubt oder nicht
@@ -113,9 +113,9 @@ P999: 'ID nicht gefunden
 	Public Function HasInteractionConnector(ByVal Info As EventProperties) As Boolean
 		' Val and CLng reduce the ClientID to a number before it is put into the query.
 		Dim SQL As String = $"SELECT c.Connector_ID FROM t_connector c, t_object os WHERE c.Connector_Type = 'Association' AND c.Stereotype LIKE '%Interaction' AND c.Start_Object_ID = os.Object_ID AND (os.Object_Type = 'Requirement' OR os.Stereotype LIKE '%SRInstance') AND os.Object_ID = {CLng(Val(Info.Get("ClientID").Value))}" 'Sichergehen
-		Dim myV As New QueryResult(SQL)
+		Dim result As New QueryResult(SQL)
 		' If no row is found, the function returns the default False.
-		If Not myV.IsEmpty Then Return True
+		If Not result.IsEmpty Then Return True
 	End Function
 End Class
 End Namespace
