@@ -295,7 +295,7 @@ Class DecompositionDialog
                     Continue For
                 End If
                 Dim classifier As Element = AppState.GetCachedElement(eaBuffInstance.ClassifierID)
-                ElementTagHelper.UpdateAsilInDatabase(classifier, "", nfsrASIL, "")
+                ElementTagHelper.UpdateInstanceTags(classifier, "", nfsrASIL, "")
             End If
         Next
 

@@ -134,14 +134,14 @@ Friend Class DiagramLayout
         End If
 
         ' "-1" becomes an empty string, which leaves the instances' ID tags as they are. Any other
-        ' value is passed as it is: UpdateAsilInDatabase quotes it itself.
+        ' value is passed as it is: UpdateInstanceTags quotes it itself.
         Dim sqlValue As String = value
         If value = "-1" Then sqlValue = ""
         ' Tags are refreshed so the rating below is built from current values.
         target.TaggedValues.Refresh()
 
         Dim rating As AsilRating = New AsilRating(target, Nothing)
-        ElementTagHelper.UpdateAsilInDatabase(target, sqlValue, rating, ElementTagHelper.GetTaggedValue(target, "isolated", ""))
+        ElementTagHelper.UpdateInstanceTags(target, sqlValue, rating, ElementTagHelper.GetTaggedValue(target, "isolated", ""))
     End Sub
 
     ''' <summary>Recursively clears the ID of nested child elements</summary>

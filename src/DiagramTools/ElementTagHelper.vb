@@ -135,19 +135,19 @@ bad:
         End If
         ' Copies only when both tags exist, and a missing tag on either side is not created. Only
         ' Value is copied, not Notes.
-        Dim oldTagved As EA.TaggedValue = DirectCast(elem.TaggedValues.GetByName(as_this), EA.TaggedValue)
-        Dim newTagved As EA.TaggedValue = DirectCast(newElem.TaggedValues.GetByName(as_name), EA.TaggedValue)
+        Dim sourceTag As EA.TaggedValue = DirectCast(elem.TaggedValues.GetByName(as_this), EA.TaggedValue)
+        Dim targetTag As EA.TaggedValue = DirectCast(newElem.TaggedValues.GetByName(as_name), EA.TaggedValue)
 
-        If oldTagved Is Nothing Or newTagved Is Nothing Then
+        If sourceTag Is Nothing Or targetTag Is Nothing Then
             Return
         End If
 
-        If newTagved.Value = oldTagved.Value Then
+        If targetTag.Value = sourceTag.Value Then
             Return
         End If
 
-        newTagved.Value = oldTagved.Value
-        newTagved.Update()
+        targetTag.Value = sourceTag.Value
+        targetTag.Update()
 
     End Sub
 
@@ -155,25 +155,25 @@ bad:
     ''' Modify de ID in all elements in the project interfaces who have the same classifier
     ''' </summary>
 
-    Public Sub UpdateAsilInDatabase(ByRef elm As EA.Element, ByVal data As String, ByVal state As AsilRating, Optional ByVal ifflowOK As String = "")
+    Public Sub UpdateInstanceTags(ByRef elm As EA.Element, ByVal id As String, ByVal rating As AsilRating, Optional ByVal isolated As String = "")
         If Not AppState.Project.IsInstanceModel Then
             Return
         End If
 
         'change in the diagram
 
-        If data <> "" Then
+        If id <> "" Then
             ' Tags of every instance whose Classifier is this element are changed directly in the
-            ' database, with single quotes doubled. An empty data or ifflowOK leaves that tag as
+            ' database, with single quotes doubled. An empty id or isolated leaves that tag as
             ' it is.
-            Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'ID' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", data.Replace("'", "''"), elm.ElementID))
+            Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'ID' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", id.Replace("'", "''"), elm.ElementID))
         End If
         ' ASIL2 is written on every call, passed through AsilRating.OrUndefined.
-        Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'ASIL2' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", AsilRating.OrUndefined(state.Level), elm.ElementID))
+        Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'ASIL2' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", AsilRating.OrUndefined(rating.Level), elm.ElementID))
 
 
-        If ifflowOK <> "" Then
-            Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'isolated' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", ifflowOK.Replace("'", "''"), elm.ElementID))
+        If isolated <> "" Then
+            Database.ExecuteSql(String.Format("UPDATE t_objectproperties SET Value = '{0}' WHERE Property = 'isolated' AND Object_ID IN (SELECT Object_ID FROM t_object t WHERE t.Classifier = {1})", isolated.Replace("'", "''"), elm.ElementID))
         End If
 
 
