@@ -117,7 +117,7 @@ Class DecompositionDialog
     ''' LoadNfsr must run before the form loads. If it did not find an NFSR, the designer's rule
     ''' items stay as they are.
     ''' </summary>
-    Private Sub _Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub DecompositionDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If nfsrItem Is Nothing Then
             Exit Sub
@@ -169,7 +169,7 @@ Class DecompositionDialog
         If selectedAsilCombination = -1 Then Exit Sub
 
         ' CHECK : all instances of both groups must match the rule
-        If Not checkAsilCombinaison(tabAsil1(selectedAsilCombination)) Then
+        If Not checkAsilCombination(tabAsil1(selectedAsilCombination)) Then
             Dialogs.ShowWarning(My.Resources.ErrorNotMatchRule)
             ' Resetting to None keeps the dialog open, because OK_Button's DialogResult would
             ' otherwise close it after this handler.
@@ -178,15 +178,15 @@ Class DecompositionDialog
         End If
 
         ' UPDATE : The nfsr
-        Dim custfactory As AsilRating = nfsrItem.Link
+        Dim nfsrRating As AsilRating = nfsrItem.Link
         ' The listed rules share the link's numeric level, so this normally sets the same level in
         ' the rule's spelling.
-        custfactory.Level = tabAsil1(selectedAsilCombination)
+        nfsrRating.Level = tabAsil1(selectedAsilCombination)
 
         ' UPDATE : refresh the elements if the tagged values changed
-        Dim deleteDefaultNotification As Boolean = custfactory.SaveTaggedValues()
+        Dim changed As Boolean = nfsrRating.SaveTaggedValues()
         ' Refreshing and saving happen only when SaveTaggedValues reports a change.
-        If deleteDefaultNotification Then
+        If changed Then
             nfsrItem.RefreshElements()
             If (AppState.Project.IsInstanceModel) And (nfsrItem.IsLinkedToOtherElement()) Then
                 nfsrItem.Save(False)
@@ -238,7 +238,7 @@ Class DecompositionDialog
     ''' Every element of both groups must be undefined or at the rule's first level. An empty id set
     ''' returns True.
     ''' </summary>
-    Private Function checkAsilCombinaison(ByVal decompositionASIL As String) As Boolean
+    Private Function checkAsilCombination(ByVal decompositionASIL As String) As Boolean
 
         ' Collect the instances of both groups
         Dim instanceIds As New IdSet()
@@ -282,11 +282,11 @@ Class DecompositionDialog
             ' UPDATE : the ASIL of the instance
             Dim asilInstance As New AsilRating(eaBuffInstance, Nothing)
             asilInstance.CopyFrom(nfsrASIL)
-            Dim deleteDefaultNotification As Boolean = asilInstance.SaveTaggedValues()
+            Dim changed As Boolean = asilInstance.SaveTaggedValues()
             ' In drawing mode, changed instances are invalidated. With IsInstanceModel set,
             ' the ASIL is written to the classifier instead.
             If Not AppState.Project.IsInstanceModel Then
-                If deleteDefaultNotification Then
+                If changed Then
                     AppState.InvalidateElement(eaBuffInstance.ElementID)
                 End If
             Else
@@ -300,9 +300,9 @@ Class DecompositionDialog
         Next
 
         ' UPDATE : propagate the ASIL through the current diagram
-        Dim groupManager As New ElementTraverser()
+        Dim traverser As New ElementTraverser()
         ' This runs once per group, so the current diagram is traversed after each group is saved.
-        groupManager.ProcessDiagram(MellanexDiagram.FromCurrentDiagram())
+        traverser.ProcessDiagram(MellanexDiagram.FromCurrentDiagram())
     End Sub
 
 End Class
