@@ -7,7 +7,7 @@ Friend Class RequirementGroupDefinitionDialog
         Me.InitializeComponent()
     End Sub
 
-    Private Sub RequirementTypeDefinitionDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub RequirementGroupDefinitionDialog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The registry is built from the project's string, and the project changes only when OK
         ' passes validation.
         typesDictionary = New TagRegistry(AppState.Project.GroupTypes.ToString)
@@ -20,8 +20,8 @@ Friend Class RequirementGroupDefinitionDialog
     Private Sub LoadListBoxTypesList()
         lastSelectedValue = -1
         GroupListBox.Items.Clear()
-        Dim tipi As String = typesDictionary.GetKeysString()
-        Dim values() As String = tipi.Split(New Char() {Convert.ToChar(";")})
+        Dim keys As String = typesDictionary.GetKeysString()
+        Dim values() As String = keys.Split(New Char() {Convert.ToChar(";")})
         For Each value As String In values
             ' Skips empty pieces, such as the one after a trailing ";".
             If value.Trim.Length > 0 Then
@@ -33,27 +33,27 @@ Friend Class RequirementGroupDefinitionDialog
     Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
         ' Save pending edits so the last edited entry is validated and saved too.
         commitCurrentDataIfNecessary()
-        Dim causexaminer As New UniqueStringList
+        Dim lowerCaseNames As New UniqueStringList
         For i As Integer = 0 To GroupListBox.Items.Count - 1
-            Dim tipus As String = GroupListBox.Items(i).Trim
+            Dim groupName As String = GroupListBox.Items(i).Trim
             ' Lowercased, so the count check below treats names that differ only in case as
             ' duplicates.
-            causexaminer.Add(tipus.ToLower)
-            If tipus = "" Then
+            lowerCaseNames.Add(groupName.ToLower)
+            If groupName = "" Then
                 Dialogs.ShowWarning(My.Resources.Resources.ErrorNotSpecifiedGroupName)
                 GroupListBox.SelectedIndex = i
                 Exit Sub
             Else
                 ' ";" is the separator LoadListBoxTypesList splits keys on, so it cannot appear in
                 ' a name.
-                If System.Text.RegularExpressions.Regex.IsMatch(tipus, "[:;#,=]") Then
-                    Dialogs.ShowWarning(String.Format(My.Resources.Resources.ErrorInvalidCharGroupName, tipus))
+                If System.Text.RegularExpressions.Regex.IsMatch(groupName, "[:;#,=]") Then
+                    Dialogs.ShowWarning(String.Format(My.Resources.Resources.ErrorInvalidCharGroupName, groupName))
                     GroupListBox.SelectedIndex = i
                     Exit Sub
                 End If
             End If
         Next
-        If GroupListBox.Items.Count <> causexaminer.Count() Then
+        If GroupListBox.Items.Count <> lowerCaseNames.Count() Then
             Dialogs.ShowWarning(My.Resources.Resources.ErrorDuplicateGroupName)
             Exit Sub
         End If

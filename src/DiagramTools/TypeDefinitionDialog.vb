@@ -4,7 +4,7 @@ Friend Class TypeDefinitionDialog
         InitializeComponent()
     End Sub
 
-    Private Color1 As Color
+    Private selectedColor As Color
     Private selIndex As Integer
     Private selType As ColorScheme
 
@@ -46,10 +46,10 @@ Friend Class TypeDefinitionDialog
             End If
 
             'Grab corresponding type
-            Dim typStr As ColorEntry = selType(type)
+            Dim typeEntry As ColorEntry = selType(type)
 
             'Found Type and is not empty?
-            If (typStr IsNot Nothing AndAlso type <> "") AndAlso typStr.DisplayName <> "" Then
+            If (typeEntry IsNot Nothing AndAlso type <> "") AndAlso typeEntry.DisplayName <> "" Then
                 'Valid characters
                 If Not System.Text.RegularExpressions.Regex.IsMatch(type, "^[A-Za-z]+$") Then
                     Dialogs.ShowWarning(String.Format(My.Resources.ErrorAlphabetOnly, type))
@@ -58,19 +58,19 @@ Friend Class TypeDefinitionDialog
                 End If
 
                 'Valid display name
-                If System.Text.RegularExpressions.Regex.IsMatch(typStr.DisplayName, "[:;#,=]") Then
-                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorInvalidCharDisplayName, typStr.DisplayName))
+                If System.Text.RegularExpressions.Regex.IsMatch(typeEntry.DisplayName, "[:;#,=]") Then
+                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorInvalidCharDisplayName, typeEntry.DisplayName))
                     TypeListBox.SelectedIndex = iterator
                     Exit Sub
                 End If
 
                 'Overwriting SR or NFSR
                 If type = "SR" Or type = "NFSR" Then
-                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorReservedName, typStr.DisplayName))
+                    Dialogs.ShowWarning(String.Format(My.Resources.ErrorReservedName, typeEntry.DisplayName))
                     TypeListBox.SelectedIndex = iterator
                     Exit Sub
                 End If
-            ElseIf typStr Is Nothing OrElse type = "" OrElse typStr.DisplayName = "" Then
+            ElseIf typeEntry Is Nothing OrElse type = "" OrElse typeEntry.DisplayName = "" Then
                 Dialogs.ShowWarning(My.Resources.ErrorNotSpecifiedName)
                 TypeListBox.SelectedIndex = iterator
                 Exit Sub
@@ -91,10 +91,10 @@ Friend Class TypeDefinitionDialog
     End Sub
 
     Private Sub ButtonSetColor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SetColorButton.Click
-        Dim SetColor As New ColorDialog
-        SetColor.Color = Color1
-        If SetColor.ShowDialog(Me) = DialogResult.OK Then
-            Color1 = SetColor.Color
+        Dim colorDialog As New ColorDialog
+        colorDialog.Color = selectedColor
+        If colorDialog.ShowDialog(Me) = DialogResult.OK Then
+            selectedColor = colorDialog.Color
         End If
     End Sub
 
@@ -117,11 +117,11 @@ Friend Class TypeDefinitionDialog
             NameTextBox.Text = TypeListBox.Items(selIndex)
 
             'Get from Type Definitions
-            Dim infoA As ColorEntry = selType(NameTextBox.Text)
-            If infoA Is Nothing Then Exit Sub
-            DisplayNameTextBox.Text = infoA.DisplayName
-            Color1 = CType(infoA.Color, Color)
-            IdTextBox.Text = infoA.IdPrefix
+            Dim typeEntry As ColorEntry = selType(NameTextBox.Text)
+            If typeEntry Is Nothing Then Exit Sub
+            DisplayNameTextBox.Text = typeEntry.DisplayName
+            selectedColor = CType(typeEntry.Color, Color)
+            IdTextBox.Text = typeEntry.IdPrefix
 
             OkButton.Enabled = True
         End If
@@ -147,7 +147,7 @@ Friend Class TypeDefinitionDialog
 
         'Do modifications
         TypeListBox.Items(selIndex) = current
-        selType.UpdateEntry(current, DisplayNameTextBox.Text.Trim, Color1, IdTextBox.Text.Trim)
+        selType.UpdateEntry(current, DisplayNameTextBox.Text.Trim, selectedColor, IdTextBox.Text.Trim)
     End Sub
 
     Private Sub ButtonDelete_Click(sender As Object, e As EventArgs) Handles DeleteButton.Click
@@ -173,9 +173,9 @@ Friend Class TypeDefinitionDialog
     Private Function getNextFreeName() As String
         Dim count As Integer = 1
         While True
-            Dim newNam As String = String.Format("NEW{0}", count)
+            Dim candidate As String = String.Format("NEW{0}", count)
             ' Takes the first unused number, for example NEW3 when NEW1 and NEW2 are listed.
-            If Not TypeListBox.Items.Contains(newNam) Then Return newNam
+            If Not TypeListBox.Items.Contains(candidate) Then Return candidate
             count += 1
         End While
     End Function
@@ -184,7 +184,7 @@ Friend Class TypeDefinitionDialog
         ' Setting the selection to -1 raises SelectedIndexChanged while the text boxes and the
         ' colour still hold the old values, so that handler saves them before they are cleared below.
         TypeListBox.SelectedIndex = -1
-        Color1 = Color.Empty
+        selectedColor = Color.Empty
         DisplayNameTextBox.Text = ""
         NameTextBox.Text = ""
         IdTextBox.Text = ""
@@ -199,7 +199,7 @@ Friend Class TypeDefinitionDialog
         IdTextBox.Enabled = bool
     End Sub
 
-    Private Sub BtnLoadSet_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
+    Private Sub LoadSettingButton_Click(sender As Object, e As EventArgs) Handles LoadSettingButton.Click
         ' Replaces the working set, so edits that were not saved are dropped.
         selType = New ColorScheme(AppState.Project.SrTypesInProject)
         loadTypeDefinitions()
