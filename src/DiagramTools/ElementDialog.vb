@@ -42,9 +42,9 @@ Friend Class ElementDialog
             If selected_element.IsIdAvailable = False Then
                 Return
             End If
-            Dim ea_e As MellanexDiagram = MellanexDiagram.FromCurrentDiagram
-            If ea_e.IsMellanexDiagram Then
-                ea_e.SaveDiagram()
+            Dim diagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram
+            If diagram.IsMellanexDiagram Then
+                diagram.SaveDiagram()
             End If
             selected_element.Name = Me.NameBox.Text
             selected_element.Alias = Me.AliasBox.Text

@@ -66,7 +66,7 @@ Friend Class ExportListDialog
 
         ' The list is ";"-separated and empty entries are skipped, e.g. "A;B;" yields A and B.
         ' Both boxes get the same items.
-        Dim reqTypeList() As String = reqTypText.Split(New Char() {CType(";", Char)})
+        Dim reqTypeList() As String = reqTypText.Split(";"c)
         For Each elem As String In reqTypeList
             If elem <> "" Then
                 Me.RequirementTypeBox.Items.Add(elem)
@@ -82,11 +82,11 @@ Friend Class ExportListDialog
         Me.SecondRequirementBox.Enabled = False
         Me.OkButton.Enabled = True
 
-        Dim pkg As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()
+        Dim diagram As MellanexDiagram = MellanexDiagram.FromCurrentDiagram()
         Select Case Me.TargetComboBox.Text
             Case My.Resources.Resources.QueryNameAllReq
                 ' Exporting all requirements is allowed only from an MELLANEX diagram of kind RTD.
-                If Not pkg.IsMellanexDiagram() OrElse pkg.DiagramKind <> "RTD" Then Me.OkButton.Enabled = False
+                If Not diagram.IsMellanexDiagram() OrElse diagram.DiagramKind <> "RTD" Then Me.OkButton.Enabled = False
 
             Case My.Resources.Resources.QueryNameSpecifyTypeReq
                 Me.RequirementTypeBox.Enabled = True
@@ -96,13 +96,13 @@ Friend Class ExportListDialog
                 Me.SecondRequirementBox.Enabled = True
 
             Case My.Resources.Resources.QueryNameReqList, My.Resources.Resources.QueryNameReqListElement
-                If Not pkg.IsMellanexDiagram() Then
+                If Not diagram.IsMellanexDiagram() Then
                     Me.OkButton.Enabled = False
                     Exit Sub
                 End If
 
                 ' Diagram exports are allowed only for the kinds SCD, SRAD and MELLANEX.
-                If pkg.DiagramKind <> "SCD" And pkg.DiagramKind <> "SRAD" And pkg.DiagramKind <> "MELLANEX" Then
+                If diagram.DiagramKind <> "SCD" And diagram.DiagramKind <> "SRAD" And diagram.DiagramKind <> "MELLANEX" Then
                     Me.OkButton.Enabled = False
                 End If
 
