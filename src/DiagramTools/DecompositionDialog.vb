@@ -145,13 +145,13 @@ Class DecompositionDialog
         End If
 
         '  Fill the combobox with the rules matching the ASIL of the nfsrItem
-        If nfsrItem.Link.ToNumber() = -1 Then Exit Sub
+        If nfsrItem.Asil.ToNumber() = -1 Then Exit Sub
         ' Replaces the designer items with only the rules whose first column matches the NFSR
         ' level. For example, a link at ASIL C lists indices 5 to 8, such as "ASIL C -> ASIL B &
         ' ASIL A".
         ComboBoxRule.Items.Clear()
         For i As Integer = 0 To tabAsil1.Length - 1
-            If nfsrItem.Link.ToNumber() = New AsilRating(tabAsil1(i), "undefined").ToNumber() Then
+            If nfsrItem.Asil.ToNumber() = New AsilRating(tabAsil1(i), "undefined").ToNumber() Then
                 ' This text must match the format in GetComboboxLine, which maps the selection
                 ' back to a table index.
                 ComboBoxRule.Items.Add(String.Format("{0} -> {1} & {2}", tabAsil1(i), tabAsil2(i), tabAsil3(i)))
@@ -178,7 +178,7 @@ Class DecompositionDialog
         End If
 
         ' UPDATE : The nfsr
-        Dim nfsrRating As AsilRating = nfsrItem.Link
+        Dim nfsrRating As AsilRating = nfsrItem.Asil
         ' The listed rules share the link's numeric level, so this normally sets the same level in
         ' the rule's spelling.
         nfsrRating.Level = tabAsil1(selectedAsilCombination)

@@ -20,7 +20,7 @@ Friend Class ElementWrapper
     Public Property [Alias] As String
     Public Property Id As String
     Public Property Notes As String
-    Public Property Link As AsilRating
+    Public Property Asil As AsilRating
     Public Property Mark As String
     Public Property BaseInstance As String
 
@@ -61,7 +61,7 @@ Friend Class ElementWrapper
         End Get
     End Property
 
-    Public ReadOnly Property Glyph As String
+    Public ReadOnly Property DisplayTypeName As String
         Get
             If AppState.Project.ShowDisplayName = True Then
                 ' NFSR elements show a fixed resource text instead of the converted stereotype
@@ -140,7 +140,7 @@ Friend Class ElementWrapper
         Isolated = GetTaggedValue("isolated")
 
         ' リンク
-        Link = New AsilRating(_element, _linkedElement)
+        Asil = New AsilRating(_element, _linkedElement)
         ' マーク
         Mark = GetTaggedValue("mark")
         ' 置き換え元の識別子(変更前の識別子)
@@ -174,10 +174,10 @@ Friend Class ElementWrapper
         ' アイテムが削除されたかチェックを行う
         Dim layout As New DiagramLayout
         If AppState.Project.InheritAsil = True Then
-            layout.SyncNestedElements(_linkedElement, Link, False)
+            layout.SyncNestedElements(_linkedElement, Asil, False)
         End If
 
-        ' Tags are written before the element's Update call, and Link writes its own tags after
+        ' Tags are written before the element's Update call, and Asil writes its own tags after
         ' it.
         UpdateTaggedValues()
 
@@ -189,7 +189,7 @@ Friend Class ElementWrapper
         _linkedElement.Notes = Me.Notes
         ' 名前、エイリアス、メモの更新
         _linkedElement.Update()
-        Link.SaveTaggedValues()
+        Asil.SaveTaggedValues()
 
         ' 見た目の更新
         If AppState.Project.IsInstanceModel = True Then

@@ -30,7 +30,7 @@ Friend Class RequirementDialog
         AliasTextBox.Text = _Adapter.Alias
         IdTextBox.Text = _Adapter.Id
         NotesTextBox.Text = _Adapter.Notes
-        Me.Text = $"{_Adapter.Glyph}: {_Adapter.Name}"
+        Me.Text = $"{_Adapter.DisplayTypeName}: {_Adapter.Name}"
         If Not (_Adapter.HasElements()) Then
             For Each ctrl As Control In Controls
                 ctrl.Enabled = False
@@ -44,17 +44,17 @@ Friend Class RequirementDialog
                     showOnTop = False
                 End If
             End If
-            Dim asilLink As AsilRating = _Adapter.Link
-            AttributeGrid.AddSystemProperty("ASIL", asilLink.Level, "undefined", AsilRating.DefaultLabel(), showOnTop, -1)
+            Dim rating As AsilRating = _Adapter.Asil
+            AttributeGrid.AddSystemProperty("ASIL", rating.Level, "undefined", AsilRating.DefaultLabel(), showOnTop, -1)
             ' With IsInstanceModel, the row appears only for linked elements; otherwise it appears
             ' for every non-NFSR element.
             If (AppState.Project.IsInstanceModel) Then
                 If (_Adapter.IsLinkedToOtherElement() And Not _Adapter.IsNfsrStereotype()) Then
-                    AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, asilLink.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
+                    AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, rating.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
                 End If
             Else
                 If (Not _Adapter.IsNfsrStereotype()) Then
-                    AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, asilLink.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
+                    AttributeGrid.AddSystemProperty(My.Resources.StringAfterDecomp, rating.Source, "undefined", AsilRating.DefaultLabel(), True, -1)
                 End If
             End If
             RefreshAfterDecompRow()
@@ -85,7 +85,7 @@ Friend Class RequirementDialog
                 End If
             Next
 
-            TypeComboBox.Text = _Adapter.Glyph
+            TypeComboBox.Text = _Adapter.DisplayTypeName
 
             AttributeGrid.AddSystemProperty(My.Resources.StringNotAllocated, _Adapter.Isolated, "false", "boolean", True, -1)
             AttributeGrid.AddSystemProperty(My.Resources.StringMark, AppState.MapDisplayText(_Adapter.Mark), My.Resources.StringNone, $"{My.Resources.StringNone},{My.Resources.StringCheck},{My.Resources.StringCross}", True, -1)
@@ -99,7 +99,6 @@ Friend Class RequirementDialog
             Dialogs.ShowWarning(My.Resources.ErrorEmptyNameAndId)
             Return False
         End If
-        Dim layout As New DiagramLayout
         ' IsIdAvailable takes no argument, so the trimmed ID must already be on the wrapper. If
         ' the check fails, the dialog stays open and nothing is saved, because Save only runs at
         ' the end.
@@ -121,7 +120,7 @@ Friend Class RequirementDialog
         Else
             value = New AsilRating(AttributeGrid.GetValue(My.Resources.StringAfterDecomp), AttributeGrid.GetValue("ASIL"))
         End If
-        _Adapter.Link.CopyFrom(value)
+        _Adapter.Asil.CopyFrom(value)
         _Adapter.Save(False)
         Return True
     End Function
@@ -170,10 +169,10 @@ Friend Class RequirementDialog
         Dim script As String = String.Format("SELECT d.Diagram_ID FROM t_diagramobjects d, t_object o WHERE d.Object_ID = o.Object_ID AND o.ea_guid = '{0}' ORDER BY d.Diagram_ID DESC", reference.Replace("'", "''"))
         Dim result As New QueryResult(script)
         If result.IsEmpty() Then Return
-        Dim report As New MellanexDiagram(result.GetValue("Row,Diagram_ID"))
-        report.OpenDiagram()
+        Dim diagram As New MellanexDiagram(result.GetValue("Row,Diagram_ID"))
+        diagram.OpenDiagram()
         Dim elem As Element = AppState.Repository.GetElementByGuid(reference)
-        report.RemoveSelectionAndFind(elem.ElementID)
+        diagram.RemoveSelectionAndFind(elem.ElementID)
         ' Jumping away closes with Cancel, so unsaved edits are dropped.
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
