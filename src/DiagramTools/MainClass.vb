@@ -299,7 +299,7 @@ ErrorHandler:
             Select Case oLink.Stereotype
                 Case "Interaction", "FFI", "GroupPair", "RequirementPair"
                     Dim oSimpleDialog As New SimpleDialog
-                    oSimpleDialog.SetDraft(oLink)
+                    oSimpleDialog.SetConnector(oLink)
                     oSimpleDialog.ShowDialog(New ProcessWindow)
                     ' The change notification is sent however the dialog was closed.
                     oLink.NotifyChange()

@@ -2,8 +2,8 @@ Namespace DiagramTools
 Friend Class SimpleDialog
 
     Private mElement As EA.Element
-    Private mData As ConnectorWrapper
-    Private tracker As MellanexDiagram
+    Private mConnector As ConnectorWrapper
+    Private currentDiagram As MellanexDiagram
 
     Sub New()
         InitializeComponent()
@@ -16,8 +16,8 @@ Friend Class SimpleDialog
         If mElement.Type = "Decision" Then ButtonShowSameItem.Visible = True
     End Sub
 
-    Public Overloads Sub SetDraft(ByRef d As ConnectorWrapper)
-        mData = d
+    Public Overloads Sub SetConnector(ByRef d As ConnectorWrapper)
+        mConnector = d
     End Sub
 
 
@@ -37,10 +37,10 @@ Friend Class SimpleDialog
     Private Function Ok(showWarning As Boolean) As Boolean
         If mElement IsNot Nothing Then
             'Edit mode
-            Dim duplicateCheck As New DiagramLayout
+            Dim layout As New DiagramLayout
             ' With showWarning False the uniqueness check is skipped and edit mode always returns
             ' True.
-            If showWarning AndAlso Not duplicateCheck.IsIdUnique(mElement.ElementID, TextBoxId.Text) Then
+            If showWarning AndAlso Not layout.IsIdUnique(mElement.ElementID, TextBoxId.Text) Then
                 Return False
             End If
 
@@ -58,18 +58,18 @@ Friend Class SimpleDialog
 
             ' On MELLANEX diagrams the diagram is saved before the colors are applied and reloaded
             ' after; keep this order.
-            If tracker.IsMellanexDiagram() Then tracker.SaveDiagram()
-            duplicateCheck.ApplyParticipationColors(mElement, ComboBoxSubType.Text)
-            If tracker.IsMellanexDiagram() Then tracker.ReloadDiagram()
+            If currentDiagram.IsMellanexDiagram() Then currentDiagram.SaveDiagram()
+            layout.ApplyParticipationColors(mElement, ComboBoxSubType.Text)
+            If currentDiagram.IsMellanexDiagram() Then currentDiagram.ReloadDiagram()
 
             Return True
         End If
 
-        mData.SetTaggedValue("ID", TextBoxId.Text, False)
-        mData.Name = TextBoxName.Text
-        mData.Alias = TextBoxAlias.Text
-        mData.Notes = TextBoxNote.Text
-        mData.CommitChanges()
+        mConnector.SetTaggedValue("ID", TextBoxId.Text, False)
+        mConnector.Name = TextBoxName.Text
+        mConnector.Alias = TextBoxAlias.Text
+        mConnector.Notes = TextBoxNote.Text
+        mConnector.CommitChanges()
         Return True
     End Function
 
@@ -80,9 +80,9 @@ Friend Class SimpleDialog
 
     Private Sub SimpleDialog_Load(sender As Object, e As EventArgs) Handles Me.Load
         AppState.WindowLayouts.RestorePosition(Me)
-        tracker = MellanexDiagram.FromCurrentDiagram()
+        currentDiagram = MellanexDiagram.FromCurrentDiagram()
 
-        If Not tracker.IsMellanexDiagram() Then
+        If Not currentDiagram.IsMellanexDiagram() Then
             ButtonShowSameItem.Enabled = False
         End If
 
@@ -112,14 +112,14 @@ Friend Class SimpleDialog
                 If tempValue <> "" Then ComboBoxSubType.Items.Add(tempValue)
             Next
         Else
-            If mData IsNot Nothing Then
-                TextBoxName.Text = mData.Name
-                TextBoxAlias.Text = mData.Alias
-                TextBoxId.Text = mData.GetTaggedValue("ID")
-                TextBoxNote.Text = mData.Notes
-                Me.Text = String.Format("{0}: {1}", AppState.LocalizeTypeName(mData.MetaType, True), mData.Name)
+            If mConnector IsNot Nothing Then
+                TextBoxName.Text = mConnector.Name
+                TextBoxAlias.Text = mConnector.Alias
+                TextBoxId.Text = mConnector.GetTaggedValue("ID")
+                TextBoxNote.Text = mConnector.Notes
+                Me.Text = String.Format("{0}: {1}", AppState.LocalizeTypeName(mConnector.MetaType, True), mConnector.Name)
                 ButtonShowSameItem.Visible = False
-                If mData.IsInteraction() Then ButtonAddDividedPoint.Visible = True
+                If mConnector.IsInteraction() Then ButtonAddDividedPoint.Visible = True
             Else
 
             End If
@@ -140,8 +140,8 @@ Friend Class SimpleDialog
         If AppState.Project.GroupTypes(ComboBoxSubType.Text).IdPrefix = "" Then Return
         If TextBoxId.Text <> "" Then Return
         If Not Dialogs.ConfirmYesNo(My.Resources.MsgAutoId) Then Return
-        Dim autoNumber As New RequirementIdGenerator
-        TextBoxId.Text = autoNumber.GenerateId(mElement, ComboBoxSubType.Text)
+        Dim generator As New RequirementIdGenerator
+        TextBoxId.Text = generator.GenerateId(mElement, ComboBoxSubType.Text)
         ' An empty result means no numbering setting exists for this subtype.
         If TextBoxId.Text = "" Then Dialogs.ShowWarning(My.Resources.ErrorNoIdSetting)
     End Sub
@@ -162,7 +162,7 @@ Friend Class SimpleDialog
                                             & "AND do.Diagram_ID = d.Diagram_ID AND o.Object_ID = do.Object_ID AND NOT do.Diagram_ID = {3} " _
                                             & "AND d.StyleEx LIKE '%{4}%' " _
                                             & "AND op.Object_ID = o.Object_ID AND op.Property = 'ID' AND op.Value {5}" _
-                                            , SqlText(TextBoxName.Text), SqlText(mElement.Type), SqlText(mElement.Stereotype), tracker.DiagramId, tracker.MetaType, idCondition)
+                                            , SqlText(TextBoxName.Text), SqlText(mElement.Type), SqlText(mElement.Stereotype), currentDiagram.DiagramId, currentDiagram.MetaType, idCondition)
         Dim records As New QueryResult(strSql)
         If records.IsEmpty() Then
             Dialogs.ShowWarning(My.Resources.ErrorNotFoundRelatedItem)
@@ -172,10 +172,10 @@ Friend Class SimpleDialog
         ' Saves the current edits without the ID check before leaving for the other diagram.
         If Not Ok(False) Then Return
 
-        Dim track As New MellanexDiagram(records.GetValue("Row,Diagram_ID"))
-        If track.IsMellanexDiagram() Then
-            track.OpenDiagram()
-            track.RemoveSelectionAndFind(CInt(records.GetValue("Row,Object_ID")))
+        Dim diagram As New MellanexDiagram(records.GetValue("Row,Diagram_ID"))
+        If diagram.IsMellanexDiagram() Then
+            diagram.OpenDiagram()
+            diagram.RemoveSelectionAndFind(CInt(records.GetValue("Row,Object_ID")))
         End If
 
         ' Cancel tells the caller not to run its OK handling, although the edits were already
@@ -192,8 +192,8 @@ Friend Class SimpleDialog
     End Function
 
     Private Sub ButtonAddDividedPoint_Click(sender As Object, e As EventArgs) Handles ButtonAddDividedPoint.Click
-        Dim duplicateCheck As New DiagramLayout
-        If Not duplicateCheck.AddDividedPoint(mData) Then Return
+        Dim layout As New DiagramLayout
+        If Not layout.AddDividedPoint(mConnector) Then Return
 
         ' Reuses the OK path to save and close once the divided point has been added.
         OkButton_Click(sender, e)
