@@ -35,11 +35,11 @@ Public Class ReviewView
     ''' <summary>
     ''' Only CheckBox children change; the two buttons in the same group are skipped.
     ''' </summary>
-    Private Sub ChangeStatusCheckboxes(p1 As Boolean)
+    Private Sub ChangeStatusCheckboxes(checked As Boolean)
         For Each item As Control In GroupBoxTarget.Controls
             If TypeOf item Is CheckBox Then
                 Dim c = DirectCast(item, CheckBox)
-                c.Checked = p1
+                c.Checked = checked
             End If
         Next
     End Sub
@@ -103,33 +103,33 @@ Public Class ReviewView
 
 #Region "Function Button"
     Private Sub ButtonSelectElement_Click(sender As Object, e As EventArgs) Handles ButtonSelectElement.Click
-        If InitializeFunction() Then TargetDiagram.CheckDiagram(True)
+        If LoadTargetDiagram() Then TargetDiagram.CheckDiagram(True)
     End Sub
 
     Private Sub ButtonShowID_Click(sender As Object, e As EventArgs) Handles ButtonShowID.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowID", AppState.Project.ShowReqId)
+        If LoadTargetDiagram() Then TargetDiagram.SetDiagramOption("ShowID", AppState.Project.ShowReqId)
     End Sub
 
     Private Sub ButtonShowType_Click(sender As Object, e As EventArgs) Handles ButtonShowType.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowType", AppState.Project.ShowReqType)
+        If LoadTargetDiagram() Then TargetDiagram.SetDiagramOption("ShowType", AppState.Project.ShowReqType)
     End Sub
 
     Private Sub ButtonShowDescription_Click(sender As Object, e As EventArgs) Handles ButtonShowDescription.Click
-        If InitializeFunction() Then TargetDiagram.SetDiagramOption("ShowNotes", AppState.Project.ShowReqDescription)
+        If LoadTargetDiagram() Then TargetDiagram.SetDiagramOption("ShowNotes", AppState.Project.ShowReqDescription)
     End Sub
 
     Private Sub ButtonAutoLayout_Click(sender As Object, e As EventArgs) Handles ButtonAutoLayout.Click
-        If InitializeFunction() Then TargetDiagram.AutoLayout(True)
+        If LoadTargetDiagram() Then TargetDiagram.AutoLayout(True)
     End Sub
 
     Private Sub ButtonAddDiagram_Click(sender As Object, e As EventArgs) Handles ButtonAddDiagram.Click
-        If InitializeFunction() Then TargetDiagram.MergeDiagram()
+        If LoadTargetDiagram() Then TargetDiagram.MergeDiagram()
     End Sub
 #End Region
 
 #Region "Update Properties Button"
     Private Sub UpdatePropertiesButton_Click(sender As Object, e As EventArgs) Handles ButtonUpdateProperties.Click
-        If InitializeFunction() Then
+        If LoadTargetDiagram() Then
             If Not TargetDiagram.HasSelectedObjects() Then
                 Dialogs.ShowWarning(My.Resources.ErrorNotSelectInDiagram)
             Else
@@ -147,7 +147,7 @@ Public Class ReviewView
     ''' This runs on every click, so each action uses the diagram open at that moment. On failure
     ''' TargetDiagram is cleared and the caller does nothing.
     ''' </summary>
-    Private Function InitializeFunction() As Boolean
+    Private Function LoadTargetDiagram() As Boolean
         TargetDiagram = MellanexDiagram.FromCurrentDiagram()
         If Not TargetDiagram.IsMellanexDiagram() Then
             Dialogs.ShowWarning(My.Resources.MsgOpenTargetDiagram)
@@ -160,7 +160,7 @@ Public Class ReviewView
 
 
     Private Sub ButtonAddDividedPoint_Click(sender As Object, e As EventArgs) Handles ButtonAddDividedPoint.Click
-        If InitializeFunction() Then TargetDiagram.ProcessSelection()
+        If LoadTargetDiagram() Then TargetDiagram.ProcessSelection()
     End Sub
 
 #End Region
