@@ -14,12 +14,12 @@ Friend Class DiagramPickerForm
         InitializeComponent()
     End Sub
 
-    Public Sub Populate(ByVal rootPackageGuid As String, ByVal diagramIncludeId As Integer, ByVal isMultipleSelection As Boolean)
+    Public Sub Populate(ByVal diagramKinds As String, ByVal excludedDiagramId As Integer, ByVal isMultipleSelection As Boolean)
         _IsMultipleSelection = isMultipleSelection
         TreeViewDiagram.Nodes.Clear()
 
         For Each p As PackageHandle In PackageHandle.EnumerateModels()
-            InsertMyPackage2Tree(p, Nothing, rootPackageGuid, diagramIncludeId)
+            AddPackageNode(p, Nothing, diagramKinds, excludedDiagramId)
         Next
 
         ' Reset so that reading SelectedValue before OK gives an empty string.
@@ -29,7 +29,7 @@ Friend Class DiagramPickerForm
         End If
     End Sub
 
-    Private Sub InsertMyPackage2Tree(ByRef p As PackageHandle, ByRef myparent As TreeNode, ByVal rootPackageGuid As String, ByVal DiagramIncludeId As Integer)
+    Private Sub AddPackageNode(ByRef p As PackageHandle, ByRef myparent As TreeNode, ByVal diagramKinds As String, ByVal excludedDiagramId As Integer)
         Dim t As TreeNode
         Dim d As MellanexDiagram
 
@@ -47,16 +47,16 @@ Friend Class DiagramPickerForm
         ' Sub-packages are added before diagrams, so a package's diagrams are listed after its
         ' child packages.
         For Each sp As PackageHandle In p.EnumerateSubPackages()
-            InsertMyPackage2Tree(sp, t, rootPackageGuid, DiagramIncludeId)
+            AddPackageNode(sp, t, diagramKinds, excludedDiagramId)
         Next
 
         For Each d In p.EnumerateDiagrams()
             If Not d.IsMellanexDiagram() Then Continue For
             ' The diagram with this ID is left out of the tree.
-            If d.DiagramId = DiagramIncludeId Then Continue For
+            If d.DiagramId = excludedDiagramId Then Continue For
 
-            ' A diagram is listed only when its kind occurs within rootPackageGuid.
-            If Not rootPackageGuid.Contains(d.DiagramKind) Then
+            ' A diagram is listed only when its kind occurs within diagramKinds.
+            If Not diagramKinds.Contains(d.DiagramKind) Then
                 Continue For
             End If
 
@@ -82,13 +82,13 @@ Friend Class DiagramPickerForm
         Else ' multiple
             ' Walks the whole tree, so ticked diagrams under unticked packages are still counted.
             ' Commas in the joined IDs become semicolons.
-            SelectedValue = GetTag(TreeViewDiagram.Nodes).Replace(",", ";")
+            SelectedValue = GetCheckedDiagramIds(TreeViewDiagram.Nodes).Replace(",", ";")
         End If
 
         Me.Close()
     End Sub
 
-    Private Function GetTag(ByVal tnc As TreeNodeCollection) As String
+    Private Function GetCheckedDiagramIds(ByVal tnc As TreeNodeCollection) As String
         Dim stb As New IdSet
         Dim t As TreeNode
 
@@ -97,7 +97,7 @@ Friend Class DiagramPickerForm
                 stb.Add(CStr(t.Tag))
             End If
             ' Recursion runs whether or not this node is ticked.
-            stb.Add(GetTag(t.Nodes))
+            stb.Add(GetCheckedDiagramIds(t.Nodes))
         Next
 
         Return stb.ToString
@@ -118,16 +118,16 @@ Friend Class DiagramPickerForm
         If t.Tag <> -1 Then Exit Sub
 
         ' Ticking or unticking a package applies the same state to every node below it.
-        CkeckNode(t, t.Checked)
+        CheckNode(t, t.Checked)
     End Sub
 
-    Private Sub CkeckNode(ByVal parent As TreeNode, ByVal Checked As Boolean)
+    Private Sub CheckNode(ByVal parent As TreeNode, ByVal Checked As Boolean)
         Dim t As TreeNode
 
         For Each t In parent.Nodes
 
             t.Checked = Checked
-            CkeckNode(t, Checked)
+            CheckNode(t, Checked)
         Next
 
     End Sub

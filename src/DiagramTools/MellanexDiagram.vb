@@ -934,10 +934,10 @@ Partial Friend Class MellanexDiagram
     ''' Selection a diagram from the model
     ''' </summary>
     ''' <returns>Returns the 'Diagram_ID' of the selected diagram</returns>
-    Private Function SelectDiagram(pRequest As String, pIDElement As Integer) As Integer
+    Private Function SelectDiagram(pDiagramKinds As String, pExcludedDiagramId As Integer) As Integer
 
         Dim picker As New DiagramPickerForm()
-        picker.Populate(pRequest, pIDElement, False)
+        picker.Populate(pDiagramKinds, pExcludedDiagramId, False)
         ' Cancel, or OK with no diagram chosen, maps to 0, which AddElementsFromDiagram treats as
         ' no selection.
         If picker.ShowDialog(New ProcessWindow()) = DialogResult.Cancel OrElse picker.SelectedValue = "" Then Return 0
