@@ -83,8 +83,8 @@ Friend Class ExcelDiagramWriter
         ' Merges the owner ID and owner name columns so that repeated owners appear once. This
         ' must run before the next table is appended below.
         If connectorType = "Diagram-ByElement" Then
-            Write_Title_Row_for_Element_or_Diagram_ID(1)
-            Write_Title_Row_for_Element_or_Diagram_ID(2)
+            Merge_Repeated_Cells_in_Column(1)
+            Merge_Repeated_Cells_in_Column(2)
         End If
         ' If the table had rows, sheetrow is one past the last one, so two empty rows separate the
         ' tables. If it had none, sheetrow is still on the title row.
@@ -97,35 +97,35 @@ Friend Class ExcelDiagramWriter
 
     End Sub
 
-    Private Sub Write_Title_Row_for_Element_or_Diagram_ID(ByVal column As Integer)
+    Private Sub Merge_Repeated_Cells_in_Column(ByVal column As Integer)
         'merge cells with the same content in one column
 
-        Dim sheetrowtemp As Integer
-        Dim stereotype As String
+        Dim firstRow As Integer
+        Dim previousValue As String
         Dim exRng As Object
         Dim i As Integer
 
         'clear a cell if it repeats the value of the cell above
         For i = sheetrow To 3 Step -1
             exRng = exSht.Cells(i - 1, column)
-            stereotype = exRng.Value2
+            previousValue = exRng.Value2
             exRng = exSht.Cells(i, column)
-            If exRng.Value2 = stereotype Then exRng.Value2 = Nothing
+            If exRng.Value2 = previousValue Then exRng.Value2 = Nothing
         Next
 
         'merge each filled cell with the empty cells below it
         For j As Integer = 3 To sheetrow
             exRng = exSht.Cells(j, column)
             If exRng.Value2 = "" Then Continue For
-            If sheetrowtemp <> 0 And Not sheetrowtemp = (j - 1) Then
-                Write_Cell_Range(sheetrowtemp, column, j - 1, column)
+            If firstRow <> 0 And Not firstRow = (j - 1) Then
+                Write_Cell_Range(firstRow, column, j - 1, column)
             End If
-            sheetrowtemp = j
+            firstRow = j
         Next
 
         'for last cell merge cells
-        If sheetrowtemp <> 0 And Not sheetrowtemp = (sheetrow - 1) Then
-            Write_Cell_Range(sheetrowtemp, column, sheetrow - 1, column)
+        If firstRow <> 0 And Not firstRow = (sheetrow - 1) Then
+            Write_Cell_Range(firstRow, column, sheetrow - 1, column)
         End If
 
     End Sub
@@ -296,14 +296,14 @@ Friend Class ExcelDiagramWriter
 
     Private Sub Multi_Requirement_Table_Modify_Formatting()
 
-        Dim mySheet As Object
+        Dim range As Object
         For column As Integer = 1 To 10
-            mySheet = exSht.Columns(column)
-            mySheet.AutoFit()
+            range = exSht.Columns(column)
+            range.AutoFit()
         Next
         For i As Integer = 1 To sheetrow
-            mySheet = exSht.Rows(i)
-            mySheet.AutoFit()
+            range = exSht.Rows(i)
+            range.AutoFit()
         Next
 
     End Sub
@@ -386,10 +386,10 @@ Friend Class ExcelDiagramWriter
             Dim importer As New DiagramLayoutImporter()
             stereotypeLevels = importer.ComputeStereotypeDepths(diagram)
             Dim visited As New IdSet()
-            Dim mySheet As Object
+            Dim range As Object
             Dim rootElement As EA.Element = Nothing ' to get all elements on Root-level
             ' Level 0 never reads parentObject, so Nothing is passed.
-            Diagram_Table_ReToDiRequDi(diagram, 0, rootElement, visited)
+            Diagram_Table_Recurse(diagram, 0, rootElement, visited)
 
             ' Step past the last row so the final reset also merges the last block of rows.
             sheetrow += 1
@@ -400,26 +400,26 @@ Friend Class ExcelDiagramWriter
             For i As Integer = 0 To levelCount
                 For j As Integer = 1 To 5
 
-                    mySheet = exSht.Cells(1, (i * 5) + j)
-                    mySheet.Value2 = Table_Title_Array("MELLANEX-Requirement-WithoutNote")(j - 1)
-                    mySheet.Font.Bold = True
-                    mySheet.Interior.Color = 10551295
-                    mySheet.Borders.LineStyle = 1
-                    mySheet.HorizontalAlignment = 3
-                    mySheet = exSht.Columns((i * 5) + j)
-                    mySheet.AutoFit()
+                    range = exSht.Cells(1, (i * 5) + j)
+                    range.Value2 = Table_Title_Array("MELLANEX-Requirement-WithoutNote")(j - 1)
+                    range.Font.Bold = True
+                    range.Interior.Color = 10551295
+                    range.Borders.LineStyle = 1
+                    range.HorizontalAlignment = 3
+                    range = exSht.Columns((i * 5) + j)
+                    range.AutoFit()
 
                 Next
             Next
             For i As Integer = 1 To sheetrow - 1 Step 1
-                mySheet = exSht.Rows(i)
-                mySheet.AutoFit()
+                range = exSht.Rows(i)
+                range.AutoFit()
             Next
         End If
 
     End Sub
 
-    Private Sub Diagram_Table_ReToDiRequDi(ByRef diagram As MellanexDiagram, ByVal Recurlevel As Integer, ByRef parentObject As EA.Element, ByRef visited As IdSet)
+    Private Sub Diagram_Table_Recurse(ByRef diagram As MellanexDiagram, ByVal Recurlevel As Integer, ByRef parentObject As EA.Element, ByRef visited As IdSet)
 
         Dim sql As String
 
@@ -439,27 +439,27 @@ Friend Class ExcelDiagramWriter
                             "AND p.Object_ID = o.Object_ID AND p.Property = 'ID'", diagram.DiagramId)
             sql += String.Format(" AND c.Start_Object_ID = o.Object_ID AND c.End_Object_ID = {0} AND c.Connector_Type = 'Nesting'", parentObject.ElementID)
         End If
-        Dim l As New QueryResult(sql)
-        If l.IsEmpty() Then Exit Sub
+        Dim result As New QueryResult(sql)
+        If result.IsEmpty() Then Exit Sub
 
-        Dim k() As XmlElement = l.GetSortedRows("Value", "Name")
-        For Each node As XmlNode In k
-            Dim tempreqelement As EA.Element = AppState.GetCachedElement(CInt(node("Object_ID").InnerText))
+        Dim rows() As XmlElement = result.GetSortedRows("Value", "Name")
+        For Each node As XmlNode In rows
+            Dim childElement As EA.Element = AppState.GetCachedElement(CInt(node("Object_ID").InnerText))
             ' The visited set keeps an element reached through several nesting paths to a single
             ' row and stops the recursion on nesting cycles.
-            If Not visited.Contains(tempreqelement.ElementID) Then
-                visited.Add(tempreqelement.ElementID)
+            If Not visited.Contains(childElement.ElementID) Then
+                visited.Add(childElement.ElementID)
                 If node("Object_Type").InnerText = "Note" Then
-                    Diagram_write_note_row(tempreqelement, Recurlevel)
+                    Diagram_write_note_row(childElement, Recurlevel)
                     ' A note occupies one level itself, so its children start one level deeper.
                     ' Notes do not update levelCount.
-                    Diagram_Table_ReToDiRequDi(diagram, Recurlevel + 1, tempreqelement, visited)
+                    Diagram_Table_Recurse(diagram, Recurlevel + 1, childElement, visited)
                 Else
-                    Dim writtenLevel As Integer = Diagram_write_row(tempreqelement, Recurlevel)
+                    Dim writtenLevel As Integer = Diagram_write_row(childElement, Recurlevel)
                     If levelCount < writtenLevel Then levelCount = writtenLevel
                     ' Children follow the level actually written, which may be deeper than
                     ' Recurlevel after stereotype alignment.
-                    Diagram_Table_ReToDiRequDi(diagram, writtenLevel + 1, tempreqelement, visited)
+                    Diagram_Table_Recurse(diagram, writtenLevel + 1, childElement, visited)
                 End If
             End If
         Next
@@ -470,7 +470,7 @@ Friend Class ExcelDiagramWriter
 
         Dim requirement_column As Integer
         Dim classifier As EA.Element
-        Dim element_linebyelement_temp As String
+        Dim id As String
         Dim stereotype As String
         Dim rating As AsilRating
 
@@ -500,9 +500,9 @@ Friend Class ExcelDiagramWriter
         If element.Stereotype.Contains("SRInstance") Then classifier = AppState.GetCachedElement(element.ClassifierID)
 
         'write ID in first column
-        element_linebyelement_temp = ElementTagHelper.GetTaggedValue(classifier, "ID", "")
-        If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(AppState.Project.IdPrefix & element_linebyelement_temp, requirement_column)
+        id = ElementTagHelper.GetTaggedValue(classifier, "ID", "")
+        If id.Length > 0 Then
+            Write_Cell_Value2(AppState.Project.IdPrefix & id, requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
@@ -582,9 +582,9 @@ Friend Class ExcelDiagramWriter
         ' Element_write_row writes. For example, with 2 attributes a level has 6 columns and level
         ' 1 starts at column 7.
         elementColumnCount = Table_Title_Array("Element").Length
-        Dim mySheet As Object
+        Dim range As Object
         Dim rootElement As EA.Element = Nothing
-        Element_Table_ReToElRe(0, rootElement)
+        Element_Table_Recurse(0, rootElement)
 
         sheetrow += 1
         Multi_requirement_table_reset_the_used_cells_in_row(0, elementColumnCount)
@@ -593,28 +593,28 @@ Friend Class ExcelDiagramWriter
             For j As Integer = 1 To elementColumnCount
 
                 'activesheet.Cells(row, column)
-                mySheet = exSht.Cells(1, (ii * elementColumnCount) + j)
-                mySheet.Value2 = Table_Title_Array("Element")(j - 1)
-                mySheet.Font.Bold = True
-                mySheet.Interior.Color = 10551295
-                mySheet.Borders.LineStyle = 1
-                mySheet.HorizontalAlignment = 3
+                range = exSht.Cells(1, (ii * elementColumnCount) + j)
+                range.Value2 = Table_Title_Array("Element")(j - 1)
+                range.Font.Bold = True
+                range.Interior.Color = 10551295
+                range.Borders.LineStyle = 1
+                range.HorizontalAlignment = 3
                 'activesheet.Columns(column)
-                mySheet = exSht.Columns((ii * elementColumnCount) + j)
-                mySheet.AutoFit()
+                range = exSht.Columns((ii * elementColumnCount) + j)
+                range.AutoFit()
 
             Next
         Next
 
         For i As Integer = 1 To sheetrow - 1 Step 1
             'activesheet.Rows(Row)
-            mySheet = exSht.Rows(i)
-            mySheet.AutoFit()
+            range = exSht.Rows(i)
+            range.AutoFit()
         Next
 
     End Sub
 
-    Private Sub Element_Table_ReToElRe(ByVal Recurlevel As Integer, ByRef parentObject As EA.Element)
+    Private Sub Element_Table_Recurse(ByVal Recurlevel As Integer, ByRef parentObject As EA.Element)
 
         ' ParentID 0 selects top-level objects, so the root call works with a Nothing parent.
         Dim parentId As Integer = 0
@@ -624,18 +624,18 @@ Friend Class ExcelDiagramWriter
                             "WHERE (o.Object_Type = 'Class' OR o.Object_Type = 'Object') " +
                             "AND o.Stereotype LIKE '%Element' AND o.ParentID = {0} " +
                             "AND p.Object_ID = o.Object_ID AND p.Property = 'ID'", parentId)
-        Dim l As New QueryResult(sql)
-        If l.IsEmpty() Then Exit Sub
+        Dim result As New QueryResult(sql)
+        If result.IsEmpty() Then Exit Sub
 
-        Dim k() As XmlElement = l.GetSortedRows("Value", "Name")
-        For Each node As XmlNode In k
-            Dim tempreqelement As EA.Element = AppState.GetCachedElement(CInt(node("Object_ID").InnerText))
+        Dim rows() As XmlElement = result.GetSortedRows("Value", "Name")
+        For Each node As XmlNode In rows
+            Dim childElement As EA.Element = AppState.GetCachedElement(CInt(node("Object_ID").InnerText))
 
             If levelCount < Recurlevel Then
                 levelCount = Recurlevel
             End If
-            Element_write_row(tempreqelement, Recurlevel)
-            Element_Table_ReToElRe(Recurlevel + 1, tempreqelement)
+            Element_write_row(childElement, Recurlevel)
+            Element_Table_Recurse(Recurlevel + 1, childElement)
         Next
 
     End Sub
@@ -643,7 +643,7 @@ Friend Class ExcelDiagramWriter
     Private Sub Element_write_row(ByRef element As EA.Element, ByVal element_level As Integer)
 
         Dim requirement_column As Integer = element_level * elementColumnCount + 1
-        Dim element_linebyelement_temp As String
+        Dim id As String
         Dim rating As AsilRating
 
         If Get_Cell_Value2(sheetrow, requirement_column).Length <> 0 Or sheetrow_last_content > element_level Then
@@ -654,9 +654,9 @@ Friend Class ExcelDiagramWriter
         End If
 
         'write ID in first column
-        element_linebyelement_temp = ElementTagHelper.GetTaggedValue(element, "ID", "")
-        If element_linebyelement_temp.Length > 0 Then
-            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.IdPrefix, element_linebyelement_temp), requirement_column)
+        id = ElementTagHelper.GetTaggedValue(element, "ID", "")
+        If id.Length > 0 Then
+            Write_Cell_Value2(String.Format("{0}{1}", AppState.Project.IdPrefix, id), requirement_column)
         Else
             Write_Cell_Value2("", requirement_column)
         End If
