@@ -652,7 +652,7 @@ Partial Friend Class MellanexDiagram
             Case "SRSD", "SRAD", "SCD"
 
                 Dim layout As New DiagramLayout()
-                ' Outside extended mode these kinds are only laid out; nothing is imported.
+                ' Outside instance mode these kinds are only laid out; nothing is imported.
                 If Not AppState.Project.IsInstanceModel Then
 
                     layout.LayoutDiagram(Me)
@@ -757,7 +757,7 @@ Partial Friend Class MellanexDiagram
 
                 'Récupération des données
                 posY = ImportDiagramElements(subDiagram, remap, collection, True, True, cache, pStep, Nothing)
-                ' The second pass, with the fourth argument False, runs only in extended mode. Its
+                ' The second pass, with the fourth argument False, runs only in instance mode. Its
                 ' return value is ignored, so posY comes from the first pass.
                 If AppState.Project.IsInstanceModel Then ImportDiagramElements(subDiagram, remap, collection, False, True, cache, pStep, Nothing)
                 collection.UpdateAll()
@@ -989,7 +989,7 @@ Partial Friend Class MellanexDiagram
         ' Lookups run in order and the first nonzero ID wins. They are: parent classifier in
         ' pElements, then name, stereotype and "ID" tagged value, then an object on pParentID
         ' classified by pElement, then the two Interaction queries for an ExternalRequirement in
-        ' extended mode. 0 means not found.
+        ' instance mode. 0 means not found.
         Dim ID As Integer
 
         'Vérifie si l'élément a le même ClassifierID
@@ -1018,7 +1018,7 @@ Partial Friend Class MellanexDiagram
 
         End If
 
-        ' Outside extended mode the search ends after the three direct lookups.
+        ' Outside instance mode the search ends after the three direct lookups.
         If Not AppState.Project.IsInstanceModel Then Return 0
 
         'Vérifie si l'ExternalRequirement est relié par des interactions

@@ -200,7 +200,7 @@ Friend Class PropertyGridView
     ''' Lets one click on the value column open a combo box list or toggle a check box without first
     ''' entering edit mode.
     ''' </summary>
-    Private Sub MyCellMouseClick(sender As Object, e As Windows.Forms.DataGridViewCellMouseEventArgs) Handles Me.CellMouseClick
+    Private Sub PropertyGridView_CellMouseClick(sender As Object, e As Windows.Forms.DataGridViewCellMouseEventArgs) Handles Me.CellMouseClick
         If e.RowIndex < 0 Then
             Return
         End If
@@ -223,9 +223,9 @@ Friend Class PropertyGridView
     End Sub
 
 
-    Private Sub MyDataGridView_CellMouseDoubleClick(sender As Object,
+    Private Sub PropertyGridView_CellMouseDoubleClick(sender As Object,
                                                     e As DataGridViewCellMouseEventArgs) Handles Me.CellMouseDoubleClick
-        MyCellMouseClick(sender, e)
+        PropertyGridView_CellMouseClick(sender, e)
     End Sub
 
 
