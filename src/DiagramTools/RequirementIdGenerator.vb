@@ -12,7 +12,7 @@ Friend Class RequirementIdGenerator
 
     Private _targetElement As Element                     ' Item we are adding the requirement to
     Private _prefix As String                     ' Requirement prefix
-    Private _previousName As String                     ' Requirement Name
+    Private _parentPrefix As String                     ' Parent ID with its separator
 
 #End Region
 
@@ -37,9 +37,9 @@ Friend Class RequirementIdGenerator
         Return wrapper.Save(True)
     End Function
 
-    Private Function GetNextId(previousName As String) As String
-        ' Record the previous (if any) Name
-        _previousName = previousName
+    Private Function GetNextId(parentPrefix As String) As String
+        ' Record the parent prefix, if any
+        _parentPrefix = parentPrefix
 
         ' Select the requirements for this diagram
         Dim selQuery As String = "SELECT op.Value " +
@@ -50,10 +50,10 @@ Friend Class RequirementIdGenerator
             $"NOT o.Object_ID = {_targetElement.ElementID}"
 
         ' If we have a saved name, select where it exists
-        If _previousName.Contains(_prefix) Then
+        If _parentPrefix.Contains(_prefix) Then
             ' Both filters contain the prefix, so every returned value holds it when NormaliseName
             ' searches for it.
-            selQuery += $" AND op.Value LIKE '%{_previousName.Replace("'", "''")}%'"
+            selQuery += $" AND op.Value LIKE '%{_parentPrefix.Replace("'", "''")}%'"
         Else
             selQuery += $" AND op.Value LIKE '%{_prefix.Replace("'", "''")}%'"
         End If
@@ -62,8 +62,8 @@ Friend Class RequirementIdGenerator
         Dim myQ As New QueryResult(selQuery)
         ' With no match, a parent code ending in the prefix gets the next number across all
         ' parents. For example, "P1.R-" with highest "R-007" gives "P1.R-008". The inner call
-        ' clears _previousName.
-        If myQ.IsEmpty Then Return If(_previousName <> "", If(Not _previousName.EndsWith(_prefix), GetFirstId(), _previousName + GetNextId("").Replace(_prefix, "")), GetFirstId())
+        ' clears _parentPrefix.
+        If myQ.IsEmpty Then Return If(_parentPrefix <> "", If(Not _parentPrefix.EndsWith(_prefix), GetFirstId(), _parentPrefix + GetNextId("").Replace(_prefix, "")), GetFirstId())
 
         ' We have at least one requirement. Need to find the highest value and increment by 1.
         ' May need to strip off the prefix
@@ -91,9 +91,9 @@ Friend Class RequirementIdGenerator
         If Integer.TryParse(highestName.Replace(_prefix, ""), curNum) Then nextNum = CInt(highestName.Replace(_prefix, "")) + 1
 
         ' Return the number of this new Name = last Name + 1 or if no previous ones blank
-        If _previousName <> "" Then
-            If Not _previousName.Contains(_prefix) Then _previousName += _prefix
-            Return FormatId(_previousName, nextNum)
+        If _parentPrefix <> "" Then
+            If Not _parentPrefix.Contains(_prefix) Then _parentPrefix += _prefix
+            Return FormatId(_parentPrefix, nextNum)
         End If
         Return FormatId(_prefix, nextNum)
     End Function
@@ -106,9 +106,9 @@ Friend Class RequirementIdGenerator
     End Function
 
     Private Function GetFirstId() As String
-        If Not AppState.Project.UseParentIds Or _previousName = "" Then Return FormatId(_prefix, 1)
-        If Not _previousName.Contains(_prefix) Then _previousName += _prefix
-        Return FormatId(_previousName, 1)
+        If Not AppState.Project.UseParentIds Or _parentPrefix = "" Then Return FormatId(_prefix, 1)
+        If Not _parentPrefix.Contains(_prefix) Then _parentPrefix += _prefix
+        Return FormatId(_parentPrefix, 1)
     End Function
 
     ''' <summary>
@@ -135,13 +135,13 @@ Friend Class RequirementIdGenerator
         If parentQ.ToString = "" Then Return ""
 
         ' Get parent code
-        Dim fin As String = $"{parentQ.GetValue("Row")}{AppState.Project.ParentSeparator}"
+        Dim parentCode As String = $"{parentQ.GetValue("Row")}{AppState.Project.ParentSeparator}"
 
         ' Remove all but last parent if preferred
-        If Not AppState.Project.KeepAllParents Then fin = TrimParents(fin)
+        If Not AppState.Project.KeepAllParents Then parentCode = TrimParents(parentCode)
 
         ' Return the string
-        Return fin
+        Return parentCode
     End Function
 
     ''' <summary>
@@ -150,7 +150,7 @@ Friend Class RequirementIdGenerator
     ''' </summary>
     Private Function NormaliseName(name As String) As String
         ' Replace any temporary Name
-        If _previousName.Contains(_prefix) Then name = name.Replace(_previousName, _prefix)
+        If _parentPrefix.Contains(_prefix) Then name = name.Replace(_parentPrefix, _prefix)
 
         ' Remove any indication of parents if present
         ' The prefix is found in any letter case, as the LIKE in GetNextId matches it.
@@ -174,10 +174,10 @@ Friend Class RequirementIdGenerator
         Dim theFinalName As String = allParents(allParents.Length - 1)
 
         ' Can exit if we have just one parent
-        Dim ep As Integer = allParents.Length - 2
+        Dim lastParentIndex As Integer = allParents.Length - 2
 
         ' Iterate from last parent
-        For i As Integer = ep To 0 Step -1
+        For i As Integer = lastParentIndex To 0 Step -1
 
             theFinalName = allParents(i) + AppState.Project.ParentSeparator + theFinalName
 
