@@ -97,14 +97,14 @@ Friend Class LayoutNode
         End If
 
         Dim result As String = ""
-        Dim parts() As String = orgValue.Split(CType(";", Char))
+        Dim parts() As String = orgValue.Split(";"c)
         For Each teil As String In parts
             If teil.Contains(":") Then
                 ' Only the first two fields of a colon split are used, and non-numeric text
                 ' throws. The left value must be an Integer, while the right one may be
                 ' fractional.
-                Dim linkeSeite As Integer = CType(teil.Split(CType(":", Char))(0), Integer)
-                Dim rechteSeite As Double = CType(teil.Split(CType(":", Char))(1), Double)
+                Dim linkeSeite As Integer = CType(teil.Split(":"c)(0), Integer)
+                Dim rechteSeite As Double = CType(teil.Split(":"c)(1), Double)
                 result = result & (String.Format("{0}:{1};", linkeSeite + _offsetX, rechteSeite + _offsetY))
             ElseIf teil <> "" Then
                 result = result & (String.Format("{0};", teil))
