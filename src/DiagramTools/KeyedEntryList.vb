@@ -47,14 +47,14 @@ Class KeyedEntryList
 
     Public Overrides Function ToString() As String
         Dim buf As New StringBuilder
-        For Each link As AttributeItem In _items
+        For Each item As AttributeItem In _items
             ' Items with an empty Name are left out, so parsing and then ToString drops empty
             ' pieces.
-            If link.Name = "" Then
+            If item.Name = "" Then
                 Continue For
             End If
 
-            buf.Append(link.ToString)
+            buf.Append(item.ToString)
         Next
 
         Return buf.ToString
@@ -66,9 +66,9 @@ Class KeyedEntryList
 
     Public Function FindItem(ByVal as_this As String) As AttributeItem
         ' Returns the first item with that name, or Nothing when none matches.
-        For Each link As AttributeItem In _items
-            If link.Name = as_this Then
-                Return link
+        For Each item As AttributeItem In _items
+            If item.Name = as_this Then
+                Return item
             End If
         Next
 
@@ -84,8 +84,8 @@ Class KeyedEntryList
         ' Only the first matching item is removed. Exit For also stops the loop before it indexes
         ' past the shortened list.
         For ind As Integer = 0 To index - 1
-            Dim link As AttributeItem = _items(ind)
-            If link.Name = as_this Then
+            Dim item As AttributeItem = _items(ind)
+            If item.Name = as_this Then
                 _items.RemoveAt(ind)
                 Exit For
             End If
@@ -119,8 +119,8 @@ Class KeyedEntryList
         End If
 
         Dim count As Integer = 0
-        For Each link As AttributeItem In _items
-            If link.Target = as_this Then
+        For Each item As AttributeItem In _items
+            If item.Target = as_this Then
                 count += 1
             End If
         Next
