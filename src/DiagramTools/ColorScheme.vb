@@ -94,23 +94,23 @@ Class ColorScheme
 
             'the key
             Dim key As String = tab(0).Split(":"c)(0)
-            Dim zdef As New ColorEntry(key)
-            zdef.DisplayName = tab(0).Split(":"c)(1)
+            Dim entry As New ColorEntry(key)
+            entry.DisplayName = tab(0).Split(":"c)(1)
 
             'the color, if empty, took the existing color
             If tab(1).Trim.Length = 0 Then
-                zdef.Color.Parse(GetDefaultColor(key))
+                entry.Color.Parse(GetDefaultColor(key))
             Else
-                zdef.Color.Parse(tab(1))
+                entry.Color.Parse(tab(1))
             End If
 
             If tab.Length > 2 Then
-                zdef.IdPrefix = tab(2)
+                entry.IdPrefix = tab(2)
             End If
 
             ' A key repeated in the string makes Add throw, and the entries parsed so far stay in
             ' place.
-            _entries.Add(key, zdef)
+            _entries.Add(key, entry)
         Next
     End Sub
 
@@ -233,8 +233,8 @@ Class ColorScheme
 
         ' A new type starts with Color.Empty and no names, so its DisplayName falls back to the
         ' key.
-        Dim koc As New ColorEntry(as_this)
-        _entries.Add(as_this, koc)
+        Dim entry As New ColorEntry(as_this)
+        _entries.Add(as_this, entry)
 
     End Sub
 
@@ -264,10 +264,10 @@ Class ColorScheme
 
         ' ColorEntry is a class, so changing it in place also updates references already handed
         ' out by Item.
-        Dim koc As ColorEntry = _entries(as_this)
-        koc.DisplayName = as_name
-        koc.Color = as_color
-        koc.IdPrefix = as_idPrefix
+        Dim entry As ColorEntry = _entries(as_this)
+        entry.DisplayName = as_name
+        entry.Color = as_color
+        entry.IdPrefix = as_idPrefix
 
     End Sub
 

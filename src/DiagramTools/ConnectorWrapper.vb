@@ -208,8 +208,8 @@ exi:
 	''' </summary>
 	Public Shared Sub SetClassifier(objectId As Integer, connectorId As Integer, Optional classifierGuid As String = "")
 		If classifierGuid = "" Then
-			Dim connbuff As New ConnectorWrapper(connectorId)
-			classifierGuid = connbuff.ConnectorGuid
+			Dim connector As New ConnectorWrapper(connectorId)
+			classifierGuid = connector.ConnectorGuid
 		End If
 		Database.ExecuteSql($"UPDATE t_object SET Classifier_guid = '{Replace(classifierGuid, "'", "''")}' WHERE t_object.Object_ID = {objectId}")
 	End Sub

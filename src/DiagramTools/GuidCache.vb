@@ -73,9 +73,9 @@ Class GuidCache
                 Return ""
             End If
 
-            Dim bloc As EA.Element = AppState.GetCachedElement(elem.ClassifierID)
-            _guids.Add(as_this, bloc.ElementGUID)
-            Return bloc.ElementGUID
+            Dim classifier As EA.Element = AppState.GetCachedElement(elem.ClassifierID)
+            _guids.Add(as_this, classifier.ElementGUID)
+            Return classifier.ElementGUID
         Else
             ' An FFIEndpoint resolves to its parent's GUID. Only the parent ID is cached, not the
             ' endpoint's own ID.

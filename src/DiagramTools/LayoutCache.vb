@@ -7,10 +7,10 @@ Friend Class LayoutCache
     ''' Keyed by element ID, with at most one node per key. Key -1 holds the entry set by
     ''' SetCurrent.
     ''' </summary>
-    Private ReadOnly _extListe As Dictionary(Of Integer, LayoutNode)
+    Private ReadOnly _nodes As Dictionary(Of Integer, LayoutNode)
 
     Public Sub New()
-        _extListe = New Dictionary(Of Integer, LayoutNode)
+        _nodes = New Dictionary(Of Integer, LayoutNode)
     End Sub
     ''' <summary>
     ''' Aktuellen Eintrag (Schlüssel -1) mit X-Offset setzen
@@ -18,15 +18,15 @@ Friend Class LayoutCache
     ''' <param name="offsetX">X-Offset vom Type Integer</param>
     ''' <returns>der gesetzte LayoutNode</returns>
     Public Function SetCurrent(ByVal offsetX As Integer) As LayoutNode
-        Dim neu As New LayoutNode
-        neu.OffsetX = offsetX
+        Dim node As New LayoutNode
+        node.OffsetX = offsetX
         ' Replaces any earlier -1 entry with a fresh node that has only OffsetX set.
-        If _extListe.ContainsKey(-1) Then
-            _extListe(-1) = neu
-            Return neu
+        If _nodes.ContainsKey(-1) Then
+            _nodes(-1) = node
+            Return node
         End If
-        _extListe.Add(-1, neu)
-        Return neu
+        _nodes.Add(-1, node)
+        Return node
     End Function
 
     ''' <summary>
@@ -40,13 +40,13 @@ Friend Class LayoutCache
     ''' <param name="diagramm">Diagramm-Objekt</param>
     ''' <returns>Object vom Type LayoutNode</returns>
     Public Function Create(ByVal elementID As Integer, ByVal left As Integer, ByVal top As Integer, ByVal right As Integer, ByVal bottom As Integer, ByVal diagramm As DiagramObjectData) As LayoutNode
-        Dim neu As New LayoutNode
+        Dim node As New LayoutNode
 
         ' The first node stored for an ID wins. Later calls return it and ignore the new geometry.
-        If _extListe.ContainsKey(elementID) Then
-            Return _extListe.Item(elementID)
+        If _nodes.ContainsKey(elementID) Then
+            Return _nodes.Item(elementID)
         Else
-            With neu
+            With node
                 .X = left
                 .Y = top
                 ' Offset from the element position to the diagram object, e.g. diagram Left 150
@@ -66,8 +66,8 @@ Friend Class LayoutCache
                     .ScaleY = 1
                 End If
             End With
-            _extListe.Add(elementID, neu)
-            Return neu
+            _nodes.Add(elementID, node)
+            Return node
         End If
     End Function
     ''' <summary>
@@ -80,11 +80,11 @@ Friend Class LayoutCache
 
         ' An existing entry is kept and elem is not copied. A new entry copies the field values,
         ' so later changes to elem do not reach it.
-        If _extListe.ContainsKey(elementID) Then
-            Return _extListe.Item(elementID)
+        If _nodes.ContainsKey(elementID) Then
+            Return _nodes.Item(elementID)
         Else
-            Dim neu As New LayoutNode
-            With neu
+            Dim node As New LayoutNode
+            With node
                 .OffsetX = elem.OffsetX
                 .OffsetY = elem.OffsetY
                 .ScaleX = elem.ScaleX
@@ -92,8 +92,8 @@ Friend Class LayoutCache
                 .X = elem.X
                 .Y = elem.Y
             End With
-            _extListe.Add(elementID, neu)
-            Return neu
+            _nodes.Add(elementID, node)
+            Return node
 
         End If
     End Function
@@ -104,10 +104,10 @@ Friend Class LayoutCache
     ''' <returns>Daten-Objekt LayoutNode</returns>
     Public Function [Get](elementID As Integer) As LayoutNode
         ' An unknown ID yields a new empty node that is not stored, so changes to it are lost.
-        If Not _extListe.ContainsKey(elementID) Then
+        If Not _nodes.ContainsKey(elementID) Then
             Return New LayoutNode
         Else
-            Return _extListe.Item(elementID)
+            Return _nodes.Item(elementID)
         End If
     End Function
     ''' <summary>
@@ -117,10 +117,10 @@ Friend Class LayoutCache
     Public Sub Remove(ByVal elementID As Integer)
 
         ' Removing an unknown ID does nothing.
-        If Not _extListe.ContainsKey(elementID) Then
+        If Not _nodes.ContainsKey(elementID) Then
             Exit Sub
         Else
-            _extListe.Remove(elementID)
+            _nodes.Remove(elementID)
         End If
 
 

@@ -79,8 +79,8 @@ Partial Friend Class MellanexDiagram
             classifierConverter = New IdRemap
         End If
         'Element->ElementInstance変換処理用
-        Dim proot As New PackageHandle(PackageId)
-        Dim elmcol As EA.Collection = proot.PackageElements
+        Dim ownerPackage As New PackageHandle(PackageId)
+        Dim packageElements As EA.Collection = ownerPackage.PackageElements
         'インスタンス変換
         For Each row As Xml.XmlNode In queryResult
             Dim elmOrg As EA.Element = AppState.GetCachedElement(CInt(row("Object_ID").InnerText))
@@ -119,7 +119,7 @@ Partial Friend Class MellanexDiagram
                 If Not isCopyInstances Then
                     elementInstanceID = elmOrg.ElementID
                 Else
-                    elementInstanceID = CreateInstance(elmcol, elmOrg, classifierConverter)
+                    elementInstanceID = CreateInstance(packageElements, elmOrg, classifierConverter)
                 End If
                 Log.WriteLog(String.Format(My.Resources.StringMergeInfoElement, elmOrg.Name, elementInstanceID), elementInstanceID)
             End If

@@ -378,7 +378,7 @@ Partial Friend Class MellanexDiagram
         ' shown. The save above has already run.
         If sql_result.IsEmpty() Then Return
         Dim newStyle As String = ""
-        Dim isHiddenHasChange As Boolean = False
+        Dim hasDifferentValue As Boolean = False
 
         'Récupération de l'ensemble des valeurs
         Dim splitDiagramStyleEx() As String = dgr.StyleEx.Split(";"c)
@@ -456,7 +456,7 @@ Partial Friend Class MellanexDiagram
                     newStyle &= "#NEWVALUE#"
                     ' A single differing value in any row sets this flag for the whole diagram, so
                     ' every element's option is resolved the same way.
-                    If [option].Split("="c)(1) <> valToSet Then isHiddenHasChange = True
+                    If [option].Split("="c)(1) <> valToSet Then hasDifferentValue = True
 
                 Next
 
@@ -505,7 +505,7 @@ Partial Friend Class MellanexDiagram
         Next
 
         'Remplacement de la nouvelle valeur du stéréotype
-        If isHiddenHasChange Then
+        If hasDifferentValue Then
 
             ' When some element held a value other than valToSet, the option is removed from every
             ' row. For example, with pStereotype "X" and pEnable True, "OPTIONS_7=X=0:Y=0:"

@@ -151,11 +151,11 @@ Partial Friend Class XmlNodeWrapper
 
     Private Function FindRelationNode() As XmlNodeWrapper
         ' <relation> is a sibling of the <type> node that holds this element.
-        Dim sp As Xml.XmlNode = (_Node.ParentNode.ParentNode.Item("relation"))
-        If sp Is Nothing Then
+        Dim relation As Xml.XmlNode = _Node.ParentNode.ParentNode.Item("relation")
+        If relation Is Nothing Then
             Return Nothing
         End If
-        Return New XmlNodeWrapper(sp)
+        Return New XmlNodeWrapper(relation)
     End Function
     Public Sub AddParent(element As EA.Element, parentIsDrawn As Boolean)
         ' No parent or parentIsDrawn False writes an empty parent_uuid.
