@@ -65,8 +65,8 @@ Class ColorScheme
         Dim strlist As String = ""
         For Each Type As String In _entries.Keys
             Dim stDef As ColorEntry = _entries(Type)
-            ' Writes the format ParseDefinition reads. The colour goes through ColorValue.ToString, so
-            ' its components are comma separated.
+            ' Writes the format ParseDefinition reads. The colour goes through ColorValue.ToString,
+            ' so its components are comma separated.
             strlist += String.Format("{0}:{1}={2}={3}#", Type, stDef.DisplayName, stDef.Color, stDef.IdPrefix)
         Next
 

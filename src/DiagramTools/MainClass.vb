@@ -44,8 +44,8 @@ Public Class MainClass
         bIsFileOpen = False
         bAddinDisabled = False
 
-        ' bAddinDisabled is the single disable switch. It is set for a library older than 1600, an unknown
-        ' edition, an undefined MELLANEX technology and a repository type other than SL3.
+        ' bAddinDisabled is the single disable switch. It is set for a library older than 1600,
+        ' an unknown edition, an undefined MELLANEX technology and a repository type other than SL3.
         If xrep.LibraryVersion < 1600 Then
             bAddinDisabled = True
             Return
@@ -619,8 +619,8 @@ ErrorHandler:
     Function EA_OnPreNewElement(ByRef Repository As EA.Repository, ByVal Info As EA.EventProperties) As Boolean
         If bAddinDisabled Then Return True
 
-        ' The timestamp is taken before the IsInstanceModel check, so any new element suppresses layout
-        ' for the next second.
+        ' The timestamp is taken before the IsInstanceModel check, so any new element suppresses
+        ' layout for the next second.
         lastModificationTime = Date.Now
 
         If Not AppState.Project.IsInstanceModel Then Return True
