@@ -280,8 +280,8 @@ Friend Class Diagram
         Reload()
     End Sub
     Public Sub AutoLayout(isReload As Boolean)
-        Dim dglr As New AutoLayouter
-        If Not dglr.LayoutDiagram(Me) Then
+        Dim layouter As New AutoLayouter
+        If Not layouter.LayoutDiagram(Me) Then
             Return
         End If
         If Not isReload Then
@@ -295,18 +295,18 @@ Friend Class Diagram
         Open()
     End Sub
     Public Sub ManageDividedPoint()
-        Dim adjstr As New ModelAdjuster
+        Dim adjuster As New ModelAdjuster
 
         ' Exactly one selected DividedPoint is deleted. With any other count of selected elements,
         ' a selected Interaction connector gets a new divided point instead.
         If SelectedElements.Count() = 1 Then
-            Dim divp As EA.Element = SelectedElements.First()
-            If Not divp.Stereotype = "DividedPoint" Then Return
-            adjstr.DeleteDividedPoint(New Element(divp))
+            Dim dividedPoint As EA.Element = SelectedElements.First()
+            If Not dividedPoint.Stereotype = "DividedPoint" Then Return
+            adjuster.DeleteDividedPoint(New Element(dividedPoint))
         ElseIf Not _eaDiagram.SelectedConnector Is Nothing Then
             Dim lnk As New Connector(_eaDiagram.SelectedConnector)
             If Not lnk.Stereotype = "Interaction" Then Return
-            adjstr.AddDividedPoint(lnk)
+            adjuster.AddDividedPoint(lnk)
         End If
 
 
@@ -341,16 +341,16 @@ Friend Class Diagram
         OutputWindow.EnsureVisible()
         Select Case Type
             Case "SRSD", "SRAD", "SCD"
-                Dim adjstr As New ModelAdjuster
+                Dim adjuster As New ModelAdjuster
                 ' Outside instance mode only requirement parents are updated. A diagram that
                 ' already has objects only gets its group colours refreshed, so creation runs only
                 ' for an empty diagram in instance mode.
                 If Not g_option.UseInstance Then
-                    adjstr.UpdateRequirementParent(Me)
+                    adjuster.UpdateRequirementParent(Me)
                     Return
                 End If
                 If _eaDiagram.DiagramObjects.Count > 0 Then
-                    adjstr.UpdateGroupColor(Me, True)
+                    adjuster.UpdateGroupColor(Me, True)
                     Return
                 End If
                 If g_option.UseInstance Then
@@ -376,14 +376,14 @@ Friend Class Diagram
                 If _eaDiagram.DiagramLinks.Count() = 0 Then
                     Return
                 End If
-                Dim lay As New AutoLayouter
-                If lay.UpdateConnectorStyle(Me, "Association", "Interaction") Then
+                Dim layouter As New AutoLayouter
+                If layouter.UpdateConnectorStyle(Me, "Association", "Interaction") Then
                     Reload()
                 End If
             Case "MELLANEX"
-                Dim adjstr As New ModelAdjuster
+                Dim adjuster As New ModelAdjuster
                 If _eaDiagram.DiagramObjects.Count() > 0 Then
-                    adjstr.UpdateGroupColor(Me, True)
+                    adjuster.UpdateGroupColor(Me, True)
                 End If
             Case Else
                 'do nothing
@@ -449,12 +449,12 @@ Friend Class Diagram
         Reload()
     End Sub
     Private Sub AdjustModel()
-        Dim adjStr As New ModelAdjuster
-        adjStr.RemoveUnnecessaryConnector(Me)
-        adjStr.UpdateRequirementParent(Me)
-        adjStr.UpdateGroupColor(Me, False)
-        Dim asildtr As New DetermineASIL
-        asildtr.UpdateDiagramASIL(Me)
+        Dim adjuster As New ModelAdjuster
+        adjuster.RemoveUnnecessaryConnector(Me)
+        adjuster.UpdateRequirementParent(Me)
+        adjuster.UpdateGroupColor(Me, False)
+        Dim asilUpdater As New DetermineASIL
+        asilUpdater.UpdateDiagramASIL(Me)
     End Sub
 
     Private Sub MoveDiagramUnderPackage()

@@ -17,7 +17,7 @@ Friend Class DialogPositionManager
         End If
 
         Dim rect As Rectangle = _positions(dialog.Name)
-        Dim orglocaton As Point = dialog.Location
+        Dim originalLocation As Point = dialog.Location
         dialog.Left = rect.X
         dialog.Top = rect.Y
         dialog.Width = rect.Width
@@ -25,7 +25,7 @@ Friend Class DialogPositionManager
         ' If the saved rectangle no longer touches the screen's working area, only the location is
         ' reverted. The saved size stays.
         If Not Screen.GetWorkingArea(dialog).IntersectsWith(rect) Then
-            dialog.Location = orglocaton
+            dialog.Location = originalLocation
         End If
     End Sub
 

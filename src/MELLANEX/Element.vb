@@ -176,8 +176,8 @@ Friend Class Element
         End If
 
         'Check whether the new ID does not conflict with existing ID
-        Dim ma = New ModelAdjuster()
-        Return ma.CheckIdDuplicate(_eaDefinition.ElementID, ID)
+        Dim adjuster = New ModelAdjuster()
+        Return adjuster.CheckIdDuplicate(_eaDefinition.ElementID, ID)
     End Function
 
     ''' <summary>

@@ -193,11 +193,11 @@ Friend Class MyRequirement
             Return True
         End If
 
-        Dim ma As ModelAdjuster = New ModelAdjuster()
+        Dim adjuster As ModelAdjuster = New ModelAdjuster()
 
         ' ASIL inheritance runs before the attributes and the definition are written.
         If g_option.AutoInheritASIL Then
-            ma.UpdateASILs(_eaDefinition, Asil, False)
+            adjuster.UpdateASILs(_eaDefinition, Asil, False)
         End If
 
         UpdateAttributes()
@@ -215,15 +215,15 @@ Friend Class MyRequirement
             If reqType IsNot Nothing Then
                 color = reqType.Color.ToInteger()
             End If
-            ma.UpdateInstances(_eaDefinition, ID)
+            adjuster.UpdateInstances(_eaDefinition, ID)
         End If
 
         ' Dependent IDs are rebuilt only when the ID changed, AutoID_AddParentID is set and the
         ' definition has connectors. With silent set, the question is skipped.
         If _idBeforeEdit <> ID AndAlso g_option.AutoID_AddParentID AndAlso (_eaDefinition.Connectors.Count > 0) Then
             If silent OrElse MyMsgBox.Question(My.Resources.MSG_UPDATE_RELATEDID) Then
-                ma.DeleteIDOfRequirements(_eaDefinition, New IDList())
-                ma.ResetIDOfRequirements(_eaDefinition, New IDList())
+                adjuster.DeleteIDOfRequirements(_eaDefinition, New IDList())
+                adjuster.ResetIDOfRequirements(_eaDefinition, New IDList())
             End If
         End If
 
@@ -371,8 +371,8 @@ Friend Class MyRequirement
             Return True
         End If
 
-        Dim ma As ModelAdjuster = New ModelAdjuster()
-        Return ma.CheckIdDuplicate(_eaDefinition.ElementID, ID)
+        Dim adjuster As ModelAdjuster = New ModelAdjuster()
+        Return adjuster.CheckIdDuplicate(_eaDefinition.ElementID, ID)
     End Function
 
     Public Function IsSafeGoal() As Boolean

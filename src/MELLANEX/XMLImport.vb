@@ -723,8 +723,8 @@ Friend Class XMLImport
         End If
 
         'DividedPointをダイアグラムに追加
-        Dim newdo As DiagramObject = _currentDiagram.CreateNewDiagramObject
-        With newdo
+        Dim newDgmObj As DiagramObject = _currentDiagram.CreateNewDiagramObject
+        With newDgmObj
             .ID = dividedPoint.ElementID
             ' The DividedPoint is a 14x14 box centred on the chosen point.
             .Top = pointY + 7
@@ -806,8 +806,8 @@ Friend Class XMLImport
         pointX = Me.GetAttribute(targetNode, "x") - _offsetX
         pointY = Me.GetAttribute(targetNode, "y") - _offsetY
 
-        Dim newdo As DiagramObject = _currentDiagram.CreateNewDiagramObject
-        With newdo
+        Dim newDgmObj As DiagramObject = _currentDiagram.CreateNewDiagramObject
+        With newDgmObj
             .ID = proxy.ElementID
             .Left = pointX
             .Top = -pointY
