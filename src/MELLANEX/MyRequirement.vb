@@ -375,7 +375,7 @@ Friend Class MyRequirement
         Return adjuster.CheckIdDuplicate(_eaDefinition.ElementID, ID)
     End Function
 
-    Public Function IsSafeGoal() As Boolean
+    Public Function IsSafetyGoal() As Boolean
         ' Compares the definition's stereotype, not its display name.
         If Type = "SG" Then
             Return True
